@@ -1,0 +1,24 @@
+Public Class ServiceHistoryAPI
+    Public Property ServiceHistoryInitialUploadCompleted() As Boolean = True
+    Public Property ServiceHistoryUploadNeeded() As Boolean = False
+    Public Property ServiceHistoryResendAllHistory() As Boolean = False
+    Public Property ServiceHistoryFullLoggingNeeded() As Boolean = False
+
+
+    ''' <summary>
+    ''' Any failure or an empty body gives the defaults above. Fields missing from the JSON also
+    ''' keep their defaults.
+    ''' </summary>
+    Public Shared Function GetServiceHistoryAPI() As ServiceHistoryAPI
+        Dim lsh As New ServiceHistoryAPI()
+        Try
+            Dim json As String = HttpHelper.ExecuteRalroVexApi("shopgetservicehistory")
+            If json <> String.Empty Then
+                lsh = Newtonsoft.Json.JsonConvert.DeserializeObject(Of ServiceHistoryAPI)(json)
+            End If
+        Catch ex As Exception
+        End Try
+        Return lsh
+    End Function
+
+End Class

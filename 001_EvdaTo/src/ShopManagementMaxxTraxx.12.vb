@@ -1,0 +1,5 @@
+Partial Public Class ShopManagementMaxxTraxx
+    Inherits ShopManagement
+
+
+End Class 'ShopManagementMaxxTraxx
