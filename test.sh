@@ -6,6 +6,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Suite.sln -nologo -v q -clp:ErrorsOnly || { echo "build failed"; exit 2; }
 for setup in stubs/*/setup.sh; do [ -f "$setup" ] && { bash "$setup" || { echo "$setup failed"; exit 2; }; }; done
+for env in stubs/*/env.sh; do [ -f "$env" ] && source "$env"; done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 mapfile -t dlls < <(ls tests/*/bin/Debug/net48/*.Tests.dll)
 out=$(mktemp)
