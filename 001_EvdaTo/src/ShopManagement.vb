@@ -154,6 +154,8 @@ Public MustInherit Class ShopManagement
     Public MustOverride Function GetInspectionHeader(MPIID As Integer) As InspectionItem
     Public MustOverride Function GetInspectionDetails(MPIID As Integer) As List(Of InspectionPointItem)
     Public MustOverride Function GetInspectionImages(MPIID As Integer) As List(Of ImageItem)
+    Public MustOverride Sub UpdateImage(Image As ImageItem)
+    Public MustOverride Sub DeleteImage(Image As ImageItem)
     Public MustOverride Function GetInspectionHeaderForUpload(MPIID As Integer) As DataTable
     Public MustOverride Function GetInspectionDetailsForUpload(MPIID As Integer) As DataTable
     Public MustOverride Function InsertInspectionToWorkOrder(MPIID As Integer, URL As String) As Boolean
@@ -403,7 +405,7 @@ Public MustInherit Class ShopManagement
                 ConnectionSettings.DSN = _Config.DSN
                 ' Replaces the shared connection on every attempt, so a failed test still leaves
                 ' _DatabaseConnection pointing at the last attempt.
-                _DatabaseConnection = New ShopManagement.DatabaseConnectionManager(ConnectionSettings)
+                _DatabaseConnection = New DatabaseConnectionManager(ConnectionSettings)
                 ConfigExists = _DatabaseConnection.IsValidConnection()
             End If
 
@@ -539,6 +541,14 @@ Public MustInherit Class ShopManagement
 
     End Function
 
+    Public Overridable Function GetStatuses() As List(Of StatusItem)
+
+    End Function
+
+    Public Overridable Sub UpdateWorkOrderWorkflow(WorkOrder As WorkOrderItem)
+
+    End Sub
+
     Public Overridable Function GetHistoryExport() As BayIQHelper.History
         Return New BayIQHelper.History
     End Function
@@ -666,7 +676,7 @@ Public MustInherit Class ShopManagement
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property DatabaseConnection As ShopManagement.DatabaseConnectionManager
+    Public ReadOnly Property DatabaseConnection As DatabaseConnectionManager
         Get
             Return _DatabaseConnection
         End Get
@@ -876,6 +886,12 @@ Public MustInherit Class ShopManagement
             Set(value As Object)
                 _SettingsDictionary(Key) = value
             End Set
+        End Property
+
+        Public ReadOnly Property Item(Key As String) As Object
+            Get
+                Return Setting(Key)
+            End Get
         End Property
 
         ''' <summary>
@@ -1162,7 +1178,7 @@ Public MustInherit Class ShopManagement
             Defaults.Add(SettingKey.chkHideTotals, 0)
             Defaults.Add(SettingKey.optShowTechLicense, 0)
             Defaults.Add(SettingKey.optShowStateSpecificSections, -1)
-            Defaults.Add(SettingKey.TunexCommissionThreshhold, 50)
+            Defaults.Add(SettingKey.DallalixCommissionThreshhold, 50)
             Defaults.Add(SettingKey.optShowJobTotal, -1)
             Defaults.Add(SettingKey.chkJobTotalLabel, 0)
             Defaults.Add(SettingKey.optShowTechName, -1)

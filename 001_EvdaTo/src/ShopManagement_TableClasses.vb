@@ -408,6 +408,7 @@ Public Class EmployeeItem
         Unknown
         Technician
         ServiceWriter
+        Manager
     End Enum
 
     ''' <summary>

@@ -41,6 +41,10 @@ Public Class WorkOrderItem
     Public Property ServiceWriterEmployee As EmployeeItem
     <ExcludeFromApiResponseAttribute>
     Public Property LineItems As List(Of LineItemItem)
+    <ExcludeFromApiResponse>
+    Public Property PromisedDateTime As Date = Nothing
+    <ExcludeFromApiResponse>
+    Public Property WorkflowSequence As Integer = 9999
     ''' <summary>
     ''' Computed on every read and never stored. For example, OrderTotal 108.25 with TaxTotal 8.25
     ''' gives 100.00.
