@@ -1,0 +1,11 @@
+' Stands in for the DevComponents DotNetBar library (not served by any registry): the colour-scheme parts a style colour can follow.
+Namespace DevComponents.DotNetBar
+
+    Public Enum eColorSchemePart
+        None
+        PanelBackground
+        PanelText
+        PanelBorder
+    End Enum
+
+End Namespace
