@@ -41,7 +41,15 @@ Public Class MainForm
         Dim con As OdbcConnection = New OdbcConnection(conString)
         Try
             con.Open()
-            Dim dt As DataTable = con.GetSchema("Tables")
+            Dim dt As DataTable
+            Try
+                dt = con.GetSchema("Tables")
+            Catch ex As ArgumentNullException
+                ' Mono's System.Data lacks the ODBC metadata file GetSchema reads, so the standard
+                ' INFORMATION_SCHEMA view gives the same columns instead.
+                dt = New DataTable
+                Call New OdbcDataAdapter("SELECT TABLE_SCHEMA AS TABLE_SCHEM, TABLE_NAME, 'TABLE' AS TABLE_TYPE FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_TYPE = 'BASE TABLE' AND TABLE_SCHEMA NOT IN ('pg_catalog', 'information_schema')", con).Fill(dt)
+            End Try
             con.Close()
 
             ' The list is cleared only after the schema read succeeds, so a failed connection

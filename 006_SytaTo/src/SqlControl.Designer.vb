@@ -26,6 +26,7 @@ Partial Class SqlControl
         Me.txtSQL = New System.Windows.Forms.RichTextBox()
         Me.gridQuery = New System.Windows.Forms.DataGridView()
         Me.ErrorLabel = New System.Windows.Forms.Label()
+        Me.ExportButton = New System.Windows.Forms.Button()
         CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SplitContainer1.Panel1.SuspendLayout()
         Me.SplitContainer1.Panel2.SuspendLayout()
@@ -82,10 +83,19 @@ Partial Class SqlControl
         Me.ErrorLabel.Size = New System.Drawing.Size(840, 26)
         Me.ErrorLabel.TabIndex = 13
         '
+        'ExportButton
+        '
+        Me.ExportButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ExportButton.Location = New System.Drawing.Point(760, 443)
+        Me.ExportButton.Name = "ExportButton"
+        Me.ExportButton.Size = New System.Drawing.Size(80, 26)
+        Me.ExportButton.Text = "Export"
+        '
         'SqlControl
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.Controls.Add(Me.ExportButton)
         Me.Controls.Add(Me.ErrorLabel)
         Me.Controls.Add(Me.SplitContainer1)
         Me.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -104,5 +114,6 @@ Partial Class SqlControl
     Friend WithEvents txtSQL As System.Windows.Forms.RichTextBox
     Friend WithEvents gridQuery As System.Windows.Forms.DataGridView
     Friend WithEvents ErrorLabel As System.Windows.Forms.Label
+    Friend WithEvents ExportButton As System.Windows.Forms.Button
 
 End Class

@@ -110,7 +110,7 @@ Public Class SqlControl
         ErrorLabel.Text = String.Empty
     End Sub
 
-    Private Sub ExportButton_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ExportButton_Click(sender As System.Object, e As System.EventArgs) Handles ExportButton.Click
         Try
             Dim sfd As New SaveFileDialog
             ' The default name carries the current date as yyyyMMdd, with .csv added by the

@@ -1,0 +1,96 @@
+#!/usr/bin/env bash
+# Shop database / ODBC stand-in (issue 7, issue 11): starts this machine's PostgreSQL, creates SytaTo's sample
+# database and one database per shop backend with the users and passwords the backends' GetDatabaseConnectionSettings
+# give, writes their system DSNs to /etc/odbc.ini (unixODBC) and their names to Mono's registry (HKLM ODBC Data
+# Sources, where ConnectionForm and Utilities.GetODBCs list them), builds the kernel32 INI stand-in and maps it and
+# odbccp32 in Mono's global config. Idempotent; run as root.
+set -euo pipefail
+here="$(cd "$(dirname "$0")" && pwd)"
+
+# --- kernel32 INI stand-in, and the dllmaps in Mono's machine-wide config ---
+command -v cc >/dev/null || apt-get install -y -qq gcc libc6-dev >/dev/null
+mkdir -p "$here/lib"
+[ "$here/lib/libkernel32.so" -nt "$here/kernel32.c" ] || cc -shared -fPIC -O2 -o "$here/lib/libkernel32.so" "$here/kernel32.c"
+lib="$here/lib/libkernel32.so"
+conf=/etc/mono/config
+sed -i '/<!-- ShopDatabase stand-in/,/<!-- \/ShopDatabase stand-in -->/d' "$conf"
+block="	<!-- ShopDatabase stand-in: written by $here/setup.sh -->"
+for dll in kernel32 kernel32.dll; do
+  block+="
+	<dllmap dll=\"i:$dll\" os=\"!windows\">
+		<dllentry dll=\"$lib\" name=\"GetPrivateProfileStringW\" target=\"GetPrivateProfileStringW\"/>
+		<dllentry dll=\"$lib\" name=\"WritePrivateProfileStringW\" target=\"WritePrivateProfileStringW\"/>
+	</dllmap>"
+done
+block+="
+	<dllmap dll=\"i:odbccp32\" target=\"libodbcinst.so.2\" os=\"!windows\"/>
+	<dllmap dll=\"i:odbccp32.dll\" target=\"libodbcinst.so.2\" os=\"!windows\"/>
+	<!-- /ShopDatabase stand-in -->"
+BLOCK="$block" awk '/<\/configuration>/ { print ENVIRON["BLOCK"] } { print }' "$conf" > "$conf.new" && mv "$conf.new" "$conf"
+
+# --- PostgreSQL ---
+read -r ver cluster < <(pg_lsclusters -h | awk 'NR == 1 { print $1, $2 }')
+hba=/etc/postgresql/$ver/$cluster/pg_hba.conf
+# "sa" is the login of four SQL Server families, each with its own password; on their databases it needs none.
+if ! grep -q 'ShopDatabase stand-in' "$hba"; then
+  sed -i '0,/^host/s//# ShopDatabase stand-in: sa on the databases of the families that log in as sa\nhost    cymerio,mkey,maxxtraxx,rowritersql,selratix    sa    127.0.0.1\/32    trust\nhost/' "$hba"
+  changed=1
+fi
+if pg_lsclusters -h | awk -v c="$cluster" '$2 == c { exit $4 == "online" ? 0 : 1 }'; then
+  [ -z "${changed:-}" ] || pg_ctlcluster "$ver" "$cluster" reload
+else
+  pg_ctlcluster "$ver" "$cluster" start
+fi
+psql_as() { PGOPTIONS="-c client_min_messages=warning" runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 "$@"; }
+
+# dsn|database|owner|owner's password|other login:password ...
+families='SytaToSample|sytato_sample|sytato|sytato|
+BOT_CYMERIO|cymerio|sa||
+BOT_MKEY|mkey|sa||
+BOT_MAXXTRAXX|maxxtraxx|sa||MaxxTraxx:<MAXXTRAXX_PASSWORD>
+MITCHELL59|mitchell59|DATABASE_USER|DATABASE_PASSWORD|
+BOT_M1SK|mitchellse|SMUser|<database-password>|
+BOT_ROW|rowriter|rowriter|rowriter|
+BOT_ROWSQL|rowritersql|sa||ROW_Support:<SUPPORT_DB_PASSWORD>
+BOT_SELRATIX|selratix|sa||
+BOT_SOLDEMEX|soldemex|TRACS|ccfhmm|
+tiremaster|tiremaster|company|<DB_PASSWORD_1>|ralrovex:<DB_PASSWORD_3>
+BOT_VAST|vast|VastOffice|<database-password>|'
+role_sql() {  # login password
+  local pw=""; [ -n "$2" ] && pw=" PASSWORD '$2'"
+  echo "DO \$\$ BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = '$1') THEN CREATE ROLE \"$1\" LOGIN; END IF; END \$\$;"
+  echo "ALTER ROLE \"$1\" LOGIN$pw;"
+}
+sql=""
+while IFS='|' read -r dsn db owner pw others; do
+  sql+="$(role_sql "$owner" "$pw")"$'\n'
+  for o in $others; do sql+="$(role_sql "${o%%:*}" "${o#*:}")"$'\n'; done
+  sql+="SELECT 'CREATE DATABASE $db OWNER \"$owner\"' WHERE NOT EXISTS (SELECT FROM pg_database WHERE datname = '$db')"$'\n\\gexec\n'
+done <<< "$families"
+psql_as <<< "$sql"
+while IFS='|' read -r dsn db owner pw others; do
+  for o in $others; do psql_as -d "$db" -c "GRANT ALL ON DATABASE $db TO \"${o%%:*}\"; GRANT ALL ON SCHEMA public TO \"${o%%:*}\";"; done
+done <<< "$families"
+# MitchellSE's tables live in schema SM.
+psql_as -d mitchellse -c 'CREATE SCHEMA IF NOT EXISTS sm AUTHORIZATION "SMUser";'
+# SytaTo's sample data.
+psql_as -d sytato_sample <<'SQL'
+SET ROLE sytato;
+CREATE TABLE IF NOT EXISTS customers (id integer PRIMARY KEY, name varchar(50), phone varchar(20));
+CREATE TABLE IF NOT EXISTS orders (id integer PRIMARY KEY, customer_id integer REFERENCES customers, total numeric(10,2), ordered date);
+INSERT INTO customers VALUES (1, 'Ada Brake', '5551230001'), (2, 'Bo Clutch', '5551230002') ON CONFLICT DO NOTHING;
+INSERT INTO orders VALUES (1, 1, 120.50, '2024-03-01'), (2, 2, 80.00, '2024-03-02'), (3, 1, 42.25, '2024-03-05') ON CONFLICT DO NOTHING;
+SQL
+
+# --- DSNs: /etc/odbc.ini for unixODBC, value names in Mono's HKLM for the DSN lists ---
+regdir="/etc/mono/registry/LocalMachine/software/odbc/odbc.ini/odbc data sources"
+mkdir -p "$regdir"
+values="<values>"
+while IFS='|' read -r dsn db owner pw others; do
+  extra=""
+  [ "$db" = rowriter ] && extra=$'\nUsername=rowriter\nPassword=rowriter'  # ROWriter logs in with an empty user
+  printf '[%s]\nDescription=ShopDatabase stand-in\nDriver=PostgreSQL Unicode\nServername=127.0.0.1\nPort=5432\nDatabase=%s%s\n' \
+    "$dsn" "$db" "$extra" | odbcinst -i -s -l -r >/dev/null
+  values+="<value name=\"$dsn\" type=\"string\">PostgreSQL Unicode</value>"
+done <<< "$families"
+echo "$values</values>" > "$regdir/values.xml"
