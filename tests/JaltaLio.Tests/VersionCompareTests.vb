@@ -22,4 +22,12 @@ Public Class VersionCompareTests
         Assert.False(modMenu.IsUpdateAvailable("messaging"))
     End Sub
 
+    <Theory>
+    <InlineData("<update><messaging>7</messaging></update>", Nothing)>
+    <InlineData("<update><messaging>seven</messaging></update>", "<version><messaging>6</messaging></version>")>
+    Public Sub MissingFileOrBadNumberMeansNoUpdate(updateXml As String, versionXml As String)
+        modMenu.AppPath = NewAppFolder(updateXml, versionXml)
+        Assert.False(modMenu.IsUpdateAvailable("messaging"))
+    End Sub
+
 End Class
