@@ -8,7 +8,7 @@ Partial Public Class ShopManagementSoldemexFirebird
 
 #Region "PhoneCallerId"
 
-    Public Overrides Function GetPhoneCalls(StartDate As Date, EndDate As Date, Customer As CustomerItem, Optional MaxCount As Integer = -1) As List(Of PhoneCallItem)
+    Public Overrides Function GetPhoneCalls(StartDate As Date, EndDate As Date, Customer As CustomerItem, MaxCount As Integer) As List(Of PhoneCallItem)
         ' Zero or negative means no caller limit; FIRST still needs a number, so the list is
         ' capped at 99999 rows.
         If MaxCount <= 0 Then MaxCount = 99999
