@@ -22,9 +22,15 @@ for dll in kernel32 kernel32.dll; do
 		<dllentry dll=\"$lib\" name=\"WritePrivateProfileStringW\" target=\"WritePrivateProfileStringW\"/>
 	</dllmap>"
 done
+# Mono hands a Declare's ByVal strings over as UTF-8 whatever its Unicode keyword says, so SQLConfigDataSourceW goes
+# to unixODBC's 8-bit SQLConfigDataSource, which takes the same arguments.
+for dll in odbccp32 odbccp32.dll; do
+  block+="
+	<dllmap dll=\"i:$dll\" os=\"!windows\">
+		<dllentry dll=\"libodbcinst.so.2\" name=\"SQLConfigDataSourceW\" target=\"SQLConfigDataSource\"/>
+	</dllmap>"
+done
 block+="
-	<dllmap dll=\"i:odbccp32\" target=\"libodbcinst.so.2\" os=\"!windows\"/>
-	<dllmap dll=\"i:odbccp32.dll\" target=\"libodbcinst.so.2\" os=\"!windows\"/>
 	<!-- /ShopDatabase stand-in -->"
 BLOCK="$block" awk '/<\/configuration>/ { print ENVIRON["BLOCK"] } { print }' "$conf" > "$conf.new" && mv "$conf.new" "$conf"
 
