@@ -288,14 +288,14 @@ Partial Public Class ShopManagementMKey
 
     Public Overrides Function CreateDatabaseConnection() As String
         Dim Result As String = String.Empty
-        Dim ConnectionDialog As New SQLServerConnectionDialog(ShopManagement.GetDatabaseConnectionSettings(), String.Empty, "MPACT")
+        Dim ConnectionDialog As New SQLServerConnectionDialog(GetDatabaseConnectionSettings(), String.Empty, "MPACT")
         ConnectionDialog.ShowDialog()
         If Not ConnectionDialog.IsCancelled Then
             ' Name of ODBC connection
             Result = "BOT_MKEY"
 
             ' Create ODBC connection
-            Call OdbcHelper.CreateSQLServerODBC(Result, ConnectionDialog.ServerName, ConnectionDialog.Database, ShopManagement.GetDatabaseConnectionSettings.UserName, ShopManagement.GetDatabaseConnectionSettings.Password)
+            Call OdbcHelper.CreateSQLServerODBC(Result, ConnectionDialog.ServerName, ConnectionDialog.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
         End If
 
         Return Result

@@ -39,7 +39,7 @@ Partial Public Class ShopManagementMKey
             If Message <> String.Empty Then
                 For Each R As DataRow In DT.Rows
                     Dim QueueItem As New TextMessageQueueItem
-                    QueueItem.QueueTypeID = TextMessageQueueItem.QueueTypeConstants.ReviewRequest
+                    QueueItem.QueueTypeID = 1
                     QueueItem.Customer = New CustomerItem(CStr(R("CustID")))
                     QueueItem.Customer.FullName = CStr(R("CustName"))
                     QueueItem.Message = Message
@@ -208,7 +208,7 @@ Partial Public Class ShopManagementMKey
         Throw New NotImplementedException
     End Function
 
-    Public Overrides Function GetCustomerTimeLine(ByVal Customer As CustomerItem) As List(Of Model.TimeLineItem)
+    Public Overrides Function GetCustomerTimeLine(ByVal Customer As CustomerItem) As List(Of TimeLineItem)
         Throw New NotImplementedException
     End Function
 

@@ -611,7 +611,7 @@ Partial Public Class ShopManagementMaxxTraxx
         Creds.Add(New DatabaseConnectionSettings("sa", "<SA_PASSWORD>", Config.DSN))
         Creds.Add(New DatabaseConnectionSettings("MaxxTraxx", "<MAXXTRAXX_PASSWORD>", Config.DSN))
 
-        For Each Settings In Creds
+        For Each Settings As DatabaseConnectionSettings In Creds
             DatabaseConnectionManager = New DatabaseConnectionManager(Settings)
             If DatabaseConnectionManager.IsValidConnection() Then
                 _DatabaseConnectionSettings = Settings

@@ -147,7 +147,7 @@ Partial Public Class ShopManagementMaxxTraxx
                                                                 YellowTotal = {3},
                                                                 GreenTotal = {4},
                                                                 NoneTotal = {5}
-                                                    WHERE MPIID = {0}", Inspection.MPIID, Parameter(Inspection.Status), Inspection.RedTotal, Inspection.YellowTotal, Inspection.GreenTotal, Inspection.NoneTotal))
+                                                    WHERE MPIID = {0}", Inspection.MPIID, Utilities.Parameter(Inspection.Status), Inspection.RedTotal, Inspection.YellowTotal, Inspection.GreenTotal, Inspection.NoneTotal))
     End Sub
 
     ''' <summary>
@@ -261,7 +261,7 @@ Partial Public Class ShopManagementMaxxTraxx
         sql += " 			WHERE MPIDetailID = {0}"
         ' The decision enum is written as its integer value, and the text fields pass through
         ' Parameter before being quoted.
-        sql = String.Format(sql, Point.MPIDetailID, CInt(Point.Decision), Parameter(Point.RecommendText), Parameter(Point.Note))
+        sql = String.Format(sql, Point.MPIDetailID, CInt(Point.Decision), Utilities.Parameter(Point.RecommendText), Utilities.Parameter(Point.Note))
         _DatabaseConnection.ExecuteAsync(sql)
     End Sub
 
@@ -276,7 +276,7 @@ Partial Public Class ShopManagementMaxxTraxx
         End If
         ' An empty id deletes nothing.
         If RecID <> String.Empty Then
-            _DatabaseConnection.Execute("DELETE FROM JobSolds WHERE ID = '" & Parameter(RecID) & "'")
+            _DatabaseConnection.Execute("DELETE FROM JobSolds WHERE ID = '" & Utilities.Parameter(RecID) & "'")
         End If
     End Sub
 

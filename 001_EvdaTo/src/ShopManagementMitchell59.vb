@@ -98,6 +98,21 @@ Class ShopManagementMitchell59
         End If
 
 
+        If Not Tables.Contains("BOT_CallerID_Log") Then
+            Dim SQL As String = " CREATE TABLE BOT_CallerID_Log ("
+            SQL &= " LogID autoincrement,"
+            SQL &= " CallDate datetime,"
+            SQL &= " CallName text(150),"
+            SQL &= " PhoneNum text(50),"
+            SQL &= " CustID number,"
+            SQL &= " CallType text(10),"
+            SQL &= " CallDuration int,"
+            SQL &= " Rings int,"
+            SQL &= " LineNumber int"
+            SQL &= " )"
+            _DatabaseConnection.Execute(SQL)
+        End If
+
         If Not Tables.Contains("BOT_LSP_Selection") Then
             ' BOT_LSP_Selection is created without OilType. The version-1 step below adds it, so
             ' new and upgraded databases end up with the same columns.
