@@ -105,7 +105,11 @@ Public Class Server
         If (host = "api.example" OrElse host = "shopservice.example") AndAlso request.Path = "/api/api.aspx" Then
             Return ImageService.Answer(request, State)
         End If
-        'ROUTES-TODO
+        If host = "api.shopservice.example" AndAlso request.Path.StartsWith("/api/v1/") Then Return ServiceHistoryApi.Answer(request, State)
+        If (host = "www.mycarcarerewards.com" OrElse host = "www.mccrdev.com") AndAlso request.Path.StartsWith("/api/v2") Then
+            Return RewardsService.Answer(request, State)
+        End If
+        If host = "my.cymerio.com" AndAlso request.Path.StartsWith("/ADAG/sso/") Then Return RepairInfoService.Answer(request, State)
         If request.Path.Contains("/inbound/reportmpistats.asp") Then Return State.Store("mpistats", request)
         If request.Method = "GET" AndAlso ImageHosts.Contains(host) Then
             Dim stored As Response = ImageService.Serve(request, State)
