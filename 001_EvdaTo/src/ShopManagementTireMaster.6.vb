@@ -64,7 +64,7 @@ Partial Public Class ShopManagementTireMaster
         cmd.Parameters.AddWithValue("@SourceID", CInt(ReviewDetail.Source))
         cmd.Parameters.AddWithValue("@RatingValue", ReviewDetail.RatingValue)
         cmd.Parameters.AddWithValue("@Person", ReviewDetail.Person)
-        cmd.Parameters.AddWithValue("@ReviewText", Truncate(ReviewDetail.ReviewText, 3997))
+        cmd.Parameters.AddWithValue("@ReviewText", Utilities.Truncate(ReviewDetail.ReviewText, 3997))
         cmd.Parameters.AddWithValue("@ReviewDate", ReviewDetail.ReviewDate)
         _DatabaseConnection.Execute(cmd)
     End Sub

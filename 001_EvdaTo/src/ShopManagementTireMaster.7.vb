@@ -354,7 +354,7 @@ Partial Public Class ShopManagementTireMaster
             End Get
         End Property
 
-        Public ReadOnly Property ReportProBrimeraTools As Boolean Implements IFeatureSet.ReportProBrimeraTools
+        Public ReadOnly Property ReportProGoodyearTools As Boolean Implements IFeatureSet.ReportProGoodyearTools
             Get
                 Return False
             End Get
