@@ -58,8 +58,20 @@ Public Class JoinTests
     End Sub
 
     <Fact>
+    Public Sub SettingsStartFromTheirDefaults()
+        ShopManagement.DisposeInstance()
+        INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
+        Dim settings As ShopManagement.SettingsManager = ShopManagement.Instance.Settings
+        Assert.Equal(50, settings(SettingKey.DallalixCommissionThreshhold))
+        Assert.Equal("[Confirmed]", settings("BOT.MessageManager.sConfirmedLabel"))
+        Assert.Same(settings.Setting(SettingKey.DallalixCommissionThreshhold), settings.Item(SettingKey.DallalixCommissionThreshhold))
+        Assert.Throws(Of KeyNotFoundException)(Function() settings("BOT.No.Such.Key"))
+    End Sub
+
+    <Fact>
     Public Sub NoLicenceWithoutAShopConnection()
         ' The connection dialog opens for the missing config.ini; the user cancels it.
+        ShopManagement.DisposeInstance()
         Using cancel As New System.Windows.Forms.Timer With {.Interval = 200, .Enabled = True}
             AddHandler cancel.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of ConnectionDialog).ToList.ForEach(Sub(f) f.Close())
             Assert.False(New LicensingManager("Review Pro", "5555550100").IsLicensed())
