@@ -9,6 +9,12 @@ Namespace DevComponents.AdvTree
 
         Public ReadOnly Property Cells As New List(Of Cell)
         Public Property CheckBoxVisible As Boolean
+        ''' <summary>A control shown over the node's row by the AdvTree.</summary>
+        Public Property HostedControl As Control
+
+        Public Sub New()
+            Me.New(String.Empty)
+        End Sub
 
         Public Sub New(Text As String)
             MyBase.New(Text)
