@@ -22,22 +22,6 @@ Public Class BackendsATests
     End Function
 
     ''' <summary>
-    ''' Runs the next modal form of type T that Action opens through Answer, from a timer ticking
-    ''' in the form's message loop.
-    ''' </summary>
-    Private Shared Sub AnswerNext(Of T As Form)(Answer As Action(Of T))
-        Dim Ticker As New Timer With {.Interval = 50}
-        AddHandler Ticker.Tick, Sub()
-                                    Dim Dialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                    If Dialog Is Nothing OrElse Not Dialog.Visible Then Return
-                                    Ticker.Stop()
-                                    Ticker.Dispose()
-                                    Answer(Dialog)
-                                End Sub
-        Ticker.Start()
-    End Sub
-
-    ''' <summary>
     ''' Cancels the SQL Server dialog of CreateDatabaseConnection: no DSN is made and the name is
     ''' empty. Returns the database the dialog proposed.
     ''' </summary>
@@ -45,42 +29,28 @@ Public Class BackendsATests
         Dim Proposed As String = Nothing
         AnswerNext(Of SQLServerConnectionDialog)(Sub(Dialog)
                                                      Proposed = Dialog.Database
-                                                     CType(Dialog.Controls.Find("CancelDialogButton", True)(0), Button).PerformClick()
+                                                     Click(Dialog, "CancelDialogButton")
                                                  End Sub)
         Assert.Equal(String.Empty, Backend.CreateDatabaseConnection())
         Return Proposed
     End Function
 
-    <Fact>
-    Public Sub CymeRioConnectsAndCancelledSetupMakesNoDsn()
-        Dim Backend = Connect(ShopManagement.ManagementType.CymeRio, "ShopManagementCymeRio", "BOT_CYMERIO")
-        Assert.Equal("ServiceCenter", CancelSqlServerSetup(Backend))
-    End Sub
-
-    <Fact>
-    Public Sub MKeyConnectsAndCancelledSetupMakesNoDsn()
-        Dim Backend = Connect(ShopManagement.ManagementType.MKey, "ShopManagementMKey", "BOT_MKEY")
-        Assert.Equal("MPACT", CancelSqlServerSetup(Backend))
-    End Sub
-
-    <Fact>
-    Public Sub MitchellSEConnectsAndCancelledSetupMakesNoDsn()
-        Dim Backend = Connect(ShopManagement.ManagementType.MitchellSE, "ShopManagementMitchellSE", "BOT_M1SK")
-        Assert.Equal("ShopMgt", CancelSqlServerSetup(Backend))
-    End Sub
-
-    <Fact>
-    Public Sub VastConnectsAndCancelledSetupMakesNoDsn()
-        Dim Backend = Connect(ShopManagement.ManagementType.Vast, "ShopManagementVast", "BOT_VAST")
-        Assert.Equal("VastOffice", CancelSqlServerSetup(Backend))
+    <Theory>
+    <InlineData(ShopManagement.ManagementType.CymeRio, "ShopManagementCymeRio", "BOT_CYMERIO", "ServiceCenter")>
+    <InlineData(ShopManagement.ManagementType.MKey, "ShopManagementMKey", "BOT_MKEY", "MPACT")>
+    <InlineData(ShopManagement.ManagementType.MitchellSE, "ShopManagementMitchellSE", "BOT_M1SK", "ShopMgt")>
+    <InlineData(ShopManagement.ManagementType.Vast, "ShopManagementVast", "BOT_VAST", "VastOffice")>
+    Public Sub SqlServerBackendConnectsAndCancelledSetupMakesNoDsn(Type As ShopManagement.ManagementType, ClassName As String, DSN As String, Database As String)
+        Dim Backend = Connect(Type, ClassName, DSN)
+        Assert.Equal(Database, CancelSqlServerSetup(Backend))
     End Sub
 
     <Fact>
     Public Sub Mitchell59ConnectsAndSetupPicksAnExistingDsn()
         Dim Backend = Connect(ShopManagement.ManagementType.Mitchell59, "ShopManagementMitchell59", "MITCHELL59")
         AnswerNext(Of ListSelectionDialog)(Sub(Dialog)
-                                               CType(Dialog.Controls.Find("SelectionListBox", True)(0), ListBox).SelectedItem = "MITCHELL59"
-                                               CType(Dialog.Controls.Find("OkButton", True)(0), Button).PerformClick()
+                                               Find(Of ListBox)(Dialog, "SelectionListBox").SelectedItem = "MITCHELL59"
+                                               Click(Dialog, "OkButton")
                                            End Sub)
         Assert.Equal("MITCHELL59", Backend.CreateDatabaseConnection())
     End Sub
