@@ -290,21 +290,18 @@ Partial Class ShopManagementMitchell59
     Public Overrides Function GetCustomerExtendedStats(Customer As CustomerItem) As CustomerExtendedStatsItem
         Dim Stats As New CustomerExtendedStatsItem()
         If Customer IsNot Nothing AndAlso IsNumeric(Customer.CustomerID) Then
-            Dim SQL As String = String.Empty
-            SQL &= " SELECT COUNT(History.lineno) AS TotalVisits, MIN(History.dateposted) AS FirstVisited, MAX(History.dateposted) AS LastVisited, "
-            SQL &= "        (SELECT MIN(Schedule.sched) FROM Schedule WHERE Schedule.nCustNo = ? AND Schedule.sched > Now()) AS NextAppointment "
-            SQL &= " FROM History WHERE History.cust_ID = ?"
-            Dim Command As New OdbcCommand(SQL)
-            Command.Parameters.AddWithValue("@ScheduleCustID", CLng(Customer.CustomerID))
-            Command.Parameters.AddWithValue("@HistoryCustID", CLng(Customer.CustomerID))
+            Dim Command As New OdbcCommand(" SELECT COUNT(History.lineno) AS TotalVisits, MIN(History.dateposted) AS FirstVisited, MAX(History.dateposted) AS LastVisited FROM History WHERE History.cust_ID = ?")
+            Command.Parameters.AddWithValue("@CustID", CLng(Customer.CustomerID))
             Dim DT As DataTable = _DatabaseConnection.FillDataTable(Command)
             If DT.Rows.Count = 1 Then
-                Dim R As DataRow = DT.Rows(0)
-                Stats.TotalVisits = CInt(Utilities.CheckDbNull(R("TotalVisits"), 0))
-                Stats.FirstVisit = CDate(Utilities.CheckDbNull(R("FirstVisited"), Nothing))
-                Stats.LastVisit = CDate(Utilities.CheckDbNull(R("LastVisited"), Nothing))
-                Stats.NextAppointment = CDate(Utilities.CheckDbNull(R("NextAppointment"), Nothing))
+                Stats.TotalVisits = CInt(Utilities.CheckDbNull(DT.Rows(0)("TotalVisits"), 0))
+                Stats.FirstVisit = CDate(Utilities.CheckDbNull(DT.Rows(0)("FirstVisited"), Nothing))
+                Stats.LastVisit = CDate(Utilities.CheckDbNull(DT.Rows(0)("LastVisited"), Nothing))
             End If
+
+            Command = New OdbcCommand(" SELECT MIN(Schedule.sched) FROM Schedule WHERE Schedule.nCustNo = ? AND Schedule.sched > Now()")
+            Command.Parameters.AddWithValue("@CustID", CLng(Customer.CustomerID))
+            Stats.NextAppointment = CDate(Utilities.CheckDbNull(_DatabaseConnection.Scalar(Command), Nothing))
         End If
         Return Stats
     End Function
