@@ -125,8 +125,8 @@ Partial Public Class ShopManagementROWriterSQL
 
                 For Each drSum As DataRow In dt.Rows
                     Dim tmi = New TextMessageQueueItem
-                    ' The enum is stored as its integer value in QueueTypeID.
-                    tmi.QueueTypeID = CType(TextMessageQueueItem.TextMessageQueueTypeEnum.ReviewRequest, Integer)
+                    ' QueueTypeID 1 is the review request.
+                    tmi.QueueTypeID = 1
                     tmi.Customer = New CustomerItem(CType(drSum("CustID"), String))
                     tmi.Customer.FullName = CType(drSum("CustName"), String)
                     tmi.Message = ReviewMessageTemplate
