@@ -36,7 +36,7 @@ Module ImageService
         End If
         Dim stored As String = Find(state, id)
         If stored Is Nothing Then Return Nothing
-        Return New Response(200, File.ReadAllBytes(stored), "application/octet-stream")
+        Return Response.FromFile(stored, "application/octet-stream")
     End Function
 
     ' Diagnostic (7) is html, PDF (9) and Report (11) are pdf, Video (10) is mp4, every other type a png.

@@ -4,6 +4,8 @@ Public Class Response
     Public Property Body As Byte()
     Public Property ContentType As String
     Public Property Location As String
+    ''' <summary>A file sent as the body, streamed rather than read whole.</summary>
+    Public Property FilePath As String
 
     Public Sub New(status As Integer, text As String, Optional contentType As String = "text/plain; charset=utf-8")
         Me.New(status, Encoding.UTF8.GetBytes(If(text, "")), contentType)
@@ -19,6 +21,10 @@ Public Class Response
         Return New Response(200, New Web.Script.Serialization.JavaScriptSerializer() With {.MaxJsonLength = Integer.MaxValue}.Serialize(value), "application/json; charset=utf-8")
     End Function
 
+    Public Shared Function FromFile(filePath As String, contentType As String) As Response
+        Return New Response(200, New Byte() {}, contentType) With {.FilePath = filePath}
+    End Function
+
     Public Shared Function Redirect(url As String) As Response
         Return New Response(302, "") With {.Location = url}
     End Function
@@ -27,12 +33,18 @@ Public Class Response
         Dim head As New StringBuilder()
         head.Append("HTTP/1.1 ").Append(Status).Append(" ").Append(Reason()).Append(vbCrLf)
         head.Append("Content-Type: ").Append(ContentType).Append(vbCrLf)
-        head.Append("Content-Length: ").Append(Body.Length).Append(vbCrLf)
+        head.Append("Content-Length: ").Append(If(FilePath Is Nothing, Body.Length, New FileInfo(FilePath).Length)).Append(vbCrLf)
         If Location IsNot Nothing Then head.Append("Location: ").Append(Location).Append(vbCrLf)
         head.Append("Connection: close").Append(vbCrLf).Append(vbCrLf)
         Dim headBytes As Byte() = Encoding.ASCII.GetBytes(head.ToString())
         stream.Write(headBytes, 0, headBytes.Length)
-        stream.Write(Body, 0, Body.Length)
+        If FilePath Is Nothing Then
+            stream.Write(Body, 0, Body.Length)
+        Else
+            Using content As FileStream = File.OpenRead(FilePath)
+                content.CopyTo(stream)
+            End Using
+        End If
     End Sub
 
     Private Function Reason() As String

@@ -124,7 +124,7 @@ Public Class Server
         Dim relative As String = Uri.UnescapeDataString(request.Path).TrimStart("/"c).Replace("/"c, Path.DirectorySeparatorChar)
         Dim full As String = Path.GetFullPath(Path.Combine(RootFolder, request.Host, relative))
         If Not full.StartsWith(RootFolder) OrElse Not File.Exists(full) Then Return New Response(404, "Not found")
-        Return New Response(200, File.ReadAllBytes(full), ContentTypeOf(full))
+        Return Response.FromFile(full, ContentTypeOf(full))
     End Function
 
     Private Shared Function ContentTypeOf(fileName As String) As String
