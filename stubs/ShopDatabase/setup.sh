@@ -38,10 +38,10 @@ BLOCK="$block" awk '/<\/configuration>/ { print ENVIRON["BLOCK"] } { print }' "$
 read -r ver cluster < <(pg_lsclusters -h | awk 'NR == 1 { print $1, $2 }')
 hba=/etc/postgresql/$ver/$cluster/pg_hba.conf
 # "sa" is the login of four SQL Server families, each with its own password; on their databases it needs none.
-if ! grep -q 'ShopDatabase stand-in' "$hba"; then
-  sed -i '0,/^host/s//# ShopDatabase stand-in: sa on the databases of the families that log in as sa\nhost    cymerio,mkey,maxxtraxx,rowritersql,selratix    sa    127.0.0.1\/32    trust\nhost/' "$hba"
-  changed=1
-fi
+before=$(md5sum < "$hba")
+sed -i '/ShopDatabase stand-in/d' "$hba"
+sed -i '0,/^host/s//host    cymerio,mkey,maxxtraxx,rowritersql    sa    127.0.0.1\/32    trust    # ShopDatabase stand-in\nhost/' "$hba"
+[ "$before" = "$(md5sum < "$hba")" ] || changed=1
 if pg_lsclusters -h | awk -v c="$cluster" '$2 == c { exit $4 == "online" ? 0 : 1 }'; then
   [ -z "${changed:-}" ] || pg_ctlcluster "$ver" "$cluster" reload
 else
@@ -49,16 +49,16 @@ else
 fi
 psql_as() { PGOPTIONS="-c client_min_messages=warning" runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 "$@"; }
 
-# dsn|database|owner|owner's password|other login:password ...
+# dsn|database|owner|owner's password|other login:password ...|"dsn" where the code gives no login, so the DSN holds it
 families='SytaToSample|sytato_sample|sytato|sytato|
 BOT_CYMERIO|cymerio|sa||
 BOT_MKEY|mkey|sa||
 BOT_MAXXTRAXX|maxxtraxx|sa||MaxxTraxx:<MAXXTRAXX_PASSWORD>
 MITCHELL59|mitchell59|DATABASE_USER|DATABASE_PASSWORD|
 BOT_M1SK|mitchellse|SMUser|<database-password>|
-BOT_ROW|rowriter|rowriter|rowriter|
+BOT_ROW|rowriter|rowriter|rowriter||dsn
 BOT_ROWSQL|rowritersql|sa||ROW_Support:<SUPPORT_DB_PASSWORD>
-BOT_SELRATIX|selratix|sa||
+BOT_SELRATIX|selratix|selratix|selratix||dsn
 BOT_SOLDEMEX|soldemex|TRACS|ccfhmm|
 tiremaster|tiremaster|company|<DB_PASSWORD_1>|ralrovex:<DB_PASSWORD_3>
 BOT_VAST|vast|VastOffice|<database-password>|'
@@ -68,13 +68,13 @@ role_sql() {  # login password
   echo "ALTER ROLE \"$1\" LOGIN$pw;"
 }
 sql=""
-while IFS='|' read -r dsn db owner pw others; do
+while IFS='|' read -r dsn db owner pw others dsnlogin; do
   sql+="$(role_sql "$owner" "$pw")"$'\n'
   for o in $others; do sql+="$(role_sql "${o%%:*}" "${o#*:}")"$'\n'; done
-  sql+="SELECT 'CREATE DATABASE $db OWNER \"$owner\"' WHERE NOT EXISTS (SELECT FROM pg_database WHERE datname = '$db')"$'\n\\gexec\n'
+  sql+="SELECT 'CREATE DATABASE $db OWNER \"$owner\"' WHERE NOT EXISTS (SELECT FROM pg_database WHERE datname = '$db')"$'\n\\gexec\n'"ALTER DATABASE $db OWNER TO \"$owner\";"$'\n'
 done <<< "$families"
 psql_as <<< "$sql"
-while IFS='|' read -r dsn db owner pw others; do
+while IFS='|' read -r dsn db owner pw others dsnlogin; do
   for o in $others; do psql_as -d "$db" -c "GRANT ALL ON DATABASE $db TO \"${o%%:*}\"; GRANT ALL ON SCHEMA public TO \"${o%%:*}\";"; done
 done <<< "$families"
 # MitchellSE's tables live in schema SM.
@@ -92,9 +92,9 @@ SQL
 regdir="/etc/mono/registry/LocalMachine/software/odbc/odbc.ini/odbc data sources"
 mkdir -p "$regdir"
 values="<values>"
-while IFS='|' read -r dsn db owner pw others; do
+while IFS='|' read -r dsn db owner pw others dsnlogin; do
   extra=""
-  [ "$db" = rowriter ] && extra=$'\nUsername=rowriter\nPassword=rowriter'  # ROWriter logs in with an empty user
+  [ "$dsnlogin" = dsn ] && extra=$'\nUsername='"$owner"$'\nPassword='"$pw"
   printf '[%s]\nDescription=ShopDatabase stand-in\nDriver=PostgreSQL Unicode\nServername=127.0.0.1\nPort=5432\nDatabase=%s%s\n' \
     "$dsn" "$db" "$extra" | odbcinst -i -s -l -r >/dev/null
   values+="<value name=\"$dsn\" type=\"string\">PostgreSQL Unicode</value>"

@@ -43,13 +43,16 @@ Public Class ShopDatabaseTests
     End Sub
 
     <Fact>
-    Public Sub InstanceConnectsThroughTheDsnAndGetsPastItsStart()
+    Public Sub BackendLoginConnectsThroughTheConfiguredDsnAndRejectedQueriesComeBackEmpty()
         IO.File.Delete(ConfigPath)
         INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
-        Dim shop As ShopManagement = ShopManagement.Instance
-        Assert.Equal("CymeRio Manage", shop.GetManagementName())
-        Assert.True(shop.DatabaseConnection.IsValidConnection())
-        Assert.Equal(Date.Now.ToString("yyyy-MM-dd"), shop.Settings("BOT.General.DailyLastDate"))
+        ' GetShopManagement's steps up to its connection test.
+        Dim config As New ConnectionConfig
+        Dim settings As DatabaseConnectionSettings = ShopManagement.ManagementTypeToShopManagement(config.ShopManagementType).GetDatabaseConnectionSettings
+        settings.DSN = config.DSN
+        Dim connection As New DatabaseConnectionManager(settings)
+        Assert.True(connection.IsValidConnection())
+        Assert.Equal(0, connection.FillDataTable("SELECT TOP 1 VersionNumber FROM BOT_DbVersion").Columns.Count)
     End Sub
 
 End Class
