@@ -11,51 +11,38 @@ Partial Public Class ShopManagementROWriter
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
         Dim TableList As List(Of String) = _DatabaseConnection.GetTables(False)
-        Dim Tables As New List(Of KeyValuePair(Of String, String)) From {
-            New KeyValuePair(Of String, String)("SharedSettings", "[Key] text(255), [Value] memo, [timestamp] datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_Transaction", "PhoneNum text(255), TextMessage memo, TimeSent datetime, Direction text(20), CustID text(50), MsgGuid text(255), CustName text(255)"),
-            New KeyValuePair(Of String, String)("BOT_Text_Template", "TemplateID counter PRIMARY KEY, TemplateName text(255), TemplateMessage text(255), TemplateShow long"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_TeamChat", "TeamChatID counter PRIMARY KEY, SentFromUserID text(50), SentToUserID text(50), MessageText memo, ImageUnique guid, DateTimeStamp datetime, IsDeleted bit"),
-            New KeyValuePair(Of String, String)("BOT_LSP_BlackOut", "BlackOutID counter PRIMARY KEY, BlackOutDate datetime"),
-            New KeyValuePair(Of String, String)("BOT_LSP_AutoPrint", "AutoPrintID counter PRIMARY KEY, PrintType long, VehicleID text(50), CurrentMiles long, SelectedInterval long, ComputerName text(50), DateTimeStamp datetime, StickerData memo"),
-            New KeyValuePair(Of String, String)("BOT_LSP_AdvSched", "AdvSchedId counter PRIMARY KEY, [Rank] long, CannedJobId guid, AutoAddRec bit, RecText memo, DeleteOldRec bit, AutoAddAppt bit, ApptLaborHrs double, OdoInterval long, DaysInterval long, DaysIntervalUoM text(1)"),
-            New KeyValuePair(Of String, String)("BOT_LSP_Selection", "SelectionID counter PRIMARY KEY, VehicleID text(50), AddOdom long, AddDays long, DatePerformed datetime, OilViscosity text(50), OilType text(255)"),
-            New KeyValuePair(Of String, String)("BOT_Report_Coupons", "CouponID counter PRIMARY KEY, CategoryID text(50), CouponTitle text(255), CouponDescription text(255), CouponDisclaimer text(255)"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_VehicleImage", "VehicleImageID counter PRIMARY KEY, VehicleID text(50), VehicleImage memo, DateTimeStamp datetime, ImageUnique guid"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_LineItemImage", "LineItemImageID counter PRIMARY KEY, LineItemID guid, LineItemImage memo, DateTimeStamp datetime, ImageUnique guid"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPIImage", "MPIImageID counter PRIMARY KEY, MPIDetailID long, MPIImage memo, DateTimeStamp datetime, ImageUnique guid"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_SignatureImage", "SignatureImageID counter PRIMARY KEY, RepairOrderID text(50), SignatureImage memo, DateTimeStamp datetime, ImageUnique guid"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Header", "MPIID counter PRIMARY KEY, MPITypeID long, RepairNumber text(50), RepairOrderId text(50), CustID text(50), VehicleID text(50), Odometer long, GreenTotal long, YellowTotal long, RedTotal long, NoneTotal long, TechnicianID text(50), Technician text(200), DateTimeStamp datetime, ReportTitle text(200), InspectionStatus text(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID long, OrderTotalBeforeInspection currency"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Detail", "MPIDetailID counter PRIMARY KEY, MPIID long, Category text(255), GroupName text(255), MonthInterval long, MileInterval long, Description text(255), LastMiles long, LastDate datetime, MilesPercent long, DatePercent long, FinalPercent long, RecommendText memo, Note memo, Decision long, CalculatedDecision long, RecommendationID text(50), MPIPointID long, SequenceNo long"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Header", "MPIHeaderID counter PRIMARY KEY, ReportTitle text(200), IsDeleted bit, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Group", "MPIGroupID counter PRIMARY KEY, MPIHeaderID long, GroupName text(255), SequenceNo long, IsDeleted bit, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_MPI_GroupPoint", "MPIGroupPointID counter PRIMARY KEY, MPIGroupID long, MPIPointID long, SequenceNo long"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Point", "MPIPointID counter PRIMARY KEY, Description text(255), MonthInterval long, MileInterval long, CategoryID text(50), IsDeleted bit, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedItem", "MPIPointCannedItemID counter PRIMARY KEY, MPIPointID long, CannedItemType long, Title text(200), Description memo, IsDefaultYellow bit, IsDefaultRed bit, IsDeleted bit, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedJob", "MPIPointCannedJobID counter PRIMARY KEY, MPIPointID long, CannedJobId guid"),
-            New KeyValuePair(Of String, String)("BOT_Kiosk_Joblist", "JobId counter PRIMARY KEY, CannedJobId guid"),
-            New KeyValuePair(Of String, String)("BOT_Kiosk_Upsell_Jobs", "ID counter PRIMARY KEY, Title text(30), [Key] text(30), Description memo"),
-            New KeyValuePair(Of String, String)("BOT_Text_Queue", "QueueID counter PRIMARY KEY, QueueTypeID long, CustID text(50), CustName text(255), TextMessage memo, IsSent bit, IsDeleted bit, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewDetail", "ReviewDetailID counter PRIMARY KEY, SourceID long, RatingValue long, Person text(255), CustomerID text(50), ReviewText memo, ReviewDate datetime, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummary", "ReviewSummaryID counter PRIMARY KEY, SourceID long, AverageRating double, TotalRatings long, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID counter PRIMARY KEY, SourceID long, AverageRating double, TotalRatings long, DateTimeStamp datetime"),
-            New KeyValuePair(Of String, String)("BOT_CallerID_Log", "LogID counter PRIMARY KEY, CallDate datetime, CallName text(150), PhoneNum text(50), CustID text(50), CallType text(10), CallDuration long, Rings long, LineNumber long"),
-            New KeyValuePair(Of String, String)("BOT_DbVersion", "VersionNumber long")}
+        Dim Tables As New Dictionary(Of String, String) From {
+            {"SharedSettings", "[Key] text(255), [Value] memo, [timestamp] datetime"},
+            {"BOT_Text_Transaction", "PhoneNum text(255), TextMessage memo, TimeSent datetime, Direction text(20), CustID text(50), MsgGuid text(255), CustName text(255)"},
+            {"BOT_Text_Template", "TemplateID counter PRIMARY KEY, TemplateName text(255), TemplateMessage text(255), TemplateShow long"},
+            {"BOT_Mobile_TeamChat", "TeamChatID counter PRIMARY KEY, SentFromUserID text(50), SentToUserID text(50), MessageText memo, ImageUnique guid, DateTimeStamp datetime, IsDeleted bit"},
+            {"BOT_LSP_BlackOut", "BlackOutID counter PRIMARY KEY, BlackOutDate datetime"},
+            {"BOT_LSP_AutoPrint", "AutoPrintID counter PRIMARY KEY, PrintType long, VehicleID text(50), CurrentMiles long, SelectedInterval long, ComputerName text(50), DateTimeStamp datetime, StickerData memo"},
+            {"BOT_LSP_AdvSched", "AdvSchedId counter PRIMARY KEY, [Rank] long, CannedJobId guid, AutoAddRec bit, RecText memo, DeleteOldRec bit, AutoAddAppt bit, ApptLaborHrs double, OdoInterval long, DaysInterval long, DaysIntervalUoM text(1)"},
+            {"BOT_LSP_Selection", "SelectionID counter PRIMARY KEY, VehicleID text(50), AddOdom long, AddDays long, DatePerformed datetime, OilViscosity text(50), OilType text(255)"},
+            {"BOT_Report_Coupons", "CouponID counter PRIMARY KEY, CategoryID text(50), CouponTitle text(255), CouponDescription text(255), CouponDisclaimer text(255)"},
+            {"BOT_Mobile_VehicleImage", "VehicleImageID counter PRIMARY KEY, VehicleID text(50), VehicleImage memo, DateTimeStamp datetime, ImageUnique guid"},
+            {"BOT_Mobile_LineItemImage", "LineItemImageID counter PRIMARY KEY, LineItemID guid, LineItemImage memo, DateTimeStamp datetime, ImageUnique guid"},
+            {"BOT_Mobile_MPIImage", "MPIImageID counter PRIMARY KEY, MPIDetailID long, MPIImage memo, DateTimeStamp datetime, ImageUnique guid"},
+            {"BOT_Mobile_SignatureImage", "SignatureImageID counter PRIMARY KEY, RepairOrderID text(50), SignatureImage memo, DateTimeStamp datetime, ImageUnique guid"},
+            {"BOT_Mobile_MPI_Header", "MPIID counter PRIMARY KEY, MPITypeID long, RepairNumber text(50), RepairOrderId text(50), CustID text(50), VehicleID text(50), Odometer long, GreenTotal long, YellowTotal long, RedTotal long, NoneTotal long, TechnicianID text(50), Technician text(200), DateTimeStamp datetime, ReportTitle text(200), InspectionStatus text(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID long, OrderTotalBeforeInspection currency"},
+            {"BOT_Mobile_MPI_Detail", "MPIDetailID counter PRIMARY KEY, MPIID long, Category text(255), GroupName text(255), MonthInterval long, MileInterval long, Description text(255), LastMiles long, LastDate datetime, MilesPercent long, DatePercent long, FinalPercent long, RecommendText memo, Note memo, Decision long, CalculatedDecision long, RecommendationID text(50), MPIPointID long, SequenceNo long"},
+            {"BOT_MPI_Header", "MPIHeaderID counter PRIMARY KEY, ReportTitle text(200), IsDeleted bit, DateTimeStamp datetime"},
+            {"BOT_MPI_Group", "MPIGroupID counter PRIMARY KEY, MPIHeaderID long, GroupName text(255), SequenceNo long, IsDeleted bit, DateTimeStamp datetime"},
+            {"BOT_MPI_GroupPoint", "MPIGroupPointID counter PRIMARY KEY, MPIGroupID long, MPIPointID long, SequenceNo long"},
+            {"BOT_MPI_Point", "MPIPointID counter PRIMARY KEY, Description text(255), MonthInterval long, MileInterval long, CategoryID text(50), IsDeleted bit, DateTimeStamp datetime"},
+            {"BOT_MPI_PointCannedItem", "MPIPointCannedItemID counter PRIMARY KEY, MPIPointID long, CannedItemType long, Title text(200), Description memo, IsDefaultYellow bit, IsDefaultRed bit, IsDeleted bit, DateTimeStamp datetime"},
+            {"BOT_MPI_PointCannedJob", "MPIPointCannedJobID counter PRIMARY KEY, MPIPointID long, CannedJobId guid"},
+            {"BOT_Kiosk_Joblist", "JobId counter PRIMARY KEY, CannedJobId guid"},
+            {"BOT_Kiosk_Upsell_Jobs", "ID counter PRIMARY KEY, Title text(30), [Key] text(30), Description memo"},
+            {"BOT_Text_Queue", "QueueID counter PRIMARY KEY, QueueTypeID long, CustID text(50), CustName text(255), TextMessage memo, IsSent bit, IsDeleted bit, DateTimeStamp datetime"},
+            {"BOT_Text_ReviewDetail", "ReviewDetailID counter PRIMARY KEY, SourceID long, RatingValue long, Person text(255), CustomerID text(50), ReviewText memo, ReviewDate datetime, DateTimeStamp datetime"},
+            {"BOT_Text_ReviewSummary", "ReviewSummaryID counter PRIMARY KEY, SourceID long, AverageRating double, TotalRatings long, DateTimeStamp datetime"},
+            {"BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID counter PRIMARY KEY, SourceID long, AverageRating double, TotalRatings long, DateTimeStamp datetime"},
+            {"BOT_CallerID_Log", "LogID counter PRIMARY KEY, CallDate datetime, CallName text(150), PhoneNum text(50), CustID text(50), CallType text(10), CallDuration long, Rings long, LineNumber long"},
+            {"BOT_DbVersion", "VersionNumber long"}}
 
-        For Each Table As KeyValuePair(Of String, String) In Tables
-            If Not TableList.Contains(Table.Key, StringComparer.OrdinalIgnoreCase) Then
-                _DatabaseConnection.Execute("CREATE TABLE " & Table.Key & " (" & Table.Value & ")")
-                If Table.Key = "BOT_Text_Template" Then CreateTextMessageTemplateDefaults()
-                If Table.Key = "BOT_DbVersion" Then _DatabaseConnection.Execute("INSERT INTO BOT_DbVersion (VersionNumber) VALUES (1)")
-            End If
-        Next
-
-        Dim CurrentDbVersion As Integer = GetBotDbVersion()
-        If CurrentDbVersion = 1 Then
-            _DatabaseConnection.Execute("ALTER TABLE BOT_Text_Transaction ADD COLUMN MediaUrl text(255)")
-            CurrentDbVersion += 1
-            UpdateBotDbVersion(CurrentDbVersion)
-        End If
+        BotTables.CreateMissing(Me, TableList, Tables, "ADD COLUMN MediaUrl text(255)")
     End Sub
 
     Public Overrides Function GetBotDbVersion() As Integer
@@ -108,54 +95,13 @@ Partial Public Class ShopManagementROWriter
 
 #Region "Customers and Vehicles"
 
-    ''' <summary>
-    ''' Names, company and e-mail are prefix matches and the phone is matched in all six slots as
-    ''' in GetCustomersFromPhone. With no field filled the list is empty.
-    ''' </summary>
     Public Overrides Function GetCustomers(Parameters As CustomerSearchParameters) As List(Of CustomerItem)
-        Dim Customers As New List(Of CustomerItem)
-        Dim Command As New OdbcCommand
-        Dim Where As String = String.Empty
-
-        If Not String.IsNullOrEmpty(Parameters.CustomerId) Then
-            Where &= " AND CUST_NO = ?"
-            Command.Parameters.AddWithValue("@CUST_NO", Parameters.CustomerId)
-        End If
-        For Each Field As KeyValuePair(Of String, String) In {
-                New KeyValuePair(Of String, String)("FNAME", Parameters.FirstName),
-                New KeyValuePair(Of String, String)("LNAME", Parameters.LastName),
-                New KeyValuePair(Of String, String)("BNAME", Parameters.Company),
-                New KeyValuePair(Of String, String)("Email", Parameters.Email)}
-            If Not String.IsNullOrEmpty(Field.Value) Then
-                Where &= " AND " & Field.Key & " LIKE ?"
-                Command.Parameters.AddWithValue("@" & Field.Key, Field.Value & "%")
-            End If
-        Next
-        Dim Phone As New PhoneNumberItem With {.PhoneNumber = RemoveNonNumeric(Parameters.PhoneNumber)}
-        If Phone.PhoneNumber.Length = 10 Then
-            Where &= " AND ("
-            For Slot As Integer = 1 To 6
-                Where &= If(Slot > 1, " OR ", String.Empty) & String.Format("(AC{0} = ? AND PHONE{0} = ?)", Slot)
-                Command.Parameters.AddWithValue("@AC", Phone.GetAreaCode)
-                Command.Parameters.AddWithValue("@PHONE", Phone.GetLast7(True))
-            Next
-            Where &= ")"
-        End If
-        If Where = String.Empty Then Return Customers
-
-        Command.CommandText = "SELECT CUST_NO FROM Customer WHERE 1 = 1 " & Where & " ORDER BY LNAME, FNAME"
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable(Command).Rows
-            Dim Customer As CustomerItem = GetCustomer(New CustomerItem(CStr(Row("CUST_NO"))))
-            If Customer IsNot Nothing Then Customers.Add(Customer)
-        Next
-        Return Customers
+        Return ROWriterSchema.FindCustomers(Me, Parameters)
     End Function
 
     Public Overrides Function GetCustomerFromVehicle(Vehicle As VehicleItem) As CustomerItem
         If Vehicle Is Nothing OrElse Vehicle.VehicleID = String.Empty Then Return Nothing
-        Dim Command As New OdbcCommand("SELECT CUST_NO FROM Vehicle WHERE VEH_NO = ?")
-        Command.Parameters.AddWithValue("@VEH_NO", Vehicle.VehicleID)
-        Dim CustomerID As Object = _DatabaseConnection.Scalar(Command)
+        Dim CustomerID As Object = _DatabaseConnection.Scalar(ROWriterSchema.CustomerOfVehicle(Vehicle))
         If CustomerID Is Nothing OrElse IsDBNull(CustomerID) Then Return Nothing
         Return GetCustomer(New CustomerItem(CStr(CustomerID)))
     End Function
@@ -168,52 +114,23 @@ Partial Public Class ShopManagementROWriter
         Dim Odometer As String = "IIF(Val(MileageIn & '') > Val(MILAGE & ''), Val(MileageIn & ''), Val(MILAGE & ''))"
         Dim Command As New OdbcCommand("SELECT TOP 1 " & Odometer & " AS Odom, Closed FROM HRO WHERE VEH_NO = ? AND Closed IS NOT NULL AND " & Odometer & " <> 0 ORDER BY " & Odometer)
         Command.Parameters.AddWithValue("@VEH_NO", Vehicle.VehicleID)
-        Dim Results As DataTable = _DatabaseConnection.FillDataTable(Command)
-        If Results.Rows.Count = 0 Then Return 0
-
-        Dim Days As Integer = DateDiff(DateInterval.Day, CDate(Results.Rows(0)("Closed")), Date.Today)
-        If Days <= 0 Then Return 0
-        Return Math.Max(0, CInt((CurrentOdometer - CInt(Results.Rows(0)("Odom"))) / Days))
+        Return ROWriterSchema.MilesPerDay(_DatabaseConnection.FillDataTable(Command), CurrentOdometer)
     End Function
 
-    ''' <summary>
-    ''' A line item gives its own technicians; a work order gives those of each of its labor lines.
-    ''' </summary>
     Public Overrides Function GetLineItemEmployees(Parameters As LineItemEmployeeSearchParameters) As List(Of LineItemEmployeeItem)
-        Dim Employees As New List(Of LineItemEmployeeItem)
-        If Parameters.LineItem IsNot Nothing AndAlso Parameters.LineItem.LineItemID <> String.Empty Then
-            Employees.AddRange(GetLineItemEmployees(Parameters.LineItem))
-        ElseIf Parameters.WorkOrder IsNot Nothing AndAlso Parameters.WorkOrder.WorkOrderID <> String.Empty Then
-            Dim Command As New OdbcCommand("SELECT row_GUID FROM Labor WHERE RO_NO = ? AND SubLabor = False AND ITEM_NO <> ''")
-            Command.Parameters.AddWithValue("@RO_NO", Parameters.WorkOrder.WorkOrderID)
-            For Each Row As DataRow In _DatabaseConnection.FillDataTable(Command).Rows
-                Employees.AddRange(GetLineItemEmployees(New LineItemItem With {.LineItemID = Row("row_GUID").ToString.Trim("{"c, "}"c), .WorkOrder = Parameters.WorkOrder}))
-            Next
-        End If
-        Return Employees
+        Return ROWriterSchema.FindLineItemEmployees(Me, Parameters)
     End Function
 
 #End Region
 
 #Region "Screen"
 
-    ''' <summary>
-    ''' The repair order open in R.O. Writer: the first number in its window title.
-    ''' </summary>
     Public Overrides Function GetWorkOrderFromScreen() As WorkOrderItem
-        For Each Program As Process In Process.GetProcesses()
-            If Program.MainWindowTitle.Contains("R.O. Writer") Then
-                Dim OrderNumber As String = Text.RegularExpressions.Regex.Match(Program.MainWindowTitle, "\d+").Value
-                If OrderNumber <> String.Empty Then Return GetWorkOrder(New WorkOrderItem(OrderNumber))
-            End If
-        Next
-        Return Nothing
+        Return ROWriterSchema.WorkOrderOnScreen(Me)
     End Function
 
     Public Overrides Function GetVehicleOdometerFromScreen() As Integer
-        Dim WorkOrder As WorkOrderItem = GetWorkOrderFromScreen()
-        If WorkOrder Is Nothing Then Return 0
-        Return If(WorkOrder.OdometerOut > 0, WorkOrder.OdometerOut, WorkOrder.OdometerIn)
+        Return ROWriterSchema.OdometerOnScreen(Me)
     End Function
 
 #End Region
@@ -329,10 +246,6 @@ Partial Public Class ShopManagementROWriter
         Return FindAppointments(" AND Appoints.[Date] >= ? AND Appoints.[Date] < ?", StartDate.Date, EndDate.Date.AddDays(1))
     End Function
 
-    Private Shared Function AppointmentTime(AppointmentDate As Date) As String
-        Return AppointmentDate.ToString("tt", Globalization.CultureInfo.InvariantCulture).Substring(0, 1) & AppointmentDate.ToString("h:mm")
-    End Function
-
     ''' <summary>
     ''' The new row gets its row_GUID here, which is the appointment's ID from then on.
     ''' </summary>
@@ -343,7 +256,7 @@ Partial Public Class ShopManagementROWriter
         Command.Parameters.AddWithValue("@CUST_NO", If(Appointment.Customer Is Nothing, String.Empty, Appointment.Customer.CustomerID))
         Command.Parameters.AddWithValue("@VEH_NO", If(Appointment.Vehicle Is Nothing, String.Empty, Appointment.Vehicle.VehicleID))
         Command.Parameters.AddWithValue("@Date", Appointment.AppointmentDate.Date)
-        Command.Parameters.AddWithValue("@Time", AppointmentTime(Appointment.AppointmentDate))
+        Command.Parameters.AddWithValue("@Time", ROWriterSchema.AppointmentTime(Appointment.AppointmentDate))
         Command.Parameters.AddWithValue("@HOURS", Appointment.Hours)
         Command.Parameters.AddWithValue("@DESC_LINES", Appointment.Note)
         _DatabaseConnection.Execute(Command)
@@ -356,7 +269,7 @@ Partial Public Class ShopManagementROWriter
         If Not Guid.TryParse(Appointment.AppointmentID, RowGuid) Then Exit Sub
         Dim Command As New OdbcCommand("UPDATE Appoints SET [Date] = ?, [Time] = ?, HOURS = ?, DESC_LINES = ? WHERE row_GUID = ?")
         Command.Parameters.AddWithValue("@Date", Appointment.AppointmentDate.Date)
-        Command.Parameters.AddWithValue("@Time", AppointmentTime(Appointment.AppointmentDate))
+        Command.Parameters.AddWithValue("@Time", ROWriterSchema.AppointmentTime(Appointment.AppointmentDate))
         Command.Parameters.AddWithValue("@HOURS", Appointment.Hours)
         Command.Parameters.AddWithValue("@DESC_LINES", Appointment.Note)
         Command.Parameters.AddWithValue("@row_GUID", RowGuid)
@@ -364,35 +277,19 @@ Partial Public Class ShopManagementROWriter
     End Sub
 
     Public Overrides Function GetBlackOutDates() As List(Of Date)
-        Dim BlackOutDates As New List(Of Date)
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable("SELECT BlackOutDate FROM BOT_LSP_BlackOut ORDER BY BlackOutDate").Rows
-            BlackOutDates.Add(CDate(Row("BlackOutDate")))
-        Next
-        Return BlackOutDates
+        Return ROWriterSchema.BlackOutDates(Me)
     End Function
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_LSP_BlackOut (BlackOutDate) VALUES (?)")
-        Command.Parameters.AddWithValue("@BlackOutDate", BlackOutDate.Date)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertBlackOut(BlackOutDate))
     End Sub
 
     Public Overrides Sub DeleteBlackOutDate(BlackOutDate As Date)
-        Dim Command As New OdbcCommand("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate >= ? AND BlackOutDate < ?")
-        Command.Parameters.AddWithValue("@From", BlackOutDate.Date)
-        Command.Parameters.AddWithValue("@To", BlackOutDate.Date.AddDays(1))
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.DeleteBlackOut(BlackOutDate))
     End Sub
 
     Public Overrides Sub InsertCloudPrint(CloudPrint As CloudPrintItem)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_LSP_AutoPrint (PrintType, VehicleID, CurrentMiles, SelectedInterval, ComputerName, StickerData, DateTimeStamp) VALUES (?, ?, ?, ?, ?, ?, Now())")
-        Command.Parameters.AddWithValue("@PrintType", CloudPrint.PrintType)
-        Command.Parameters.AddWithValue("@VehicleID", CloudPrint.VehicleID)
-        Command.Parameters.AddWithValue("@CurrentMiles", CloudPrint.CurrentMiles)
-        Command.Parameters.AddWithValue("@SelectedInterval", CloudPrint.SelectedInterval)
-        Command.Parameters.AddWithValue("@ComputerName", CloudPrint.ComputerName)
-        Command.Parameters.AddWithValue("@StickerData", CloudPrint.StickerData)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertAutoPrint(CloudPrint, "Now()"))
     End Sub
 
 #End Region
@@ -446,30 +343,16 @@ Partial Public Class ShopManagementROWriter
 
 #Region "Recommendations"
 
-    ''' <summary>
-    ''' Writes a due item for the vehicle; a canned job gives its operation code (category plus
-    ''' labor op, as GetRecommendations joins it).
-    ''' </summary>
     Public Overrides Function InsertRecommendation(Recommendation As RecommendationItem) As RecommendationItem
         Dim RowGuid As Guid = Guid.NewGuid
-        Dim Command As New OdbcCommand("INSERT INTO Due (row_GUID, DUE_DATE, CHECK_DESC, CUST, VEH, OPERATION) VALUES (?, ?, ?, ?, ?, ?)")
-        Command.Parameters.AddWithValue("@row_GUID", RowGuid)
-        Command.Parameters.AddWithValue("@DUE_DATE", Recommendation.RecommendDate)
-        Command.Parameters.AddWithValue("@CHECK_DESC", Recommendation.RecommendText)
-        Command.Parameters.AddWithValue("@CUST", If(Recommendation.Customer Is Nothing, String.Empty, Recommendation.Customer.CustomerID))
-        Command.Parameters.AddWithValue("@VEH", If(Recommendation.Vehicle Is Nothing, String.Empty, Recommendation.Vehicle.VehicleID))
-        Command.Parameters.AddWithValue("@OPERATION", If(Recommendation.CannedJob Is Nothing, String.Empty, Recommendation.CannedJob.CategoryID & Recommendation.CannedJob.Name))
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertDue(Recommendation, RowGuid))
         Recommendation.RecommendationID = RowGuid.ToString
         Return Recommendation
     End Function
 
     Public Overrides Sub DeleteRecommendation(Recommendation As RecommendationItem)
         Dim RowGuid As Guid
-        If Not Guid.TryParse(Recommendation.RecommendationID, RowGuid) Then Exit Sub
-        Dim Command As New OdbcCommand("DELETE FROM Due WHERE row_GUID = ?")
-        Command.Parameters.AddWithValue("@row_GUID", RowGuid)
-        _DatabaseConnection.Execute(Command)
+        If Guid.TryParse(Recommendation.RecommendationID, RowGuid) Then _DatabaseConnection.Execute(ROWriterSchema.DeleteDue(RowGuid))
     End Sub
 
 #End Region
@@ -477,25 +360,12 @@ Partial Public Class ShopManagementROWriter
 #Region "Text Messaging and Team Chat"
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim Command As New OdbcCommand("INSERT INTO BOT_Text_Transaction (PhoneNum, TextMessage, TimeSent, Direction, CustID, MsgGuid, CustName, MediaUrl) VALUES (?, ?, ?, ?, ?, ?, ?, ?)")
-        Command.Parameters.AddWithValue("@PhoneNum", TextMessage.Phone)
-        Command.Parameters.AddWithValue("@TextMessage", TextMessage.Message)
-        Command.Parameters.AddWithValue("@TimeSent", TextMessage.TimeSent)
-        Command.Parameters.AddWithValue("@Direction", TextMessageItem.DirectionToString(TextMessage.Direction))
-        Command.Parameters.AddWithValue("@CustID", If(TextMessage.Customer Is Nothing, String.Empty, TextMessage.Customer.CustomerID))
-        Command.Parameters.AddWithValue("@MsgGuid", TextMessage.MessageGuid)
-        Command.Parameters.AddWithValue("@CustName", TextMessage.ContactName)
-        Command.Parameters.AddWithValue("@MediaUrl", TextMessage.MediaUrl)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertTextMessage(TextMessage))
         Return True
     End Function
 
     Public Overrides Function GetTextMessageTemplates() As List(Of TitleDescriptionItem)
-        Dim Templates As New List(Of TitleDescriptionItem)
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable("SELECT * FROM BOT_Text_Template").Rows
-            Templates.Add(New TitleDescriptionItem(Row("TemplateID").ToString, Row("TemplateName"), Row("TemplateMessage")))
-        Next
-        Return Templates
+        Return ROWriterSchema.TextMessageTemplates(Me)
     End Function
 
     ''' <summary>
@@ -511,11 +381,7 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Sub UpdateTextMessageTemplate(Template As TitleDescriptionItem)
-        Dim Command As New OdbcCommand("UPDATE BOT_Text_Template SET TemplateName = ?, TemplateMessage = ? WHERE TemplateID = ?")
-        Command.Parameters.AddWithValue("@TemplateName", Template.Title)
-        Command.Parameters.AddWithValue("@TemplateMessage", Template.Description)
-        Command.Parameters.AddWithValue("@TemplateID", Template.ID)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.UpdateTemplate(Template))
     End Sub
 
     Public Overrides Sub DeleteTextMessageTemplate(TemplateID As String)
@@ -526,11 +392,7 @@ Partial Public Class ShopManagementROWriter
     End Sub
 
     Public Overrides Sub InsertTeamChat(TeamChat As TeamChatItem)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_Mobile_TeamChat (SentFromUserID, SentToUserID, MessageText, DateTimeStamp, IsDeleted) VALUES (?, ?, ?, Now(), False)")
-        Command.Parameters.AddWithValue("@SentFromUserID", TeamChat.SentFromUser.EmployeeID)
-        Command.Parameters.AddWithValue("@SentToUserID", If(TeamChat.SentToUser IsNot Nothing, CObj(TeamChat.SentToUser.EmployeeID), DBNull.Value))
-        Command.Parameters.AddWithValue("@MessageText", TeamChat.MessageText)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertTeamChat(TeamChat, "Now()"))
     End Sub
 
 #End Region

@@ -10,51 +10,38 @@ Partial Public Class ShopManagementROWriterSQL
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
         Dim TableList As List(Of String) = _DatabaseConnection.FillList("SELECT TABLE_NAME FROM information_schema.tables WHERE TABLE_TYPE = 'BASE TABLE'")
-        Dim Tables As New List(Of KeyValuePair(Of String, String)) From {
-            New KeyValuePair(Of String, String)("SharedSettings", "[Key] nvarchar(255), [Value] nvarchar(max), [timestamp] datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_Transaction", "PhoneNum nvarchar(255), TextMessage nvarchar(2000), TimeSent datetime, Direction nvarchar(20), CustID nvarchar(50), MsgGuid nvarchar(255), CustName nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Text_Template", "TemplateID int PRIMARY KEY IDENTITY, TemplateName nvarchar(255), TemplateMessage nvarchar(255), TemplateShow int"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_TeamChat", "TeamChatID int IDENTITY(1,1) NOT NULL, SentFromUserID nvarchar(50), SentToUserID nvarchar(50), MessageText nvarchar(2000), ImageUnique uniqueidentifier, DateTimeStamp datetime DEFAULT getdate(), IsDeleted bit DEFAULT 0"),
-            New KeyValuePair(Of String, String)("BOT_LSP_BlackOut", "BlackOutID int PRIMARY KEY IDENTITY, BlackOutDate datetime"),
-            New KeyValuePair(Of String, String)("BOT_LSP_AutoPrint", "AutoPrintID int IDENTITY(1,1), PrintType int NOT NULL, VehicleID nvarchar(50), CurrentMiles int, SelectedInterval int, ComputerName nvarchar(50), DateTimeStamp datetime DEFAULT getdate(), StickerData nvarchar(2000)"),
-            New KeyValuePair(Of String, String)("BOT_LSP_AdvSched", "AdvSchedId int IDENTITY(1,1) NOT NULL, [Rank] int NOT NULL, CannedJobId uniqueidentifier, AutoAddRec bit, RecText nvarchar(1000), DeleteOldRec bit DEFAULT 0, AutoAddAppt bit, ApptLaborHrs decimal(5, 2), OdoInterval int, DaysInterval int, DaysIntervalUoM nvarchar(1)"),
-            New KeyValuePair(Of String, String)("BOT_LSP_Selection", "SelectionID int PRIMARY KEY IDENTITY, VehicleID nvarchar(50), AddOdom int, AddDays int, DatePerformed datetime, OilViscosity nvarchar(50), OilType nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Report_Coupons", "CouponID int PRIMARY KEY IDENTITY, CategoryID nvarchar(50), CouponTitle nvarchar(255), CouponDescription nvarchar(255), CouponDisclaimer nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_VehicleImage", "VehicleImageID int IDENTITY(1,1) NOT NULL, VehicleID nvarchar(50) NOT NULL, VehicleImage nvarchar(max), DateTimeStamp datetime DEFAULT getdate(), ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_LineItemImage", "LineItemImageID int IDENTITY(1,1) NOT NULL, LineItemID uniqueidentifier NOT NULL, LineItemImage nvarchar(max), DateTimeStamp datetime NOT NULL DEFAULT getdate(), ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPIImage", "MPIImageID int IDENTITY(1,1) NOT NULL, MPIDetailID int NOT NULL, MPIImage nvarchar(max), DateTimeStamp datetime NOT NULL DEFAULT getdate(), ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_SignatureImage", "SignatureImageID int IDENTITY(1,1) NOT NULL, RepairOrderID nvarchar(50) NOT NULL, SignatureImage nvarchar(max) NOT NULL, DateTimeStamp datetime DEFAULT getdate(), ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Header", "MPIID int IDENTITY(1,1) PRIMARY KEY, MPITypeID int, RepairNumber nvarchar(50), RepairOrderId nvarchar(50), CustID nvarchar(50), VehicleID nvarchar(50), Odometer int, GreenTotal int, YellowTotal int, RedTotal int, NoneTotal int, TechnicianID nvarchar(50), Technician nvarchar(200), DateTimeStamp datetime, ReportTitle nvarchar(200), InspectionStatus nvarchar(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID int, OrderTotalBeforeInspection money"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Detail", "MPIDetailID int IDENTITY(1,1) PRIMARY KEY, MPIID int, Category nvarchar(255), GroupName nvarchar(255), MonthInterval int, MileInterval int, Description nvarchar(255), LastMiles int, LastDate datetime, MilesPercent int, DatePercent int, FinalPercent int, RecommendText nvarchar(2000), Note nvarchar(1000), Decision int, CalculatedDecision int, RecommendationID nvarchar(50), MPIPointID int, SequenceNo int"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Header", "MPIHeaderID int IDENTITY(1,1) NOT NULL, ReportTitle nvarchar(200) NOT NULL, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Group", "MPIGroupID int IDENTITY(1,1) NOT NULL, MPIHeaderID int NOT NULL, GroupName nvarchar(255) NOT NULL, SequenceNo int NOT NULL, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_MPI_GroupPoint", "MPIGroupPointID int IDENTITY(1,1) NOT NULL, MPIGroupID int NOT NULL, MPIPointID int NOT NULL, SequenceNo int NOT NULL DEFAULT 0"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Point", "MPIPointID int IDENTITY(1,1) NOT NULL, Description nvarchar(255) NOT NULL, MonthInterval int NOT NULL DEFAULT 0, MileInterval int NOT NULL DEFAULT 0, CategoryID nvarchar(50), IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedItem", "MPIPointCannedItemID int IDENTITY(1,1) NOT NULL, MPIPointID int NOT NULL, CannedItemType int NOT NULL, Title nvarchar(200) NOT NULL, Description nvarchar(2000) NOT NULL, IsDefaultYellow bit NOT NULL DEFAULT 0, IsDefaultRed bit NOT NULL DEFAULT 0, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedJob", "MPIPointCannedJobID int IDENTITY(1,1) NOT NULL, MPIPointID int NOT NULL, CannedJobId uniqueidentifier NOT NULL"),
-            New KeyValuePair(Of String, String)("BOT_Kiosk_Joblist", "JobId int IDENTITY(1,1) NOT NULL, CannedJobId uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Kiosk_Upsell_Jobs", "ID int IDENTITY(1,1) NOT NULL, Title nvarchar(30) NOT NULL, [Key] nvarchar(30) NOT NULL, Description nvarchar(4000)"),
-            New KeyValuePair(Of String, String)("BOT_Text_Queue", "QueueID int IDENTITY(1,1) NOT NULL, QueueTypeID int, CustID nvarchar(50) NOT NULL, CustName nvarchar(255), TextMessage nvarchar(2000), IsSent bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewDetail", "ReviewDetailID int IDENTITY(1,1) NOT NULL, SourceID int, RatingValue int, Person nvarchar(255), CustomerID nvarchar(50), ReviewText nvarchar(4000), ReviewDate datetime, DateTimeStamp datetime DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummary", "ReviewSummaryID int IDENTITY(1,1) NOT NULL, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID int IDENTITY(1,1) NOT NULL, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT getdate()"),
-            New KeyValuePair(Of String, String)("BOT_CallerID_Log", "LogID int IDENTITY(1,1), CallDate datetime, CallName nvarchar(150), PhoneNum nvarchar(50), CustID nvarchar(50), CallType nvarchar(10), CallDuration int, Rings int, LineNumber int"),
-            New KeyValuePair(Of String, String)("BOT_DbVersion", "VersionNumber int")}
+        Dim Tables As New Dictionary(Of String, String) From {
+            {"SharedSettings", "[Key] nvarchar(255), [Value] nvarchar(max), [timestamp] datetime"},
+            {"BOT_Text_Transaction", "PhoneNum nvarchar(255), TextMessage nvarchar(2000), TimeSent datetime, Direction nvarchar(20), CustID nvarchar(50), MsgGuid nvarchar(255), CustName nvarchar(255)"},
+            {"BOT_Text_Template", "TemplateID int PRIMARY KEY IDENTITY, TemplateName nvarchar(255), TemplateMessage nvarchar(255), TemplateShow int"},
+            {"BOT_Mobile_TeamChat", "TeamChatID int IDENTITY(1,1) NOT NULL, SentFromUserID nvarchar(50), SentToUserID nvarchar(50), MessageText nvarchar(2000), ImageUnique uniqueidentifier, DateTimeStamp datetime DEFAULT getdate(), IsDeleted bit DEFAULT 0"},
+            {"BOT_LSP_BlackOut", "BlackOutID int PRIMARY KEY IDENTITY, BlackOutDate datetime"},
+            {"BOT_LSP_AutoPrint", "AutoPrintID int IDENTITY(1,1), PrintType int NOT NULL, VehicleID nvarchar(50), CurrentMiles int, SelectedInterval int, ComputerName nvarchar(50), DateTimeStamp datetime DEFAULT getdate(), StickerData nvarchar(2000)"},
+            {"BOT_LSP_AdvSched", "AdvSchedId int IDENTITY(1,1) NOT NULL, [Rank] int NOT NULL, CannedJobId uniqueidentifier, AutoAddRec bit, RecText nvarchar(1000), DeleteOldRec bit DEFAULT 0, AutoAddAppt bit, ApptLaborHrs decimal(5, 2), OdoInterval int, DaysInterval int, DaysIntervalUoM nvarchar(1)"},
+            {"BOT_LSP_Selection", "SelectionID int PRIMARY KEY IDENTITY, VehicleID nvarchar(50), AddOdom int, AddDays int, DatePerformed datetime, OilViscosity nvarchar(50), OilType nvarchar(255)"},
+            {"BOT_Report_Coupons", "CouponID int PRIMARY KEY IDENTITY, CategoryID nvarchar(50), CouponTitle nvarchar(255), CouponDescription nvarchar(255), CouponDisclaimer nvarchar(255)"},
+            {"BOT_Mobile_VehicleImage", "VehicleImageID int IDENTITY(1,1) NOT NULL, VehicleID nvarchar(50) NOT NULL, VehicleImage nvarchar(max), DateTimeStamp datetime DEFAULT getdate(), ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_LineItemImage", "LineItemImageID int IDENTITY(1,1) NOT NULL, LineItemID uniqueidentifier NOT NULL, LineItemImage nvarchar(max), DateTimeStamp datetime NOT NULL DEFAULT getdate(), ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_MPIImage", "MPIImageID int IDENTITY(1,1) NOT NULL, MPIDetailID int NOT NULL, MPIImage nvarchar(max), DateTimeStamp datetime NOT NULL DEFAULT getdate(), ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_SignatureImage", "SignatureImageID int IDENTITY(1,1) NOT NULL, RepairOrderID nvarchar(50) NOT NULL, SignatureImage nvarchar(max) NOT NULL, DateTimeStamp datetime DEFAULT getdate(), ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_MPI_Header", "MPIID int IDENTITY(1,1) PRIMARY KEY, MPITypeID int, RepairNumber nvarchar(50), RepairOrderId nvarchar(50), CustID nvarchar(50), VehicleID nvarchar(50), Odometer int, GreenTotal int, YellowTotal int, RedTotal int, NoneTotal int, TechnicianID nvarchar(50), Technician nvarchar(200), DateTimeStamp datetime, ReportTitle nvarchar(200), InspectionStatus nvarchar(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID int, OrderTotalBeforeInspection money"},
+            {"BOT_Mobile_MPI_Detail", "MPIDetailID int IDENTITY(1,1) PRIMARY KEY, MPIID int, Category nvarchar(255), GroupName nvarchar(255), MonthInterval int, MileInterval int, Description nvarchar(255), LastMiles int, LastDate datetime, MilesPercent int, DatePercent int, FinalPercent int, RecommendText nvarchar(2000), Note nvarchar(1000), Decision int, CalculatedDecision int, RecommendationID nvarchar(50), MPIPointID int, SequenceNo int"},
+            {"BOT_MPI_Header", "MPIHeaderID int IDENTITY(1,1) NOT NULL, ReportTitle nvarchar(200) NOT NULL, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"},
+            {"BOT_MPI_Group", "MPIGroupID int IDENTITY(1,1) NOT NULL, MPIHeaderID int NOT NULL, GroupName nvarchar(255) NOT NULL, SequenceNo int NOT NULL, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"},
+            {"BOT_MPI_GroupPoint", "MPIGroupPointID int IDENTITY(1,1) NOT NULL, MPIGroupID int NOT NULL, MPIPointID int NOT NULL, SequenceNo int NOT NULL DEFAULT 0"},
+            {"BOT_MPI_Point", "MPIPointID int IDENTITY(1,1) NOT NULL, Description nvarchar(255) NOT NULL, MonthInterval int NOT NULL DEFAULT 0, MileInterval int NOT NULL DEFAULT 0, CategoryID nvarchar(50), IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"},
+            {"BOT_MPI_PointCannedItem", "MPIPointCannedItemID int IDENTITY(1,1) NOT NULL, MPIPointID int NOT NULL, CannedItemType int NOT NULL, Title nvarchar(200) NOT NULL, Description nvarchar(2000) NOT NULL, IsDefaultYellow bit NOT NULL DEFAULT 0, IsDefaultRed bit NOT NULL DEFAULT 0, IsDeleted bit NOT NULL DEFAULT 0, DateTimeStamp datetime NOT NULL DEFAULT getdate()"},
+            {"BOT_MPI_PointCannedJob", "MPIPointCannedJobID int IDENTITY(1,1) NOT NULL, MPIPointID int NOT NULL, CannedJobId uniqueidentifier NOT NULL"},
+            {"BOT_Kiosk_Joblist", "JobId int IDENTITY(1,1) NOT NULL, CannedJobId uniqueidentifier"},
+            {"BOT_Kiosk_Upsell_Jobs", "ID int IDENTITY(1,1) NOT NULL, Title nvarchar(30) NOT NULL, [Key] nvarchar(30) NOT NULL, Description nvarchar(4000)"},
+            {"BOT_Text_Queue", "QueueID int IDENTITY(1,1) NOT NULL, QueueTypeID int, CustID nvarchar(50) NOT NULL, CustName nvarchar(255), TextMessage nvarchar(2000), IsSent bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT getdate()"},
+            {"BOT_Text_ReviewDetail", "ReviewDetailID int IDENTITY(1,1) NOT NULL, SourceID int, RatingValue int, Person nvarchar(255), CustomerID nvarchar(50), ReviewText nvarchar(4000), ReviewDate datetime, DateTimeStamp datetime DEFAULT getdate()"},
+            {"BOT_Text_ReviewSummary", "ReviewSummaryID int IDENTITY(1,1) NOT NULL, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT getdate()"},
+            {"BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID int IDENTITY(1,1) NOT NULL, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT getdate()"},
+            {"BOT_CallerID_Log", "LogID int IDENTITY(1,1), CallDate datetime, CallName nvarchar(150), PhoneNum nvarchar(50), CustID nvarchar(50), CallType nvarchar(10), CallDuration int, Rings int, LineNumber int"},
+            {"BOT_DbVersion", "VersionNumber int"}}
 
-        For Each Table As KeyValuePair(Of String, String) In Tables
-            If Not TableList.Contains(Table.Key, StringComparer.OrdinalIgnoreCase) Then
-                _DatabaseConnection.Execute("CREATE TABLE " & Table.Key & " (" & Table.Value & ")")
-                If Table.Key = "BOT_Text_Template" Then CreateTextMessageTemplateDefaults()
-                If Table.Key = "BOT_DbVersion" Then _DatabaseConnection.Execute("INSERT INTO BOT_DbVersion (VersionNumber) VALUES (1)")
-            End If
-        Next
-
-        Dim CurrentDbVersion As Integer = GetBotDbVersion()
-        If CurrentDbVersion = 1 Then
-            _DatabaseConnection.Execute("ALTER TABLE BOT_Text_Transaction ADD MediaUrl nvarchar(500)")
-            CurrentDbVersion += 1
-            UpdateBotDbVersion(CurrentDbVersion)
-        End If
+        BotTables.CreateMissing(Me, TableList, Tables, "ADD MediaUrl nvarchar(500)")
     End Sub
 
     ''' <summary>
@@ -118,54 +105,13 @@ Partial Public Class ShopManagementROWriterSQL
 
 #Region "Customers and Vehicles"
 
-    ''' <summary>
-    ''' Names, company and e-mail are prefix matches and the phone is matched in all six slots as
-    ''' in GetCustomersFromPhone. With no field filled the list is empty.
-    ''' </summary>
     Public Overrides Function GetCustomers(Parameters As CustomerSearchParameters) As List(Of CustomerItem)
-        Dim Customers As New List(Of CustomerItem)
-        Dim Command As New OdbcCommand
-        Dim Where As String = String.Empty
-
-        If Not String.IsNullOrEmpty(Parameters.CustomerId) Then
-            Where &= " AND CUST_NO = ?"
-            Command.Parameters.AddWithValue("@CUST_NO", Parameters.CustomerId)
-        End If
-        For Each Field As KeyValuePair(Of String, String) In {
-                New KeyValuePair(Of String, String)("FNAME", Parameters.FirstName),
-                New KeyValuePair(Of String, String)("LNAME", Parameters.LastName),
-                New KeyValuePair(Of String, String)("BNAME", Parameters.Company),
-                New KeyValuePair(Of String, String)("Email", Parameters.Email)}
-            If Not String.IsNullOrEmpty(Field.Value) Then
-                Where &= " AND " & Field.Key & " LIKE ?"
-                Command.Parameters.AddWithValue("@" & Field.Key, Field.Value & "%")
-            End If
-        Next
-        Dim Phone As New PhoneNumberItem With {.PhoneNumber = RemoveNonNumeric(Parameters.PhoneNumber)}
-        If Phone.PhoneNumber.Length = 10 Then
-            Where &= " AND ("
-            For Slot As Integer = 1 To 6
-                Where &= If(Slot > 1, " OR ", String.Empty) & String.Format("(AC{0} = ? AND PHONE{0} = ?)", Slot)
-                Command.Parameters.AddWithValue("@AC", Phone.GetAreaCode)
-                Command.Parameters.AddWithValue("@PHONE", Phone.GetLast7(True))
-            Next
-            Where &= ")"
-        End If
-        If Where = String.Empty Then Return Customers
-
-        Command.CommandText = "SELECT CUST_NO FROM Customer WHERE 1 = 1 " & Where & " ORDER BY LNAME, FNAME"
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable(Command).Rows
-            Dim Customer As CustomerItem = GetCustomer(New CustomerItem(CStr(Row("CUST_NO"))))
-            If Customer IsNot Nothing Then Customers.Add(Customer)
-        Next
-        Return Customers
+        Return ROWriterSchema.FindCustomers(Me, Parameters)
     End Function
 
     Public Overrides Function GetCustomerFromVehicle(Vehicle As VehicleItem) As CustomerItem
         If Vehicle Is Nothing OrElse Vehicle.VehicleID = String.Empty Then Return Nothing
-        Dim Command As New OdbcCommand("SELECT CUST_NO FROM Vehicle WHERE VEH_NO = ?")
-        Command.Parameters.AddWithValue("@VEH_NO", Vehicle.VehicleID)
-        Dim CustomerID As Object = _DatabaseConnection.Scalar(Command)
+        Dim CustomerID As Object = _DatabaseConnection.Scalar(ROWriterSchema.CustomerOfVehicle(Vehicle))
         If CustomerID Is Nothing OrElse IsDBNull(CustomerID) Then Return Nothing
         Return GetCustomer(New CustomerItem(CStr(CustomerID)))
     End Function
@@ -182,68 +128,35 @@ Partial Public Class ShopManagementROWriterSQL
         SQL &= " WHERE Odom <> 0 ORDER BY Odom"
         Dim Command As New OdbcCommand(SQL)
         Command.Parameters.AddWithValue("@VEH_NO", Vehicle.VehicleID)
-        Dim Results As DataTable = _DatabaseConnection.FillDataTable(Command)
-        If Results.Rows.Count = 0 Then Return 0
-
-        Dim Days As Integer = DateDiff(DateInterval.Day, CDate(Results.Rows(0)("Closed")), Date.Today)
-        If Days <= 0 Then Return 0
-        Return Math.Max(0, CInt((CurrentOdometer - CInt(Results.Rows(0)("Odom"))) / Days))
+        Return ROWriterSchema.MilesPerDay(_DatabaseConnection.FillDataTable(Command), CurrentOdometer)
     End Function
 
-    ''' <summary>
-    ''' A line item gives its own technicians; a work order gives those of each of its labor lines.
-    ''' </summary>
     Public Overrides Function GetLineItemEmployees(Parameters As LineItemEmployeeSearchParameters) As List(Of LineItemEmployeeItem)
-        Dim Employees As New List(Of LineItemEmployeeItem)
-        If Parameters.LineItem IsNot Nothing AndAlso Parameters.LineItem.LineItemID <> String.Empty Then
-            Employees.AddRange(GetLineItemEmployees(Parameters.LineItem))
-        ElseIf Parameters.WorkOrder IsNot Nothing AndAlso Parameters.WorkOrder.WorkOrderID <> String.Empty Then
-            Dim Command As New OdbcCommand("SELECT row_GUID FROM Labor WHERE RO_NO = ? AND SubLabor = 0 AND ITEM_NO <> ''")
-            Command.Parameters.AddWithValue("@RO_NO", Parameters.WorkOrder.WorkOrderID)
-            For Each Row As DataRow In _DatabaseConnection.FillDataTable(Command).Rows
-                Employees.AddRange(GetLineItemEmployees(New LineItemItem With {.LineItemID = Row("row_GUID").ToString, .WorkOrder = Parameters.WorkOrder}))
-            Next
-        End If
-        Return Employees
+        Return ROWriterSchema.FindLineItemEmployees(Me, Parameters)
     End Function
 
 #End Region
 
 #Region "Screen"
 
-    ''' <summary>
-    ''' The repair order open in R.O. Writer: the first number in its window title.
-    ''' </summary>
     Public Overrides Function GetWorkOrderFromScreen() As WorkOrderItem
-        For Each Program As Process In Process.GetProcesses()
-            If Program.MainWindowTitle.Contains("R.O. Writer") Then
-                Dim OrderNumber As String = Text.RegularExpressions.Regex.Match(Program.MainWindowTitle, "\d+").Value
-                If OrderNumber <> String.Empty Then Return GetWorkOrder(New WorkOrderItem(OrderNumber))
-            End If
-        Next
-        Return Nothing
+        Return ROWriterSchema.WorkOrderOnScreen(Me)
     End Function
 
     Public Overrides Function GetVehicleOdometerFromScreen() As Integer
-        Dim WorkOrder As WorkOrderItem = GetWorkOrderFromScreen()
-        If WorkOrder Is Nothing Then Return 0
-        Return If(WorkOrder.OdometerOut > 0, WorkOrder.OdometerOut, WorkOrder.OdometerIn)
+        Return ROWriterSchema.OdometerOnScreen(Me)
     End Function
 
 #End Region
 
 #Region "Appointments"
 
-    ''' <summary>
-    ''' Appoints keeps the time as its meridiem letter and the clock time, e.g. "P9:30", the form
-    ''' GetAppointments reads back.
-    ''' </summary>
     Public Overrides Function InsertAppointment(Appointment As AppointmentItem) As AppointmentItem
         Dim Command As New OdbcCommand("INSERT INTO Appoints (CUST_NO, VEH_NO, [Date], [Time], HOURS, DESC_LINES) VALUES (?, ?, ?, ?, ?, ?) SELECT CAST(SCOPE_IDENTITY() AS nvarchar(50))")
         Command.Parameters.AddWithValue("@CUST_NO", If(Appointment.Customer Is Nothing, String.Empty, Appointment.Customer.CustomerID))
         Command.Parameters.AddWithValue("@VEH_NO", If(Appointment.Vehicle Is Nothing, String.Empty, Appointment.Vehicle.VehicleID))
         Command.Parameters.AddWithValue("@Date", Appointment.AppointmentDate.Date)
-        Command.Parameters.AddWithValue("@Time", Appointment.AppointmentDate.ToString("tt", Globalization.CultureInfo.InvariantCulture).Substring(0, 1) & Appointment.AppointmentDate.ToString("h:mm"))
+        Command.Parameters.AddWithValue("@Time", ROWriterSchema.AppointmentTime(Appointment.AppointmentDate))
         Command.Parameters.AddWithValue("@HOURS", Appointment.Hours)
         Command.Parameters.AddWithValue("@DESC_LINES", Appointment.Note)
         Appointment.AppointmentID = CStr(CheckDbNull(_DatabaseConnection.Scalar(Command), String.Empty))
@@ -253,7 +166,7 @@ Partial Public Class ShopManagementROWriterSQL
     Public Overrides Sub UpdateAppointment(Appointment As AppointmentItem)
         Dim Command As New OdbcCommand("UPDATE Appoints SET [Date] = ?, [Time] = ?, HOURS = ?, DESC_LINES = ? WHERE ROWID = ?")
         Command.Parameters.AddWithValue("@Date", Appointment.AppointmentDate.Date)
-        Command.Parameters.AddWithValue("@Time", Appointment.AppointmentDate.ToString("tt", Globalization.CultureInfo.InvariantCulture).Substring(0, 1) & Appointment.AppointmentDate.ToString("h:mm"))
+        Command.Parameters.AddWithValue("@Time", ROWriterSchema.AppointmentTime(Appointment.AppointmentDate))
         Command.Parameters.AddWithValue("@HOURS", Appointment.Hours)
         Command.Parameters.AddWithValue("@DESC_LINES", Appointment.Note)
         Command.Parameters.AddWithValue("@ROWID", Appointment.AppointmentID)
@@ -261,35 +174,19 @@ Partial Public Class ShopManagementROWriterSQL
     End Sub
 
     Public Overrides Function GetBlackOutDates() As List(Of Date)
-        Dim BlackOutDates As New List(Of Date)
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable("SELECT BlackOutDate FROM BOT_LSP_BlackOut ORDER BY BlackOutDate").Rows
-            BlackOutDates.Add(CDate(Row("BlackOutDate")))
-        Next
-        Return BlackOutDates
+        Return ROWriterSchema.BlackOutDates(Me)
     End Function
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_LSP_BlackOut (BlackOutDate) VALUES (?)")
-        Command.Parameters.AddWithValue("@BlackOutDate", BlackOutDate.Date)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertBlackOut(BlackOutDate))
     End Sub
 
     Public Overrides Sub DeleteBlackOutDate(BlackOutDate As Date)
-        Dim Command As New OdbcCommand("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate >= ? AND BlackOutDate < ?")
-        Command.Parameters.AddWithValue("@From", BlackOutDate.Date)
-        Command.Parameters.AddWithValue("@To", BlackOutDate.Date.AddDays(1))
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.DeleteBlackOut(BlackOutDate))
     End Sub
 
     Public Overrides Sub InsertCloudPrint(CloudPrint As CloudPrintItem)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_LSP_AutoPrint (PrintType, VehicleID, CurrentMiles, SelectedInterval, ComputerName, StickerData, DateTimeStamp) VALUES (?, ?, ?, ?, ?, ?, getdate())")
-        Command.Parameters.AddWithValue("@PrintType", CloudPrint.PrintType)
-        Command.Parameters.AddWithValue("@VehicleID", CloudPrint.VehicleID)
-        Command.Parameters.AddWithValue("@CurrentMiles", CloudPrint.CurrentMiles)
-        Command.Parameters.AddWithValue("@SelectedInterval", CloudPrint.SelectedInterval)
-        Command.Parameters.AddWithValue("@ComputerName", CloudPrint.ComputerName)
-        Command.Parameters.AddWithValue("@StickerData", CloudPrint.StickerData)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertAutoPrint(CloudPrint, "getdate()"))
     End Sub
 
 #End Region
@@ -316,29 +213,16 @@ Partial Public Class ShopManagementROWriterSQL
     Private Const RecommendationsSQL As String = " SELECT Due.DUE_DATE, Due.CHECK_DESC, Due.CUST, Due.VEH, Due.OPERATION, Due.row_GUID, Labor_Op.CATAGORY, Catagory.DESCRIPT " &
         " FROM Due LEFT JOIN Labor_Op ON Labor_Op.Catagory + Labor_Op.Labor_op = Due.OPERATION LEFT JOIN Catagory ON Catagory.Catagory = Labor_Op.Catagory "
 
-    ''' <summary>
-    ''' Writes a due item for the vehicle; a canned job gives its operation code.
-    ''' </summary>
     Public Overrides Function InsertRecommendation(Recommendation As RecommendationItem) As RecommendationItem
         Dim RowGuid As Guid = Guid.NewGuid
-        Dim Command As New OdbcCommand("INSERT INTO Due (row_GUID, DUE_DATE, CHECK_DESC, CUST, VEH, OPERATION) VALUES (?, ?, ?, ?, ?, ?)")
-        Command.Parameters.AddWithValue("@row_GUID", RowGuid)
-        Command.Parameters.AddWithValue("@DUE_DATE", Recommendation.RecommendDate)
-        Command.Parameters.AddWithValue("@CHECK_DESC", Recommendation.RecommendText)
-        Command.Parameters.AddWithValue("@CUST", If(Recommendation.Customer Is Nothing, String.Empty, Recommendation.Customer.CustomerID))
-        Command.Parameters.AddWithValue("@VEH", If(Recommendation.Vehicle Is Nothing, String.Empty, Recommendation.Vehicle.VehicleID))
-        Command.Parameters.AddWithValue("@OPERATION", If(Recommendation.CannedJob Is Nothing, String.Empty, Recommendation.CannedJob.CategoryID & Recommendation.CannedJob.Name))
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertDue(Recommendation, RowGuid))
         Recommendation.RecommendationID = RowGuid.ToString
         Return Recommendation
     End Function
 
     Public Overrides Sub DeleteRecommendation(Recommendation As RecommendationItem)
         Dim RowGuid As Guid
-        If Not Guid.TryParse(Recommendation.RecommendationID, RowGuid) Then Exit Sub
-        Dim Command As New OdbcCommand("DELETE FROM Due WHERE row_GUID = ?")
-        Command.Parameters.AddWithValue("@row_GUID", RowGuid)
-        _DatabaseConnection.Execute(Command)
+        If Guid.TryParse(Recommendation.RecommendationID, RowGuid) Then _DatabaseConnection.Execute(ROWriterSchema.DeleteDue(RowGuid))
     End Sub
 
 #End Region
@@ -381,25 +265,12 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim Command As New OdbcCommand("INSERT INTO BOT_Text_Transaction (PhoneNum, TextMessage, TimeSent, Direction, CustID, MsgGuid, CustName, MediaUrl) VALUES (?, ?, ?, ?, ?, ?, ?, ?)")
-        Command.Parameters.AddWithValue("@PhoneNum", TextMessage.Phone)
-        Command.Parameters.AddWithValue("@TextMessage", TextMessage.Message)
-        Command.Parameters.AddWithValue("@TimeSent", TextMessage.TimeSent)
-        Command.Parameters.AddWithValue("@Direction", TextMessageItem.DirectionToString(TextMessage.Direction))
-        Command.Parameters.AddWithValue("@CustID", If(TextMessage.Customer Is Nothing, String.Empty, TextMessage.Customer.CustomerID))
-        Command.Parameters.AddWithValue("@MsgGuid", TextMessage.MessageGuid)
-        Command.Parameters.AddWithValue("@CustName", TextMessage.ContactName)
-        Command.Parameters.AddWithValue("@MediaUrl", TextMessage.MediaUrl)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertTextMessage(TextMessage))
         Return True
     End Function
 
     Public Overrides Function GetTextMessageTemplates() As List(Of TitleDescriptionItem)
-        Dim Templates As New List(Of TitleDescriptionItem)
-        For Each Row As DataRow In _DatabaseConnection.FillDataTable("SELECT * FROM BOT_Text_Template").Rows
-            Templates.Add(New TitleDescriptionItem(Row("TemplateID").ToString, Row("TemplateName"), Row("TemplateMessage")))
-        Next
-        Return Templates
+        Return ROWriterSchema.TextMessageTemplates(Me)
     End Function
 
     ''' <summary>
@@ -423,11 +294,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub UpdateTextMessageTemplate(Template As TitleDescriptionItem)
-        Dim Command As New OdbcCommand("UPDATE BOT_Text_Template SET TemplateName = ?, TemplateMessage = ? WHERE TemplateID = ?")
-        Command.Parameters.AddWithValue("@TemplateName", Template.Title)
-        Command.Parameters.AddWithValue("@TemplateMessage", Template.Description)
-        Command.Parameters.AddWithValue("@TemplateID", Template.ID)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.UpdateTemplate(Template))
     End Sub
 
 #End Region
@@ -458,11 +325,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub InsertTeamChat(TeamChat As TeamChatItem)
-        Dim Command As New OdbcCommand("INSERT INTO BOT_Mobile_TeamChat (SentFromUserID, SentToUserID, MessageText, DateTimeStamp, IsDeleted) VALUES (?, ?, ?, getdate(), 0)")
-        Command.Parameters.AddWithValue("@SentFromUserID", TeamChat.SentFromUser.EmployeeID)
-        Command.Parameters.AddWithValue("@SentToUserID", If(TeamChat.SentToUser IsNot Nothing, CObj(TeamChat.SentToUser.EmployeeID), DBNull.Value))
-        Command.Parameters.AddWithValue("@MessageText", TeamChat.MessageText)
-        _DatabaseConnection.Execute(Command)
+        _DatabaseConnection.Execute(ROWriterSchema.InsertTeamChat(TeamChat, "getdate()"))
     End Sub
 
 #End Region

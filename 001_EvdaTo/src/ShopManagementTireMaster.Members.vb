@@ -38,50 +38,37 @@ Partial Public Class ShopManagementTireMaster
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
         Dim TableList As List(Of String) = _DatabaseConnection.FillList("SELECT table_name FROM SYS.SYSTABLE WHERE table_type = 'BASE'")
-        Dim Tables As New List(Of KeyValuePair(Of String, String)) From {
-            New KeyValuePair(Of String, String)("SharedSettings", "[Key] nvarchar(255), [Value] long nvarchar, LocationID int, [timestamp] datetime"),
-            New KeyValuePair(Of String, String)("BOT_Text_Transaction", "LocationID int, PhoneNum nvarchar(255), TextMessage nvarchar(2000), TimeSent datetime, Direction nvarchar(20), CustID int, CustLocationID int, MsgGuid nvarchar(255), CustName nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Text_Template", "TemplateID int DEFAULT AUTOINCREMENT PRIMARY KEY, TemplateName nvarchar(255), TemplateMessage nvarchar(255), TemplateShow int"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_TeamChat", "TeamChatID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SentFromUserID int, SentFromUserLocationID int, SentToUserID int, SentToUserLocationID int, MessageText nvarchar(2000), ImageUnique uniqueidentifier, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, IsDeleted bit DEFAULT 0"),
-            New KeyValuePair(Of String, String)("BOT_LSP_BlackOut", "BlackOutID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, BlackOutDate datetime"),
-            New KeyValuePair(Of String, String)("BOT_LSP_AutoPrint", "AutoPrintID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int NOT NULL, PrintType int NOT NULL, VehicleID int, CurrentMiles int, SelectedInterval int, ComputerName nvarchar(50), DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, StickerData nvarchar(2000)"),
-            New KeyValuePair(Of String, String)("BOT_LSP_Selection", "SelectionID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, VehicleID int, VehicleLocationID int, AddOdom int, AddDays int, DatePerformed datetime, OilViscosity nvarchar(50), OilType nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Report_Coupons", "CouponID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, CategoryID nvarchar(50), CouponTitle nvarchar(255), CouponDescription nvarchar(255), CouponDisclaimer nvarchar(255)"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_VehicleImage", "VehicleImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, VehicleID int, VehicleLocationID int, VehicleImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_LineItemImage", "LineItemImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, LineItemID nvarchar(100), LocationID int, LineItemImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPIImage", "MPIImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIDetailID int, LocationID int, MPIImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_SignatureImage", "SignatureImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, RepairOrderID int, RepairOrderLocationID int, SignatureImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier, LocationID int"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Header", "MPIID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPITypeID int, RepairNumber int, RepairOrderId int, RepairOrderLocationID int, LocationId int, CustID int, CustLocationID int, VehicleID int, VehicleLocationID int, Odometer int, GreenTotal int, YellowTotal int, RedTotal int, NoneTotal int, TechnicianID int, TechnicianLocationID int, Technician nvarchar(200), DateTimeStamp datetime, ReportTitle nvarchar(200), InspectionStatus nvarchar(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID int, OrderTotalBeforeInspection money"),
-            New KeyValuePair(Of String, String)("BOT_Mobile_MPI_Detail", "MPIDetailID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIID int, Category nvarchar(255), GroupName nvarchar(255), MonthInterval int, MileInterval int, Description nvarchar(255), LastMiles int, LastDate datetime, MilesPercent int, DatePercent int, FinalPercent int, RecommendText nvarchar(2000), Note nvarchar(1000), Decision int, CalculatedDecision int, RecommendationID int, MPIPointID int, SequenceNo int"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Header", "MPIHeaderID int DEFAULT AUTOINCREMENT PRIMARY KEY, ReportTitle nvarchar(200) NOT NULL, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Group", "MPIGroupID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIHeaderID int NOT NULL, GroupName nvarchar(255) NOT NULL, SequenceNo int NOT NULL, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_MPI_GroupPoint", "MPIGroupPointID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIGroupID int NOT NULL, MPIPointID int NOT NULL, SequenceNo int DEFAULT 0"),
-            New KeyValuePair(Of String, String)("BOT_MPI_Point", "MPIPointID int DEFAULT AUTOINCREMENT PRIMARY KEY, Description nvarchar(255) NOT NULL, MonthInterval int DEFAULT 0, MileInterval int DEFAULT 0, CategoryID nvarchar(50), IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedItem", "MPIPointCannedItemID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIPointID int NOT NULL, CannedItemType int NOT NULL, Title nvarchar(200) NOT NULL, Description nvarchar(2000) NOT NULL, IsDefaultYellow bit DEFAULT 0, IsDefaultRed bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_MPI_PointCannedJob", "MPIPointCannedJobID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIPointID int NOT NULL, CannedJobId nvarchar(50) NOT NULL"),
-            New KeyValuePair(Of String, String)("BOT_Kiosk_Upsell_Jobs", "ID int DEFAULT AUTOINCREMENT PRIMARY KEY, Title nvarchar(30) NOT NULL, [Key] nvarchar(30) NOT NULL, Description nvarchar(4000)"),
-            New KeyValuePair(Of String, String)("BOT_Text_Queue", "QueueID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, QueueTypeID int, CustID int, CustLocationID int, CustName nvarchar(255), TextMessage nvarchar(2000), IsSent bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewDetail", "ReviewDetailID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, RatingValue int, Person nvarchar(255), CustomerID int, ReviewText nvarchar(4000), ReviewDate datetime, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummary", "ReviewSummaryID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"),
-            New KeyValuePair(Of String, String)("BOT_CallerID_Log", "LogID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, CallDate datetime, CallName nvarchar(150), PhoneNum nvarchar(50), CustID int, CustLocationID int, CallType nvarchar(10), CallDuration int, Rings int, LineNumber int"),
-            New KeyValuePair(Of String, String)("BOT_DbVersion", "VersionNumber int")}
+        Dim Tables As New Dictionary(Of String, String) From {
+            {"SharedSettings", "[Key] nvarchar(255), [Value] long nvarchar, LocationID int, [timestamp] datetime"},
+            {"BOT_Text_Transaction", "LocationID int, PhoneNum nvarchar(255), TextMessage nvarchar(2000), TimeSent datetime, Direction nvarchar(20), CustID int, CustLocationID int, MsgGuid nvarchar(255), CustName nvarchar(255)"},
+            {"BOT_Text_Template", "TemplateID int DEFAULT AUTOINCREMENT PRIMARY KEY, TemplateName nvarchar(255), TemplateMessage nvarchar(255), TemplateShow int"},
+            {"BOT_Mobile_TeamChat", "TeamChatID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SentFromUserID int, SentFromUserLocationID int, SentToUserID int, SentToUserLocationID int, MessageText nvarchar(2000), ImageUnique uniqueidentifier, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, IsDeleted bit DEFAULT 0"},
+            {"BOT_LSP_BlackOut", "BlackOutID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, BlackOutDate datetime"},
+            {"BOT_LSP_AutoPrint", "AutoPrintID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int NOT NULL, PrintType int NOT NULL, VehicleID int, CurrentMiles int, SelectedInterval int, ComputerName nvarchar(50), DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, StickerData nvarchar(2000)"},
+            {"BOT_LSP_Selection", "SelectionID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, VehicleID int, VehicleLocationID int, AddOdom int, AddDays int, DatePerformed datetime, OilViscosity nvarchar(50), OilType nvarchar(255)"},
+            {"BOT_Report_Coupons", "CouponID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, CategoryID nvarchar(50), CouponTitle nvarchar(255), CouponDescription nvarchar(255), CouponDisclaimer nvarchar(255)"},
+            {"BOT_Mobile_VehicleImage", "VehicleImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, VehicleID int, VehicleLocationID int, VehicleImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_LineItemImage", "LineItemImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, LineItemID nvarchar(100), LocationID int, LineItemImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_MPIImage", "MPIImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIDetailID int, LocationID int, MPIImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier"},
+            {"BOT_Mobile_SignatureImage", "SignatureImageID int DEFAULT AUTOINCREMENT PRIMARY KEY, RepairOrderID int, RepairOrderLocationID int, SignatureImage long nvarchar, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP, ImageUnique uniqueidentifier, LocationID int"},
+            {"BOT_Mobile_MPI_Header", "MPIID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPITypeID int, RepairNumber int, RepairOrderId int, RepairOrderLocationID int, LocationId int, CustID int, CustLocationID int, VehicleID int, VehicleLocationID int, Odometer int, GreenTotal int, YellowTotal int, RedTotal int, NoneTotal int, TechnicianID int, TechnicianLocationID int, Technician nvarchar(200), DateTimeStamp datetime, ReportTitle nvarchar(200), InspectionStatus nvarchar(200), StartDateTime datetime, EndDateTime datetime, OrderRevisionID int, OrderTotalBeforeInspection money"},
+            {"BOT_Mobile_MPI_Detail", "MPIDetailID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIID int, Category nvarchar(255), GroupName nvarchar(255), MonthInterval int, MileInterval int, Description nvarchar(255), LastMiles int, LastDate datetime, MilesPercent int, DatePercent int, FinalPercent int, RecommendText nvarchar(2000), Note nvarchar(1000), Decision int, CalculatedDecision int, RecommendationID int, MPIPointID int, SequenceNo int"},
+            {"BOT_MPI_Header", "MPIHeaderID int DEFAULT AUTOINCREMENT PRIMARY KEY, ReportTitle nvarchar(200) NOT NULL, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_MPI_Group", "MPIGroupID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIHeaderID int NOT NULL, GroupName nvarchar(255) NOT NULL, SequenceNo int NOT NULL, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_MPI_GroupPoint", "MPIGroupPointID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIGroupID int NOT NULL, MPIPointID int NOT NULL, SequenceNo int DEFAULT 0"},
+            {"BOT_MPI_Point", "MPIPointID int DEFAULT AUTOINCREMENT PRIMARY KEY, Description nvarchar(255) NOT NULL, MonthInterval int DEFAULT 0, MileInterval int DEFAULT 0, CategoryID nvarchar(50), IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_MPI_PointCannedItem", "MPIPointCannedItemID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIPointID int NOT NULL, CannedItemType int NOT NULL, Title nvarchar(200) NOT NULL, Description nvarchar(2000) NOT NULL, IsDefaultYellow bit DEFAULT 0, IsDefaultRed bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_MPI_PointCannedJob", "MPIPointCannedJobID int DEFAULT AUTOINCREMENT PRIMARY KEY, MPIPointID int NOT NULL, CannedJobId nvarchar(50) NOT NULL"},
+            {"BOT_Kiosk_Upsell_Jobs", "ID int DEFAULT AUTOINCREMENT PRIMARY KEY, Title nvarchar(30) NOT NULL, [Key] nvarchar(30) NOT NULL, Description nvarchar(4000)"},
+            {"BOT_Text_Queue", "QueueID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, QueueTypeID int, CustID int, CustLocationID int, CustName nvarchar(255), TextMessage nvarchar(2000), IsSent bit DEFAULT 0, IsDeleted bit DEFAULT 0, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_Text_ReviewDetail", "ReviewDetailID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, RatingValue int, Person nvarchar(255), CustomerID int, ReviewText nvarchar(4000), ReviewDate datetime, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_Text_ReviewSummary", "ReviewSummaryID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_Text_ReviewSummaryLog", "ReviewSummaryLogID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, SourceID int, AverageRating decimal(9, 2), TotalRatings int NOT NULL, DateTimeStamp datetime DEFAULT CURRENT TIMESTAMP"},
+            {"BOT_CallerID_Log", "LogID int DEFAULT AUTOINCREMENT PRIMARY KEY, LocationID int, CallDate datetime, CallName nvarchar(150), PhoneNum nvarchar(50), CustID int, CustLocationID int, CallType nvarchar(10), CallDuration int, Rings int, LineNumber int"},
+            {"BOT_DbVersion", "VersionNumber int"}}
 
         SetAuthentication()
-        For Each Table As KeyValuePair(Of String, String) In Tables
-            If Not TableList.Contains(Table.Key, StringComparer.OrdinalIgnoreCase) Then
-                _DatabaseConnection.Execute("CREATE TABLE " & Table.Key & " (" & Table.Value & ")")
-                If Table.Key = "BOT_Text_Template" Then CreateTextMessageTemplateDefaults()
-                If Table.Key = "BOT_DbVersion" Then _DatabaseConnection.Execute("INSERT INTO BOT_DbVersion (VersionNumber) VALUES (1)")
-            End If
-        Next
-
-        Dim CurrentDbVersion As Integer = GetBotDbVersion()
-        If CurrentDbVersion = 1 Then
-            _DatabaseConnection.Execute("ALTER TABLE BOT_Text_Transaction ADD MediaUrl nvarchar(500)")
-            CurrentDbVersion += 1
-            UpdateBotDbVersion(CurrentDbVersion)
-        End If
+        BotTables.CreateMissing(Me, TableList, Tables, "ADD MediaUrl nvarchar(500)")
     End Sub
 
 #End Region
