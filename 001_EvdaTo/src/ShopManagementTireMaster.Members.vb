@@ -216,8 +216,8 @@ Partial Public Class ShopManagementTireMaster
     End Function
 
     ''' <summary>
-    ''' TireMaster keeps one name per customer, so first name, last name and company all match the
-    ''' start of it; the phone is compared as in GetCustomersFromPhone.
+    ''' TireMaster keeps one name per customer, so first name, last name and company are each looked
+    ''' for within it; the phone is compared as in GetCustomersFromPhone.
     ''' </summary>
     Public Overrides Function GetCustomers(Parameters As CustomerSearchParameters) As List(Of CustomerItem)
         Dim Customers As New List(Of CustomerItem)
