@@ -1,5 +1,5 @@
 ' Part of the web stand-in (see Server.vb): the car-care rewards service (https://www.mycarcarerewards.com/api/v2 and its
-' sandbox http://www.mccrdev.com/api/v2). A plain stand-in: any non-blank username and password sign in. The form field
+' sandbox http://www.mccrdev.com/api/v2). A plain stand-in: any non-blank username and password sign in. The posted field
 ' "input" is base64 JSON {username, password, action, data}; members registered here are searched, get vehicles and
 ' earn a point per dollar of a processed transaction. Answers {status, message[, results]} or {status, error}.
 Imports System.Web.Script.Serialization
@@ -19,7 +19,10 @@ Module RewardsService
     Public Function Answer(request As Request, state As State) As Response
         Dim input As Dictionary(Of String, Object)
         Try
-            input = New JavaScriptSerializer().DeserializeObject(Encoding.UTF8.GetString(Convert.FromBase64String(request.Param("input"))))
+            ' The code posts "input=<base64>" unencoded (and labelled as JSON); an encoded body is decoded first.
+            Dim encoded As String = request.BodyText.Substring(request.BodyText.IndexOf("input=") + "input=".Length)
+            If encoded.Contains("%") Then encoded = Web.HttpUtility.UrlDecode(encoded)
+            input = New JavaScriptSerializer().DeserializeObject(Encoding.UTF8.GetString(Convert.FromBase64String(encoded)))
         Catch
             Return Fail("Bad input")
         End Try
