@@ -57,14 +57,20 @@ Public Class JoinTests
         Assert.False(New DatabaseConnectionManager(New DatabaseConnectionSettings("sytato", "wrong", "SytaToSample")).IsValidConnection())
     End Sub
 
+    ''' <summary>A shop whose database holds no settings yet.</summary>
+    Private Class NewShop
+        Inherits ShopManagementCymeRio
+        Protected Overrides Function GetSettings(SettingsDictionary As Dictionary(Of String, Object)) As Dictionary(Of String, Object)
+            Return SettingsDictionary
+        End Function
+    End Class
+
     <Fact>
     Public Sub SettingsStartFromTheirDefaults()
-        ShopManagement.DisposeInstance()
-        INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
-        Dim settings As ShopManagement.SettingsManager = ShopManagement.Instance.Settings
+        Dim settings As New ShopManagement.SettingsManager(New NewShop)
         Assert.Equal(50, settings(SettingKey.DallalixCommissionThreshhold))
         Assert.Equal("[Confirmed]", settings("BOT.MessageManager.sConfirmedLabel"))
-        Assert.Same(settings.Setting(SettingKey.DallalixCommissionThreshhold), settings.Item(SettingKey.DallalixCommissionThreshhold))
+        Assert.Same(settings.Setting("BOT.MessageManager.sConfirmedLabel"), settings.Item("BOT.MessageManager.sConfirmedLabel"))
         Assert.Throws(Of KeyNotFoundException)(Function() settings("BOT.No.Such.Key"))
     End Sub
 
