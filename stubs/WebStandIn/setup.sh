@@ -21,7 +21,8 @@ if [ ! -f server.pfx ]; then
     -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1
 fi
 # Trust the authority: the system bundle, then Mono's own store (cert-sync reads the bundle)
-if ! cmp -s ca.crt /usr/local/share/ca-certificates/webstandin.crt 2>/dev/null; then
+MONO_TRUST="/usr/share/.mono/new-certs/Trust/$(openssl x509 -in ca.crt -noout -subject_hash).0"
+if ! cmp -s ca.crt /usr/local/share/ca-certificates/webstandin.crt 2>/dev/null || [ ! -f "$MONO_TRUST" ]; then
   cp ca.crt /usr/local/share/ca-certificates/webstandin.crt
   update-ca-certificates >/dev/null 2>&1
   cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null 2>&1 || cert-sync /etc/ssl/certs/ca-certificates.crt >/dev/null
