@@ -4,6 +4,7 @@ Namespace DevComponents.DotNetBar
     Public Enum eColorSchemePart
         None
         PanelBackground
+        PanelBackground2
         PanelText
         PanelBorder
     End Enum
