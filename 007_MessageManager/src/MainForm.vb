@@ -11,6 +11,8 @@ Imports EvdaTo
 ''' </summary>
 Public Class MainForm
     Private _TeamChatHelper As New TeamChatHelper
+    ''' <summary>Mono raises Shown again each time the form is shown; the start runs once.</summary>
+    Private _IsStarted As Boolean = False
 
     Private Sub MainForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         MessageManagerHelper.CheckCorruptedSettings()
@@ -18,6 +20,8 @@ Public Class MainForm
     End Sub
 
     Private Sub MainForm_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+        If _IsStarted Then Exit Sub
+        _IsStarted = True
         MessageManagerHelper.MessagingSetup()
         If RunCommandLine() Then
             Close()

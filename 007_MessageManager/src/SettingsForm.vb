@@ -23,7 +23,7 @@ Public Class SettingsForm
         AddShopSetting(GeneralTabPage, "sMsgNum2", "Messaging number, prefix")
         AddShopSetting(GeneralTabPage, "sMsgNum3", "Messaging number, line")
         AddShopSetting(GeneralTabPage, "sKey", "Activation key")
-        AddShopSetting(GeneralTabPage, "General.AutoCheckComputer", "Computer that checks and sends (empty: any checks, none sends)")
+        AddShopSetting(GeneralTabPage, "General.AutoCheckComputer", "Computer that checks and sends")
         AddShopSetting(GeneralTabPage, "iNewMsgCheck", "Check for new texts every (seconds)")
         AddShopSetting(GeneralTabPage, "iMaxMsg", "Texts listed (at most 100)")
         AddShopSetting(AutomatedTabPage, "IsAutoAppointmentEnabled", "Send appointment reminders")
@@ -74,7 +74,7 @@ Public Class SettingsForm
     ''' TextBox for a date, a TextBox for anything else.
     ''' </summary>
     Private Function AddEditor(Page As TabPage, Caption As String, Value As Object) As Control
-        Dim Top As Integer = Page.Controls.Count \ 2 * 26 + 6
+        Dim Top As Integer = (Page.Controls.Count \ 2) * 26 + 6
         Page.Controls.Add(New Label With {.Text = Caption, .Location = New Point(6, Top + 3), .Size = New Size(250, 20)})
         Dim Editor As Control
         If TypeOf Value Is Boolean Then

@@ -65,15 +65,6 @@ Public Class MessageManagerTests
         Assert.Equal(0, VendorRequests("sendtextmessage"))
     End Sub
 
-    ' --- Command line: a customer without an SMS number gets nothing ---
-    <Fact>
-    Public Sub SendTextMessageFromCommandLine_SkipsCustomerWithoutSmsNumber()
-        Dim Customer As New CustomerItem("42")
-        Customer.Phones = New List(Of PhoneNumberItem)
-        MessageManagerHelper.SendTextMessageFromCommandLine(Customer, "Hi [CustomerName]")
-        Assert.Equal(0, VendorRequests("sendtextmessage"))
-    End Sub
-
     ' --- Review monitoring and review requests stop at the Review Pro licence ---
     <Fact>
     Public Sub ReviewJobs_StopWithoutReviewProLicence()

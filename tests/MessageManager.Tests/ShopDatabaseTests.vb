@@ -12,8 +12,8 @@ Imports MessageManager
 Public Class ShopDatabaseTests
     Inherits WebStandInTest
 
-    Private Const ShopSystem As String = "CymeRio Manage"
-    Private Const ShopDsn As String = "BOT_CYMERIO"
+    Private Const ShopSystem As String = "MaxxTraxx"
+    Private Const ShopDsn As String = "BOT_MAXXTRAXX"
 
     Private Shared ReadOnly Property Shop As ShopManagement
         Get
@@ -82,6 +82,16 @@ Public Class ShopDatabaseTests
         MessageManagerHelper.ShowChatWindow(New EmployeeItem("7", "1"), "Chat with 7")
         Assert.Single(MessageManagerHelper.TeamChatFormList.Where(Function(f) Not f.IsDisposed))
         MessageManagerHelper.TeamChatFormList(0).Close()
+    End Sub
+
+    ' --- Command line: a customer without an SMS number gets nothing ---
+    <Fact>
+    Public Sub SendTextMessageFromCommandLine_SkipsCustomerWithoutSmsNumber()
+        Dim Customer As New CustomerItem("42")
+        Assert.NotNull(Shop)
+        Customer.Phones = New List(Of PhoneNumberItem)
+        MessageManagerHelper.SendTextMessageFromCommandLine(Customer, "Hi [CustomerName]")
+        Assert.Equal(0, VendorRequests("sendtextmessage"))
     End Sub
 
     <Fact>
