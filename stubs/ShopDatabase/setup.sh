@@ -3,7 +3,8 @@
 # database and one database per shop backend with the users and passwords the backends' GetDatabaseConnectionSettings
 # give, writes their system DSNs to /etc/odbc.ini (unixODBC) and their names to Mono's registry (HKLM ODBC Data
 # Sources, where ConnectionForm and Utilities.GetODBCs list them), builds the kernel32 INI stand-in and maps it and
-# odbccp32 in Mono's global config. Idempotent; run as root.
+# odbccp32 in Mono's global config, and starts the SQL Server host stand-in (SqlServerProxy, on 127.0.0.1:14330) that
+# the SQL Server backends' DSNs point at. Idempotent; run as root.
 set -euo pipefail
 here="$(cd "$(dirname "$0")" && pwd)"
 
@@ -41,6 +42,8 @@ hba=/etc/postgresql/$ver/$cluster/pg_hba.conf
 before=$(md5sum < "$hba")
 sed -i '/ShopDatabase stand-in/d' "$hba"
 sed -i '0,/^host/s//host    cymerio,mkey,maxxtraxx,rowritersql    sa    127.0.0.1\/32    trust    # ShopDatabase stand-in\nhost/' "$hba"
+# SqlServerProxy reads each database's table and column names as "shopproxy", which needs no password from here.
+sed -i '0,/^host/s//host    all    shopproxy    127.0.0.1\/32    trust    # ShopDatabase stand-in\nhost/' "$hba"
 [ "$before" = "$(md5sum < "$hba")" ] || changed=1
 if pg_lsclusters -h | awk -v c="$cluster" '$2 == c { exit $4 == "online" ? 0 : 1 }'; then
   [ -z "${changed:-}" ] || pg_ctlcluster "$ver" "$cluster" reload
@@ -67,7 +70,7 @@ role_sql() {  # login password
   echo "DO \$\$ BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = '$1') THEN CREATE ROLE \"$1\" LOGIN; END IF; END \$\$;"
   echo "ALTER ROLE \"$1\" LOGIN$pw;"
 }
-sql=""
+sql="$(role_sql shopproxy "")"$'\n'
 while IFS='|' read -r dsn db owner pw others dsnlogin; do
   sql+="$(role_sql "$owner" "$pw")"$'\n'
   for o in $others; do sql+="$(role_sql "${o%%:*}" "${o#*:}")"$'\n'; done
@@ -88,6 +91,16 @@ INSERT INTO customers VALUES (1, 'Ada Brake', '5551230001'), (2, 'Bo Clutch', '5
 INSERT INTO orders VALUES (1, 1, 120.50, '2024-03-01'), (2, 2, 80.00, '2024-03-02'), (3, 1, 42.25, '2024-03-05') ON CONFLICT DO NOTHING;
 SQL
 
+# --- SQL Server host stand-in: rewrites the SQL Server backends' SQL for PostgreSQL (see SqlServerProxy/Program.vb) ---
+proxy_port=14330
+sqlserver=" BOT_CYMERIO BOT_MKEY BOT_MAXXTRAXX BOT_M1SK BOT_ROWSQL BOT_SELRATIX tiremaster BOT_VAST "
+proxy="$here/SqlServerProxy/bin/Debug/net48/SqlServerProxy.exe"
+[ -f "$proxy" ] || dotnet build -v q -nologo "$here/SqlServerProxy/SqlServerProxy.vbproj" >/dev/null
+if ! (exec 3<>/dev/tcp/127.0.0.1/$proxy_port) 2>/dev/null; then
+  setsid nohup mono "$proxy" "$proxy_port" 5432 >>/tmp/SqlServerProxy.log 2>&1 < /dev/null &
+  for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$proxy_port) 2>/dev/null && break; sleep 0.1; done
+fi
+
 # --- DSNs: /etc/odbc.ini for unixODBC, value names in Mono's HKLM for the DSN lists ---
 regdir="/etc/mono/registry/LocalMachine/software/odbc/odbc.ini/odbc data sources"
 mkdir -p "$regdir"
@@ -95,8 +108,11 @@ values="<values>"
 while IFS='|' read -r dsn db owner pw others dsnlogin; do
   extra=""
   [ "$dsnlogin" = dsn ] && extra=$'\nUsername='"$owner"$'\nPassword='"$pw"
-  printf '[%s]\nDescription=ShopDatabase stand-in\nDriver=PostgreSQL Unicode\nServername=127.0.0.1\nPort=5432\nDatabase=%s%s\n' \
-    "$dsn" "$db" "$extra" | odbcinst -i -s -l -r >/dev/null
+  port=5432
+  # Through the proxy: plain text, and parameters sent inside the SQL text, so batches and IF blocks can be rewritten.
+  [[ "$sqlserver" == *" $dsn "* ]] && port=$proxy_port && extra+=$'\nSSLmode=disable\nUseServerSidePrepare=0'
+  printf '[%s]\nDescription=ShopDatabase stand-in\nDriver=PostgreSQL Unicode\nServername=127.0.0.1\nPort=%s\nDatabase=%s%s\n' \
+    "$dsn" "$port" "$db" "$extra" | odbcinst -i -s -l -r >/dev/null
   values+="<value name=\"$dsn\" type=\"string\">PostgreSQL Unicode</value>"
 done <<< "$families"
 echo "$values</values>" > "$regdir/values.xml"
