@@ -74,14 +74,15 @@ Public Class ShopDatabaseTests
         Assert.Equal(0, VendorRequests("shopinsertworkorderstatus"))
     End Sub
 
-    ' --- Team chat: one window per chat partner ---
+    ' --- Team chat: the team window opens once and is brought back after that ---
     <Fact>
-    Public Sub ShowChatWindow_ReusesTheOpenChat()
-        Dim Partner As New EmployeeItem("7", "1")
-        MessageManagerHelper.ShowChatWindow(Partner, "Chat with 7")
-        MessageManagerHelper.ShowChatWindow(New EmployeeItem("7", "1"), "Chat with 7")
-        Assert.Single(MessageManagerHelper.TeamChatFormList.Where(Function(f) Not f.IsDisposed))
-        MessageManagerHelper.TeamChatFormList(0).Close()
+    Public Sub TeamChat_ShowChatWindowOpensOneTeamWindow()
+        Assert.NotNull(Shop)
+        Dim Helper As New TeamChatHelper
+        Helper.ShowChatWindow()
+        Helper.ShowChatWindow()
+        Assert.Single(Application.OpenForms.OfType(Of TeamChatNewForm))
+        Application.OpenForms.OfType(Of TeamChatNewForm).First.Close()
     End Sub
 
     ' --- Command line: a customer without an SMS number gets nothing ---
@@ -103,11 +104,12 @@ Public Class ShopDatabaseTests
 
     <Fact>
     Public Sub IsOptedOut_LastStopOrStartDecides()
-        Dim Phone As New PhoneNumberItem("5551230077")
+        Dim Number As String = "555" & New Random().Next(1000000, 9999999)
+        Dim Phone As New PhoneNumberItem(Number)
         Dim Earlier As Date = Date.Now.AddMinutes(-10)
-        Shop.InsertTextMessageTransaction(New TextMessageItem("5551230077", " stop ", Earlier, Nothing, TextMessageItem.MessageDirection.Inbound, Guid.NewGuid.ToString, ""))
+        Shop.InsertTextMessageTransaction(New TextMessageItem(Number, " stop ", Earlier, Nothing, TextMessageItem.MessageDirection.Inbound, Guid.NewGuid.ToString, ""))
         Assert.True(MessageManagerHelper.IsOptedOut(Phone))
-        Shop.InsertTextMessageTransaction(New TextMessageItem("5551230077", "START", Earlier.AddMinutes(2), Nothing, TextMessageItem.MessageDirection.Inbound, Guid.NewGuid.ToString, ""))
+        Shop.InsertTextMessageTransaction(New TextMessageItem(Number, "START", Earlier.AddMinutes(2), Nothing, TextMessageItem.MessageDirection.Inbound, Guid.NewGuid.ToString, ""))
         Assert.False(MessageManagerHelper.IsOptedOut(Phone))
     End Sub
 
