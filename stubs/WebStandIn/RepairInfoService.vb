@@ -6,10 +6,9 @@ Imports System.Web.Script.Serialization
 
 Module RepairInfoService
     Private Const AccessPointsUrl As String = "https://my.cymerio.com/ADAG/sso/accessPoints"
-    Private ReadOnly Sessions As New Dictionary(Of String, String)
-    Private _userName As String = ""
 
     Public Function Answer(request As Request, state As State) As Response
+        Dim Sessions As Dictionary(Of String, String) = state.RepairSessions
         SyncLock Sessions
             Select Case request.Path.Substring("/ADAG/sso/".Length)
                 Case "login"
@@ -18,19 +17,19 @@ Module RepairInfoService
                     Dim password As String = Convert.ToString(If(login.ContainsKey("password"), login("password"), ""))
                     Dim signedIn As Boolean = user <> "" AndAlso password <> ""
                     If signedIn Then
-                        _userName = user
+                        state.RepairUserName = user
                         Sessions(Guid.NewGuid().ToString("N")) = Convert.ToString(If(login.ContainsKey("devId"), login("devId"), ""))
                     End If
                     Return Response.Json(New With {.authenticationResult = signedIn, .temporaryPassword = False, .locked = False})
                 Case "profile"
                     If Sessions.Count = 0 Then Return New Response(401, "Not signed in")
                     Return Response.Json(New Dictionary(Of String, Object) From {
-                        {"userId", 1}, {"userName", _userName},
+                        {"userId", 1}, {"userName", state.RepairUserName},
                         {"_embedded", New Dictionary(Of String, Object) From {
-                            {"profile", New Dictionary(Of String, Object) From {{"firstName", _userName}, {"emailAddress", _userName}}},
+                            {"profile", New Dictionary(Of String, Object) From {{"firstName", state.RepairUserName}, {"emailAddress", state.RepairUserName}}},
                             {"site", New Dictionary(Of String, Object) From {{"_links", New Dictionary(Of String, Object) From {{"accessPoints", New With {.href = AccessPointsUrl}}}}}}}}})
                 Case "accessPoints"
-                    Return Response.Json(Sessions.Select(Function(s) New With {.token = s.Key, .userName = _userName, .productName = "Repair " & s.Value,
+                    Return Response.Json(Sessions.Select(Function(s) New With {.token = s.Key, .userName = state.RepairUserName, .productName = "Repair " & s.Value,
                                                                                  .idleTime = 0, .moduleMaxUsers = Sessions.Count, .moduleConsumedUsers = Sessions.Count}).ToList())
                 Case "authenticatedUser/product/access/relinquish"
                     Dim release As Dictionary(Of String, Object) = New JavaScriptSerializer().DeserializeObject(request.BodyText)

@@ -5,16 +5,13 @@
 Imports System.Web.Script.Serialization
 
 Module RewardsService
-    Private Class Member
+    Public Class Member
         Public Id As Integer
         Public Card As String
         Public Customer As Dictionary(Of String, Object)
         Public Points As Double
         Public Vehicles As New Dictionary(Of String, Dictionary(Of String, Object))
     End Class
-
-    Private ReadOnly Members As New List(Of Member)
-    Private _nextVehicleId As Integer = 1
 
     Public Function Answer(request As Request, state As State) As Response
         Dim input As Dictionary(Of String, Object)
@@ -29,6 +26,7 @@ Module RewardsService
         If String.IsNullOrEmpty(Text(input, "username")) OrElse String.IsNullOrEmpty(Text(input, "password")) Then Return Fail("Invalid username/password")
         Dim data As Dictionary(Of String, Object) = If(TryCast(Value(input, "data"), Dictionary(Of String, Object)), New Dictionary(Of String, Object))
 
+        Dim Members As List(Of Member) = state.RewardsMembers
         SyncLock Members
             Select Case Text(input, "action")
                 Case "search"
@@ -54,8 +52,7 @@ Module RewardsService
                     Dim member As Member = Members.FirstOrDefault(Function(m) m.Id.ToString() = Text(data, "user_id"))
                     If member Is Nothing Then Return Fail("Unknown member")
                     Dim vehicle As Dictionary(Of String, Object) = If(TryCast(Value(data, "vehicle"), Dictionary(Of String, Object)), New Dictionary(Of String, Object))
-                    vehicle("id") = _nextVehicleId
-                    _nextVehicleId += 1
+                    vehicle("id") = Members.Sum(Function(m) m.Vehicles.Count) + 1
                     member.Vehicles(vehicle("id").ToString()) = vehicle
                     Return Success("Vehicle added:" & vehicle("id"), Nothing)
                 Case "processTransaction"

@@ -7,9 +7,8 @@
 Imports System.Web.Script.Serialization
 
 Module ServiceHistoryApi
-    Private ReadOnly Tokens As New Dictionary(Of String, String)
-
     Public Function Answer(request As Request, state As State) As Response
+        Dim Tokens As Dictionary(Of String, String) = state.ServiceHistoryTokens
         Dim route As String = request.Path.Substring("/api/v1/".Length)
         If route = "Internal/Authenticate" Then
             Dim productKey As String = request.Param("ProductKey")

@@ -26,6 +26,10 @@ Public Class State
     Public ReadOnly Property ReceivedTexts As New List(Of TextMessage)
     Public ReadOnly Property ShortUrls As New Dictionary(Of String, String)
     Public ReadOnly Property ServiceHistoryFlags As New Dictionary(Of String, Dictionary(Of String, Boolean))
+    Public ReadOnly Property ServiceHistoryTokens As New Dictionary(Of String, String)
+    Friend ReadOnly Property RewardsMembers As New List(Of RewardsService.Member)
+    Public ReadOnly Property RepairSessions As New Dictionary(Of String, String)
+    Public Property RepairUserName As String = ""
 
     Public Sub New(rootFolder As String)
         Folder = Path.Combine(rootFolder, "_standin")
