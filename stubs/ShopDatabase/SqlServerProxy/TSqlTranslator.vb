@@ -11,7 +11,9 @@
 ' - SELECT [DISTINCT] TOP n -> LIMIT n; GETDATE() -> LOCALTIMESTAMP; SCOPE_IDENTITY(), @@IDENTITY -> lastval();
 '   ISNULL -> COALESCE; LEN -> LENGTH; NEWID() -> gen_random_uuid(); + beside a string literal -> ||;
 ' - a batch is split into statements; BEGIN/COMMIT/ROLLBACK TRAN[SACTION] -> BEGIN/COMMIT/ROLLBACK; BEGIN ... END
-'   blocks are opened; IF cond ... [ELSE ...] becomes a DO block with PL/pgSQL's IF.
+'   blocks are opened; IF cond SELECT a ELSE SELECT b -> SELECT CASE WHEN cond THEN (a) ELSE (b) END; any other
+'   IF cond ... [ELSE ...] becomes a DO block with PL/pgSQL's IF; CAST(x AS type) maps the type; a batch with
+'   DECLARE @x type [= v] becomes one DO block with variable tsql_x (SET @x = v -> tsql_x := v).
 ' The ODBC driver's own queries (catalog lookups, SET, SHOW, savepoints) pass unchanged.
 Public Module TSqlTranslator
 
@@ -66,12 +68,21 @@ Public Module TSqlTranslator
     Private ReadOnly StatementWords As New HashSet(Of String)(("SELECT INSERT UPDATE DELETE CREATE ALTER DROP DECLARE SET IF BEGIN END " &
         "ELSE COMMIT ROLLBACK TRUNCATE PRINT EXEC EXECUTE WHILE OPEN CLOSE FETCH DEALLOCATE BREAK RETURN").Split(" "c))
 
+    Private ReadOnly TypeWords As New HashSet(Of String)(("INT INTEGER BIGINT SMALLINT TINYINT BIT DECIMAL NUMERIC MONEY SMALLMONEY FLOAT REAL " &
+        "DATETIME DATETIME2 SMALLDATETIME DATE TIME NVARCHAR VARCHAR NCHAR CHAR TEXT NTEXT UNIQUEIDENTIFIER IMAGE VARBINARY BINARY XML").Split(" "c))
+
     Public Function Translate(Sql As String, Names As Catalog) As String
         If IsDriverSql(Sql) Then Return Sql
         Dim Tokens As List(Of Token) = Clean(Tokenize(Sql))
         Dim Position As Integer = 0
+        Dim Nodes As List(Of Object) = ParseList(Tokens, Position, False)
+        If Nodes.Any(AddressOf IsDeclare) Then
+            ' Variables live in a DO block; BEGIN/COMMIT have no place inside one.
+            Return "DO $tsql$ DECLARE " & String.Join(" ", Nodes.Where(AddressOf IsDeclare).Select(Function(n) Declarations(n, Names))) &
+                " BEGIN " & String.Join(" ", Nodes.Where(Function(n) Not IsDeclare(n) AndAlso Not IsTransaction(n)).Select(Function(n) EmitBlock(n, Names))) & " END $tsql$"
+        End If
         Dim Statements As New List(Of String)
-        For Each Node As Object In ParseList(Tokens, Position, False)
+        For Each Node As Object In Nodes
             Statements.Add(EmitTop(Node, Names))
         Next
         Return String.Join(";" & vbLf, Statements.Where(Function(s) s.Trim() <> String.Empty))
@@ -341,8 +352,53 @@ Public Module TSqlTranslator
     End Function
 
     Private Function EmitTop(Node As Object, Names As Catalog) As String
-        If TypeOf Node Is IfNode Then Return "DO $tsql$ BEGIN " & EmitBlock(Node, Names) & " END $tsql$"
+        If TypeOf Node Is IfNode Then
+            Dim IfNode As IfNode = Node
+            If IfNode.ThenNodes.Count = 1 AndAlso IfNode.ElseNodes.Count = 1 AndAlso IsQuery(IfNode.ThenNodes(0)) AndAlso IsQuery(IfNode.ElseNodes(0)) Then
+                ' IF cond SELECT a ELSE SELECT b gives one value: SELECT CASE WHEN cond THEN (a) ELSE (b) END
+                Return "SELECT CASE WHEN " & TranslateStatement(IfNode.Condition, Names) & " THEN (" & TranslateStatement(IfNode.ThenNodes(0), Names) &
+                    ") ELSE (" & TranslateStatement(IfNode.ElseNodes(0), Names) & ") END"
+            End If
+            Return "DO $tsql$ BEGIN " & EmitBlock(Node, Names) & " END $tsql$"
+        End If
         Return TranslateStatement(Node, Names)
+    End Function
+
+    Private Function IsQuery(Node As Object) As Boolean
+        Return TypeOf Node Is List(Of Token) AndAlso PeekWord(Node, 0) = "SELECT"
+    End Function
+
+    Private Function IsDeclare(Node As Object) As Boolean
+        Return TypeOf Node Is List(Of Token) AndAlso PeekWord(Node, 0) = "DECLARE" AndAlso Not CType(Node, List(Of Token)).Any(Function(t) IsWord(t, "CURSOR"))
+    End Function
+
+    Private Function IsTransaction(Node As Object) As Boolean
+        Return TypeOf Node Is List(Of Token) AndAlso CType(Node, List(Of Token)).Count = 1 AndAlso {"BEGIN", "COMMIT", "ROLLBACK"}.Contains(PeekWord(Node, 0))
+    End Function
+
+    ''' <summary>DECLARE @a type [= value], ... -> tsql_a type [:= value]; ...</summary>
+    Private Function Declarations(Statement As List(Of Token), Names As Catalog) As String
+        Dim Out As New StringBuilder
+        Dim iDeclare As Integer = If(Statement(0).Kind = Kind.Space, NextIndex(Statement, 0), 0)
+        For Each Element As List(Of Token) In SplitList(Statement.Skip(iDeclare + 1).ToList())
+            Dim iName As Integer = NextIndex(Element, -1)
+            Dim iType As Integer = NextIndex(Element, iName)
+            Dim Rest As Integer = NextIndex(Element, iType)
+            Dim Args As String = ""
+            If IsSymbol(TokenAt(Element, Rest), "(") Then
+                Dim Close As Integer = CloseIndex(Element, Rest)
+                Args = String.Concat(Element.GetRange(Rest + 1, Close - Rest - 1).Select(Function(t) t.Text)).Replace(" ", "")
+                Rest = NextIndex(Element, Close)
+            End If
+            Out.Append(Variable(Element(iName)) & " " & TypeName(Element(iType).Name, Args))
+            If IsSymbol(TokenAt(Element, Rest), "=") Then Out.Append(" := " & Text(Element.Skip(Rest + 1).ToList(), Names))
+            Out.Append("; ")
+        Next
+        Return Out.ToString()
+    End Function
+
+    Private Function Variable(t As Token) As String
+        Return "tsql_" & t.Text.Substring(1)
     End Function
 
     Private Function EmitBlock(Node As Object, Names As Catalog) As String
@@ -351,6 +407,13 @@ Public Module TSqlTranslator
             Dim s As String = "IF " & TranslateStatement(IfNode.Condition, Names) & " THEN " & String.Join(" ", IfNode.ThenNodes.Select(Function(n) EmitBlock(n, Names)))
             If IfNode.ElseNodes.Count > 0 Then s &= " ELSE " & String.Join(" ", IfNode.ElseNodes.Select(Function(n) EmitBlock(n, Names)))
             Return s & " END IF;"
+        End If
+        Dim Statement As List(Of Token) = Node
+        Dim iSet As Integer = If(Statement.Count > 0 AndAlso Statement(0).Kind = Kind.Space, NextIndex(Statement, 0), 0)
+        Dim iVariable As Integer = NextIndex(Statement, iSet)
+        If IsWord(TokenAt(Statement, iSet), "SET") AndAlso TokenAt(Statement, iVariable) IsNot Nothing AndAlso TokenAt(Statement, iVariable).Text.StartsWith("@") AndAlso IsSymbol(TokenAt(Statement, NextIndex(Statement, iVariable)), "=") Then
+            ' SET @x = value -> tsql_x := value
+            Return Variable(Statement(iVariable)) & " := " & Text(Statement.Skip(NextIndex(Statement, iVariable) + 1).ToList(), Names) & ";"
         End If
         Return TranslateStatement(Node, Names) & ";"
     End Function
@@ -490,6 +553,9 @@ Public Module TSqlTranslator
                     Dim u As String = t.Upper
                     If u = "@@IDENTITY" Then
                         Out.Append("lastval()")
+                    ElseIf TypeWords.Contains(u) AndAlso (IsWord(PrevToken, "AS") OrElse (PrevToken IsNot Nothing AndAlso PrevToken.Text.StartsWith("@"))) Then
+                        ' CAST(x AS type), DECLARE @x type
+                        Out.Append(TypeName(t.Text, ""))
                     ElseIf IsSymbol(NextToken, "(") AndAlso Not IsWord(PrevToken, "TABLE", "INTO", "REFERENCES") AndAlso Not Reserved.Contains(u) Then
                         Select Case u
                             Case "GETDATE", "SYSDATETIME"
@@ -502,6 +568,8 @@ Public Module TSqlTranslator
                             Case "NEWID" : Out.Append("gen_random_uuid")
                             Case Else : Out.Append(t.Text)
                         End Select
+                    ElseIf u.StartsWith("@") AndAlso Not u.StartsWith("@@") Then
+                        Out.Append(Variable(t))
                     ElseIf Reserved.Contains(u) OrElse u.StartsWith("@") OrElse u.StartsWith("#") Then
                         Out.Append(t.Text)
                     Else
