@@ -12,7 +12,7 @@ Public Class MainFormNew
             Close()
             Return
         End If
-        Device = New CallerIdDevice.Device(IO.Path.Combine(Utilities.AppPath, "calls.txt"))
+        Device = New CallerIdDevice.Device(Utilities.AppPath & "calls.txt")
         Device.Start()
         StatusLabel.Text = "Waiting for calls (" & Device.FilePath & ")"
     End Sub

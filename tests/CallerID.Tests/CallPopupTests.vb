@@ -13,51 +13,51 @@ Public Class CallPopupTests
 
     <Fact>
     Public Sub OneMatch_ClickOpensTheCustomerAndTheCallScript()
-        Dim Record As New CallRecord("5551230001", "BRAKE A", 1)
+        Dim Record As New CallRecord("5550100001", "BRAKE A", 1)
         Assert.Equal(CallRecord.CallMatchType.SingleMatch, Record.MatchType)
-        Assert.Equal("C1", LoggedCustomer(Record))
+        Assert.Equal(CustomerID("ADA"), LoggedCustomer(Record))
         Dim Popup As New CallPopupForm(Record)
         Popup.Show()
         Assert.Equal("ADA BRAKE", Popup.HeaderLabel.Text)
-        Assert.Equal("(555) 123-0001 • LINE 1", Popup.FooterLabel.Text)
+        Assert.Equal("(555) 010-0001 • LINE 1", Popup.FooterLabel.Text)
 
         RaiseClick(Popup.HeaderLabel)
 
         Assert.True(Popup.IsDisposed)
         Assert.Equal(0, ProCallHelper.PopupCount)
-        Assert.Contains("12 Main St Akron, OH 44101", TakeForm("Customer Information - ADA BRAKE"))
-        Assert.StartsWith("Thank you for calling", TakeForm("Call Script"))
+        Assert.Contains("12 Main St Akron, OH", TakeForm("Customer Information - ADA BRAKE"))
+        Assert.StartsWith("Thank you for calling AKRON AUTO CARE.", TakeForm("Call Script"))
     End Sub
 
     <Fact>
     Public Sub SeveralMatches_ThePickedCustomerIsSavedOnTheCall()
-        Dim Record As New CallRecord("(555) 123-0002", "", 2)
+        Dim Record As New CallRecord("(555) 010-0002", "", 2)
         Assert.Equal(CallRecord.CallMatchType.MultipleMatch, Record.MatchType)
-        Assert.Equal({"C2", "C3"}, Record.CustomerList.Select(Function(Customer) Customer.CustomerID).OrderBy(Function(ID) ID))
+        Assert.Equal({"BO", "CY"}, Record.CustomerList.Select(Function(Customer) Customer.FirstName).OrderBy(Function(Name) Name))
         Assert.Equal("", LoggedCustomer(Record))
         Dim Popup As New CallPopupForm(Record)
         Popup.Show()
-        Assert.Equal("(555) 123-0002", Popup.HeaderLabel.Text)
+        Assert.Equal("(555) 010-0002", Popup.HeaderLabel.Text)
         Dim Listed As New List(Of String)
         AnswerNext(Of ListSelectionDialog)(Sub(Dialog)
                                                Dim List As ListBox = Find(Of ListBox)(Dialog, "SelectionListBox")
                                                Listed.AddRange(List.Items.Cast(Of KeyValuePair(Of String, String)).Select(Function(Item) Item.Value))
-                                               List.SelectedItem = List.Items.Cast(Of KeyValuePair(Of String, String)).Single(Function(Item) Item.Key = "C3")
+                                               List.SelectedItem = List.Items.Cast(Of KeyValuePair(Of String, String)).Single(Function(Item) Item.Key = CustomerID("CY"))
                                                Find(Of Button)(Dialog, "OkButton").PerformClick()
                                            End Sub)
 
         RaiseClick(Popup.MainPanel)
 
-        Assert.Contains("CY CLUTCH 3 Oak Ave Akron, OH 44102", Listed)
-        Assert.Equal("C3", LoggedCustomer(Record))
+        Assert.Contains(Listed, Function(Value) Value.StartsWith("CY CLUTCH 3 Oak Ave Akron, OH"))
+        Assert.Equal(CustomerID("CY"), LoggedCustomer(Record))
         Assert.True(Popup.IsDisposed)
-        Assert.Contains("(555) 123-0002 on line 2", TakeForm("Customer Information - CY CLUTCH"))
+        Assert.Contains("(555) 010-0002 on line 2", TakeForm("Customer Information - CY CLUTCH"))
         TakeForm("Call Script")
     End Sub
 
     <Fact>
     Public Sub NoMatch_ClickAsksForASearch_DoubleClickSavesTheFoundCustomer()
-        Dim Record As New CallRecord("5551230009", "WIRELESS CALLER", 1)
+        Dim Record As New CallRecord("5550100009", "WIRELESS CALLER", 1)
         Assert.Equal(CallRecord.CallMatchType.NoMatch, Record.MatchType)
         Dim Popup As New CallPopupForm(Record)
         Popup.Show()
@@ -70,19 +70,19 @@ Public Class CallPopupTests
         AnswerNext(Of CustomerSearchDialog)(Sub(Dialog)
                                                 Find(Of TextBox)(Dialog, "SearchTextBox").Text = "BRAKE"
                                                 Find(Of Button)(Dialog, "SearchButton").PerformClick()
-                                                ' PostgreSQL rejects the vendor's search SQL (names joined with "+"), so the list
-                                                ' is given what that search finds on the vendor's database
+                                                ' The database stand-in cannot answer CymeRio's search (its ORDER BY names the alias
+                                                ' "c" as "C"), so the list is given what that search finds on the vendor's database.
                                                 Dim List As ListBox = Find(Of ListBox)(Dialog, "CustomersListBox")
-                                                List.Items.Add(ShopManagement.Instance.GetCustomer(New CustomerItem("C1")))
+                                                List.Items.Add(ShopManagement.Instance.GetCustomer(New CustomerItem(CustomerID("ADA"))))
                                                 List.SelectedIndex = List.Items.Count - 1
                                                 Find(Of Button)(Dialog, "OkButton").PerformClick()
                                             End Sub)
         RaiseClick(Popup.HeaderLabel, Twice:=True)
 
-        Assert.Equal("C1", LoggedCustomer(Record))
+        Assert.Equal(CustomerID("ADA"), LoggedCustomer(Record))
         Assert.Same(Record.Customer, Record.GetPhoneCallItem.Customer)
         Assert.True(Popup.IsDisposed)
-        Assert.Contains("(555) 123-0009 on line 1", TakeForm("Customer Information - ADA BRAKE"))
+        Assert.Contains("(555) 010-0009 on line 1", TakeForm("Customer Information - ADA BRAKE"))
         TakeForm("Call Script")
     End Sub
 
@@ -94,7 +94,7 @@ Public Class CallPopupTests
         Dim Arrived As New List(Of CallPopupForm)
         Dim Closed As New List(Of CallPopupForm)
         Dim SlotsAfterFirstClose As Integer() = Nothing
-        IO.File.AppendAllText(Utilities.AppPath & "calls.txt", "5551230001,BRAKE A,1" & vbLf & "5551230002,,2" & vbLf & "5551230009,WIRELESS CALLER,3" & vbLf)
+        IO.File.AppendAllText(Utilities.AppPath & "calls.txt", "5550100001,BRAKE A,1" & vbLf & "5550100002,,2" & vbLf & "5550100009,WIRELESS CALLER,3" & vbLf)
         WaitFor(Function()
                     For Each Popup As CallPopupForm In Application.OpenForms.OfType(Of CallPopupForm).Except(Arrived).ToList
                         Arrived.Add(Popup)
@@ -109,7 +109,7 @@ Public Class CallPopupTests
         Dim Bottom As Integer = Screen.PrimaryScreen.WorkingArea.Height - Arrived(0).Height
         Dim Slot As Func(Of Integer, Integer) = Function(N) Bottom - (Arrived(0).Height + 5) * N
         Assert.Equal(3, ProCallHelper.PopupCount)
-        Assert.Equal({"ADA BRAKE", "(555) 123-0002", "WIRELESS CALLER"}, Arrived.Select(Function(Popup) Popup.HeaderLabel.Text))
+        Assert.Equal({"ADA BRAKE", "(555) 010-0002", "WIRELESS CALLER"}, Arrived.Select(Function(Popup) Popup.HeaderLabel.Text))
         Assert.Equal({Slot(1), Slot(2), Slot(3)}, Arrived.Select(Function(Popup) Popup.Top))
 
         WaitFor(Function() Closed.Count = 3)

@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.Data.Odbc
 Imports System.Windows.Forms
 Imports EvdaTo
@@ -5,67 +6,68 @@ Imports EvdaTo
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The shop database as CallerID reaches it: config.ini beside the program names RO Writer (1.x) and the DSN BOT_ROW
-''' that stubs/ShopDatabase/setup.sh made. RO Writer's customer look-ups and its BOT_CallerID_Log insert and update are
-''' plain SQL that this machine's PostgreSQL answers as written. What the stand-in cannot answer:
-''' - ShopManagement.Instance stops on its first access inside CheckDatabaseTables, because GetTables calls
-'''   OdbcConnection.GetSchema, which throws under Mono; so the BOT_* tables are not made there, and SettingsManager and
-'''   PerformPhoneHome do not run. Instance has already kept the connected backend and returns it from then on: the jobs
-'''   go on with it, and BOT_CallerID_Log is made here with the columns CheckDatabaseTables gives it.
-''' - The vendor's customer search joins names with "+", which PostgreSQL rejects, so the search dialog finds nothing.
-''' The shop's customers (RO Writer's CUSTOMER table) are made here: C1 alone on 555-123-0001, C2 and C3 sharing
-''' 555-123-0002, nobody on 555-123-0009.
+''' The shop database as CallerID reaches it: config.ini beside the program names CymeRio Manage and the DSN BOT_CYMERIO,
+''' which stubs/ShopDatabase/setup.sh points at its SQL Server host stand-in; ShopManagement.Instance makes the BOT_*
+''' tables (BOT_CallerID_Log among them) there. The shop's own tables are made here: dbo.Customer (the columns CymeRio
+''' reads) with ADA BRAKE alone on (555) 010-0001, BO and CY CLUTCH sharing (555) 010-0002 and nobody on (555) 010-0009,
+''' and dbo.SHOP with the shop's name.
 ''' </summary>
 Friend Module ShopFixture
-    Friend Const Dsn As String = "BOT_ROW"
     Private _Ready As Boolean
 
     Friend Sub Ready()
         If _Ready Then Return
         IO.File.Delete(Utilities.AppPath & "config.ini")
-        INIHelper.WriteConfig("RO Writer (1.x)", Dsn)
-        Try
-            Dim Unused = ShopManagement.Instance
-        Catch ex As ArgumentNullException
-            ' OdbcConnection.GetSchema under Mono (see above)
-        End Try
+        INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
         Assert.NotNull(ShopManagement.Instance)
-        Run("DROP TABLE IF EXISTS customer")
-        Run("CREATE TABLE customer (cust_no varchar(20) PRIMARY KEY, fname varchar(50), lname varchar(50), bname varchar(100), address varchar(100), city varchar(50), state varchar(2), zip varchar(10), email varchar(100)," &
-            " ac1 varchar(3), phone1 varchar(8), ac2 varchar(3), phone2 varchar(8), ac3 varchar(3), phone3 varchar(8), ac4 varchar(3), phone4 varchar(8), ac5 varchar(3), phone5 varchar(8), ac6 varchar(3), phone6 varchar(8))")
-        Run("INSERT INTO customer (cust_no, fname, lname, address, city, state, zip, email, ac1, phone1, ac2, phone2) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
-            "C1", "ADA", "BRAKE", "12 Main St", "Akron", "OH", "44101", "ada@example.com", "555", "123-0001", Nothing, Nothing)
-        Run("INSERT INTO customer (cust_no, fname, lname, address, city, state, zip, email, ac1, phone1, ac2, phone2) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
-            "C2", "BO", "CLUTCH", "3 Oak Ave", "Akron", "OH", "44102", "", "555", "123-0099", "555", "123-0002")
-        Run("INSERT INTO customer (cust_no, fname, lname, address, city, state, zip, email, ac1, phone1, ac2, phone2) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
-            "C3", "CY", "CLUTCH", "3 Oak Ave", "Akron", "OH", "44102", "", "555", "123-0002", Nothing, Nothing)
-        Run("CREATE TABLE IF NOT EXISTS BOT_CallerID_Log (LogID serial PRIMARY KEY, CallDate timestamp, CallName varchar(150), PhoneNum varchar(50), CustID varchar(50), CallType varchar(10), CallDuration integer, Rings integer, LineNumber integer)")
-        Run("DELETE FROM BOT_CallerID_Log")
+        ' an existing table stays (Execute drops the error)
+        Database.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
+        Database.Execute("CREATE TABLE dbo.SHOP (NameShop nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Phone nvarchar(20))")
+        Run("DELETE FROM dbo.Customer WHERE Phone IN (?, ?) OR Cell IN (?, ?)", "(555) 010-0001", "(555) 010-0002", "(555) 010-0001", "(555) 010-0002")
+        AddCustomer("ADA", "BRAKE", "12 Main St", "(555) 010-0001", Nothing)
+        AddCustomer("BO", "CLUTCH", "3 Oak Ave", "(555) 010-0002", Nothing)
+        AddCustomer("CY", "CLUTCH", "3 Oak Ave", Nothing, "(555) 010-0002")
+        Run("DELETE FROM dbo.SHOP")
+        Run("INSERT INTO dbo.SHOP (NameShop, Address1, City, [State], Zip, Phone) VALUES (?, ?, ?, ?, ?, ?)", "AKRON AUTO CARE", "1 Shop Rd", "Akron", "OH", "44101", "(555) 010-0100")
         _Ready = True
     End Sub
 
-    Private Sub Run(Sql As String, ParamArray Values As Object())
-        Using Connection As New OdbcConnection("DSN=" & Dsn), Command As New OdbcCommand(Sql, Connection)
-            For Each Value As Object In Values
-                Command.Parameters.AddWithValue("?", If(Value, DBNull.Value))
-            Next
-            Connection.Open()
-            Command.ExecuteNonQuery()
-        End Using
+    Private ReadOnly Property Database As DatabaseConnectionManager
+        Get
+            Dim Settings As DatabaseConnectionSettings = ShopManagement.Instance.GetDatabaseConnectionSettings
+            Settings.DSN = "BOT_CYMERIO"
+            Return New DatabaseConnectionManager(Settings)
+        End Get
+    End Property
+
+    Private Sub AddCustomer(First As String, Last As String, Address As String, Phone As String, Cell As String)
+        Run("INSERT INTO dbo.Customer (NameFirst, NameLast, Address1, City, [State], Zip, Email, Phone, Cell) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?)",
+            First, Last, Address, "Akron", "OH", "44101", "", Phone, Cell)
     End Sub
 
-    ''' <summary>The customer BOT_CallerID_Log holds for the call ("" when none); fails when the call was not logged.</summary>
+    Private Function NewCommand(Sql As String, ParamArray Values As Object()) As OdbcCommand
+        Dim Command As New OdbcCommand(Sql)
+        For Each Value As Object In Values
+            Command.Parameters.AddWithValue("?", If(Value, DBNull.Value))
+        Next
+        Return Command
+    End Function
+
+    Private Sub Run(Sql As String, ParamArray Values As Object())
+        Database.Execute(NewCommand(Sql, Values))
+    End Sub
+
+    ''' <summary>The customer ID BOT_CallerID_Log holds for the call ("" when none); fails unless the call was logged once.</summary>
     Friend Function LoggedCustomer(Record As CallerID.CallRecord) As String
         Dim PhoneCall As PhoneCallItem = Record.GetPhoneCallItem
-        Using Connection As New OdbcConnection("DSN=" & Dsn), Command As New OdbcCommand("SELECT CustID FROM BOT_CallerID_Log WHERE CallDate = ? AND LineNumber = ? AND PhoneNum = ?", Connection)
-            Command.Parameters.AddWithValue("?", PhoneCall.CallDate)
-            Command.Parameters.AddWithValue("?", PhoneCall.LineNumber)
-            Command.Parameters.AddWithValue("?", PhoneCall.PhoneNum)
-            Connection.Open()
-            Dim Found As Object = Command.ExecuteScalar()
-            Assert.NotNull(Found)
-            Return If(IsDBNull(Found), "", CStr(Found))
-        End Using
+        Dim Logged As DataTable = Database.FillDataTable(NewCommand("SELECT CustID FROM BOT_CallerID_Log WHERE CallDate = ? AND LineNumber = ? AND PhoneNum = ?", PhoneCall.CallDate, PhoneCall.LineNumber, PhoneCall.PhoneNum))
+        Assert.Equal(1, Logged.Rows.Count)
+        Return If(IsDBNull(Logged.Rows(0)(0)), "", CStr(Logged.Rows(0)(0)))
+    End Function
+
+    ''' <summary>The ID the shop database gave the test customer of that first name.</summary>
+    Friend Function CustomerID(First As String) As String
+        Return CStr(Database.FillDataTable(NewCommand("SELECT CustomerID FROM dbo.Customer WHERE NameFirst = ? AND (Phone LIKE '(555) 010-%' OR Cell LIKE '(555) 010-%')", First)).Rows(0)(0))
     End Function
 End Module
 
