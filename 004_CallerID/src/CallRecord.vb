@@ -18,7 +18,8 @@ Public Class CallRecord
 
     Public Sub New(PhoneNumber As String, CallName As String, Line As Integer)
         ' whole seconds, so the date still matches once the database has stored it at its own precision
-        _PhoneCall.CallDate = New Date(Date.Now.Ticks - Date.Now.Ticks Mod TimeSpan.TicksPerSecond)
+        Dim Received As Date = Date.Now
+        _PhoneCall.CallDate = Received.AddTicks(-(Received.Ticks Mod TimeSpan.TicksPerSecond))
         _PhoneCall.PhoneNum = PhoneNumber
         _PhoneCall.CallName = CallName
         _PhoneCall.LineNumber = Line
