@@ -49,4 +49,21 @@ Public Class ConnectionDialogTests
         Assert.False(Dialogs.ShowConnectionDialog())
         Assert.Equal("ASA TireMaster|tiremaster", Shown)
     End Sub
+
+    ''' <summary>
+    ''' Vast on its stand-in DSN connects and, being multi-location, asks for the location next (a
+    ''' failed connection would bring the connection dialog back instead).
+    ''' </summary>
+    <Fact>
+    Public Sub CancelledLocationLeavesNoInstance()
+        INIHelper.WriteConfig("Vast", "BOT_VAST")
+        Dim LocationAsked As Boolean = False
+        AnswerNext(Of Form)(Sub(Dialog)
+                                LocationAsked = TypeOf Dialog Is LocationDialog
+                                Click(Dialog, "CancelDialogButton")
+                            End Sub)
+
+        Assert.Null(ShopManagement.Instance)
+        Assert.True(LocationAsked)
+    End Sub
 End Class

@@ -9,12 +9,13 @@ Imports System.Windows.Forms
 Friend Module DialogDriver
     Friend Sub AnswerNext(Of T As Form)(Answer As Action(Of T))
         Dim Ticker As New Timer With {.Interval = 50}
+        Dim GiveUp As Date = Date.Now.AddSeconds(10)
         AddHandler Ticker.Tick, Sub()
                                     Dim Dialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                    If Dialog Is Nothing OrElse Not Dialog.Visible Then Return
+                                    If (Dialog Is Nothing OrElse Not Dialog.Visible) AndAlso Date.Now < GiveUp Then Return
                                     Ticker.Stop()
                                     Ticker.Dispose()
-                                    Answer(Dialog)
+                                    If Dialog IsNot Nothing AndAlso Dialog.Visible Then Answer(Dialog)
                                 End Sub
         Ticker.Start()
     End Sub
