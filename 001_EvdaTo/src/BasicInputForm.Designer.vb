@@ -53,6 +53,7 @@ Partial Class BasicInputForm
         Me.CancelDialogButton.Location = New System.Drawing.Point(247, 90)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'BasicInputForm
         '

@@ -70,6 +70,7 @@ Partial Class ConnectionDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(247, 120)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'ConnectionDialog
         '

@@ -62,6 +62,7 @@ Partial Class CustomerSearchDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(397, 300)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'CustomerSearchDialog
         '

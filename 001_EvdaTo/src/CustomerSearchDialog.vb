@@ -19,8 +19,4 @@ Public Class CustomerSearchDialog
         SelectedCustomer = CustomersListBox.SelectedItem
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class

@@ -46,6 +46,7 @@ Partial Class DateSelectionDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(165, 190)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'DateSelectionDialog
         '

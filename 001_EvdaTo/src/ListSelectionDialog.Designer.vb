@@ -47,6 +47,7 @@ Partial Class ListSelectionDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(337, 262)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'ListSelectionDialog
         '

@@ -31,8 +31,4 @@ Public Class ListSelectionDialog
         IsCancelled = False
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class

@@ -78,6 +78,7 @@ Partial Class LoginDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(247, 185)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'LoginDialog
         '

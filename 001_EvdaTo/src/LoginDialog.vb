@@ -28,8 +28,4 @@ Public Class LoginDialog
         IsSuccess = True
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class

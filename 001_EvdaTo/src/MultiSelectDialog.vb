@@ -58,8 +58,4 @@ Public Class MultiSelectDialog
         IsCancelled = False
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class

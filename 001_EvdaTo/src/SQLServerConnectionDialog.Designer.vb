@@ -69,6 +69,7 @@ Partial Class SQLServerConnectionDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(247, 120)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'SQLServerConnectionDialog
         '

@@ -41,8 +41,4 @@ Public Class SQLServerConnectionDialog
         IsCancelled = False
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class

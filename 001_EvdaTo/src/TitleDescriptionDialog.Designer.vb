@@ -71,6 +71,7 @@ Partial Class TitleDescriptionDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(337, 240)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'TitleDescriptionDialog
         '

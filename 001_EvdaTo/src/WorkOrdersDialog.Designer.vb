@@ -55,6 +55,7 @@ Partial Class WorkOrdersDialog
         Me.CancelDialogButton.Location = New System.Drawing.Point(397, 300)
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.Text = "Cancel"
+        Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         '
         'WorkOrdersDialog
         '

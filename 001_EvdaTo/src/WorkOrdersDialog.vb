@@ -18,8 +18,4 @@ Public Class WorkOrdersDialog
         SelectedWorkOrder = WorkOrdersListBox.SelectedItem
         Close()
     End Sub
-
-    Private Sub CancelDialogButton_Click(sender As Object, e As EventArgs) Handles CancelDialogButton.Click
-        Close()
-    End Sub
 End Class
