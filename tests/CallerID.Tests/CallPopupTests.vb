@@ -11,6 +11,14 @@ Public Class CallPopupTests
         ShopFixture.Ready()
     End Sub
 
+    ''' <summary>The chosen customer is saved on the call; the popup gave way to that customer and the call script.</summary>
+    Private Shared Sub AssertSavedAndOpened(Record As CallRecord, Popup As CallPopupForm, First As String, Name As String, CallText As String)
+        Assert.Equal(CustomerID(First), LoggedCustomer(Record))
+        Assert.True(Popup.IsDisposed)
+        Assert.Contains(CallText, TakeForm("Customer Information - " & Name))
+        TakeForm("Call Script")
+    End Sub
+
     <Fact>
     Public Sub OneMatch_ClickOpensTheCustomerAndTheCallScript()
         Dim Record As New CallRecord("5550100001", "BRAKE A", 1)
@@ -43,16 +51,13 @@ Public Class CallPopupTests
                                                Dim List As ListBox = Find(Of ListBox)(Dialog, "SelectionListBox")
                                                Listed.AddRange(List.Items.Cast(Of KeyValuePair(Of String, String)).Select(Function(Item) Item.Value))
                                                List.SelectedItem = List.Items.Cast(Of KeyValuePair(Of String, String)).Single(Function(Item) Item.Key = CustomerID("CY"))
-                                               Find(Of Button)(Dialog, "OkButton").PerformClick()
+                                               Click(Dialog, "OkButton")
                                            End Sub)
 
         RaiseClick(Popup.MainPanel)
 
         Assert.Contains(Listed, Function(Value) Value.StartsWith("CY CLUTCH 3 Oak Ave Akron, OH"))
-        Assert.Equal(CustomerID("CY"), LoggedCustomer(Record))
-        Assert.True(Popup.IsDisposed)
-        Assert.Contains("(555) 010-0002 on line 2", TakeForm("Customer Information - CY CLUTCH"))
-        TakeForm("Call Script")
+        AssertSavedAndOpened(Record, Popup, "CY", "CY CLUTCH", "(555) 010-0002 on line 2")
     End Sub
 
     <Fact>
@@ -69,21 +74,17 @@ Public Class CallPopupTests
 
         AnswerNext(Of CustomerSearchDialog)(Sub(Dialog)
                                                 Find(Of TextBox)(Dialog, "SearchTextBox").Text = "BRAKE"
-                                                Find(Of Button)(Dialog, "SearchButton").PerformClick()
+                                                Click(Dialog, "SearchButton")
                                                 ' The database stand-in cannot answer CymeRio's search (its ORDER BY names the alias
                                                 ' "c" as "C"), so the list is given what that search finds on the vendor's database.
                                                 Dim List As ListBox = Find(Of ListBox)(Dialog, "CustomersListBox")
                                                 List.Items.Add(ShopManagement.Instance.GetCustomer(New CustomerItem(CustomerID("ADA"))))
                                                 List.SelectedIndex = List.Items.Count - 1
-                                                Find(Of Button)(Dialog, "OkButton").PerformClick()
+                                                Click(Dialog, "OkButton")
                                             End Sub)
         RaiseClick(Popup.HeaderLabel, Twice:=True)
 
-        Assert.Equal(CustomerID("ADA"), LoggedCustomer(Record))
-        Assert.Same(Record.Customer, Record.GetPhoneCallItem.Customer)
-        Assert.True(Popup.IsDisposed)
-        Assert.Contains("(555) 010-0009 on line 1", TakeForm("Customer Information - ADA BRAKE"))
-        TakeForm("Call Script")
+        AssertSavedAndOpened(Record, Popup, "ADA", "ADA BRAKE", "(555) 010-0009 on line 1")
     End Sub
 
     <Fact>

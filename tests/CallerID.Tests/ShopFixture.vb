@@ -3,8 +3,6 @@ Imports System.Data.Odbc
 Imports System.Windows.Forms
 Imports EvdaTo
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' The shop database as CallerID reaches it: config.ini beside the program names CymeRio Manage and the DSN BOT_CYMERIO,
 ''' which stubs/ShopDatabase/setup.sh points at its SQL Server host stand-in; ShopManagement.Instance makes the BOT_*
@@ -71,28 +69,11 @@ Friend Module ShopFixture
     End Function
 End Module
 
-''' <summary>Drives the forms as a user would: clicks, modal dialogs, waiting for timers.</summary>
+''' <summary>Drives the forms as a user would, with DialogDriver (shared with EvdaTo.Dialogs.Tests) for the modal dialogs.</summary>
 Friend Module FormDriver
     Friend Sub RaiseClick(Target As Control, Optional Twice As Boolean = False)
         GetType(Control).GetMethod(If(Twice, "OnDoubleClick", "OnClick"), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {EventArgs.Empty})
     End Sub
-
-    ''' <summary>Runs Answer on the next dialog of type T once it shows (from inside its modal loop).</summary>
-    Friend Sub AnswerNext(Of T As Form)(Answer As Action(Of T))
-        Dim Ticker As New Timer With {.Interval = 50}
-        AddHandler Ticker.Tick, Sub()
-                                    Dim Dialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                    If Dialog Is Nothing OrElse Not Dialog.Visible Then Return
-                                    Ticker.Stop()
-                                    Ticker.Dispose()
-                                    Answer(Dialog)
-                                End Sub
-        Ticker.Start()
-    End Sub
-
-    Friend Function Find(Of C As Control)(Owner As Control, Name As String) As C
-        Return CType(Owner.Controls.Find(Name, True)(0), C)
-    End Function
 
     Friend Sub WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 15)
         Dim Deadline As Date = Date.Now.AddSeconds(Seconds)
