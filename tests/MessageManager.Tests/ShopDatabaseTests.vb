@@ -26,6 +26,11 @@ Public Class ShopDatabaseTests
         End Get
     End Property
 
+    ''' <summary>Connects first, so that no test reaches ShopManagement.Instance without config.ini.</summary>
+    Public Sub New()
+        Assert.NotNull(Shop)
+    End Sub
+
     Private Shared Sub SetInvalidActivation()
         Shop.Settings.Setting("BOT.MessageManager.sMsgNum1") = "555"
         Shop.Settings.Setting("BOT.MessageManager.sMsgNum2") = "010"
@@ -77,7 +82,6 @@ Public Class ShopDatabaseTests
     ' --- Team chat: the team window opens once and is brought back after that ---
     <Fact>
     Public Sub TeamChat_ShowChatWindowOpensOneTeamWindow()
-        Assert.NotNull(Shop)
         Dim Helper As New TeamChatHelper
         Helper.ShowChatWindow()
         Helper.ShowChatWindow()
@@ -89,7 +93,6 @@ Public Class ShopDatabaseTests
     <Fact>
     Public Sub SendTextMessageFromCommandLine_SkipsCustomerWithoutSmsNumber()
         Dim Customer As New CustomerItem("42")
-        Assert.NotNull(Shop)
         Customer.Phones = New List(Of PhoneNumberItem)
         MessageManagerHelper.SendTextMessageFromCommandLine(Customer, "Hi [CustomerName]")
         Assert.Equal(0, VendorRequests("sendtextmessage"))
