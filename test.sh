@@ -13,7 +13,7 @@ out=$(mktemp)
 xvfb-run -a mono "$runner" "${dlls[@]}" -noshadow -parallel none 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}
 read -r total errors failed skipped < <(sed -n '/=== TEST EXECUTION SUMMARY ===/,$p' "$out" \
-  | grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' \
+  | grep -oE 'Total: +[0-9]+, Errors: +[0-9]+, Failed: +[0-9]+, Skipped: +[0-9]+' \
   | awk -F'[^0-9]+' '{t+=$2; e+=$3; f+=$4; s+=$5; n++} END {if (n) print t, e, f, s}')
 if [ -n "${total:-}" ]; then
   echo "$((total - failed - skipped)) passed, $((failed + errors)) failed, $skipped skipped"
