@@ -75,11 +75,8 @@ Public Class CallPopupTests
         AnswerNext(Of CustomerSearchDialog)(Sub(Dialog)
                                                 Find(Of TextBox)(Dialog, "SearchTextBox").Text = "BRAKE"
                                                 Click(Dialog, "SearchButton")
-                                                ' The database stand-in cannot answer CymeRio's search (its ORDER BY names the alias
-                                                ' "c" as "C"), so the list is given what that search finds on the vendor's database.
                                                 Dim List As ListBox = Find(Of ListBox)(Dialog, "CustomersListBox")
-                                                List.Items.Add(ShopManagement.Instance.GetCustomer(New CustomerItem(CustomerID("ADA"))))
-                                                List.SelectedIndex = List.Items.Count - 1
+                                                List.SelectedIndex = List.Items.Cast(Of CustomerItem).ToList.FindIndex(Function(c) c.CustomerID = CustomerID("ADA"))
                                                 Click(Dialog, "OkButton")
                                             End Sub)
         RaiseClick(Popup.HeaderLabel, Twice:=True)

@@ -1,7 +1,7 @@
 ' Part of the SQL Server host stand-in (see Program.vb): rewrites the SQL Server dialect the backends write into
 ' PostgreSQL's, by a few rules on the SQL's tokens:
 ' - names: [bracketed], "quoted" and bare names are sent quoted, in the case the database holds them (Catalog), or as
-'   written when it holds none yet (so CREATE TABLE keeps their case); the words SQL Server reserves stay bare; the
+'   written first in the batch when it holds none yet (so CREATE TABLE keeps their case, and aliases match in any case); the words SQL Server reserves stay bare; the
 '   schema dbo. is dropped (every table lives in public); table hints WITH (...), ON [PRIMARY], TEXTIMAGE_ON and
 '   CLUSTERED are dropped;
 ' - column types: nvarchar(max)/ntext -> text, nvarchar/nchar -> varchar/char, datetime -> timestamp, bit/tinyint ->
@@ -13,8 +13,9 @@
 '   OBJECT_ID(name) -> PostgreSQL's pg_attribute and to_regclass(name);
 ' - a batch is split into statements; BEGIN/COMMIT/ROLLBACK TRAN[SACTION] -> BEGIN/COMMIT/ROLLBACK; BEGIN ... END
 '   blocks are opened; IF cond SELECT a ELSE SELECT b -> SELECT CASE WHEN cond THEN (a) ELSE (b) END; any other
-'   IF cond ... [ELSE ...] becomes a DO block with PL/pgSQL's IF; CAST(x AS type) maps the type; a batch with
-'   DECLARE @x type [= v] becomes one DO block with variable tsql_x (SET @x = v -> tsql_x := v).
+'   IF cond ... [ELSE ...] becomes a DO block with PL/pgSQL's IF; CAST(x AS type) maps the type; a batch whose
+'   variables only get one literal runs with the literal in their place; any other batch with DECLARE @x type [= v]
+'   becomes one DO block with variable tsql_x (SET @x = v -> tsql_x := v).
 ' The ODBC driver's own queries (catalog lookups, SET, SHOW, savepoints) pass unchanged.
 Public Module TSqlTranslator
 
@@ -72,11 +73,16 @@ Public Module TSqlTranslator
     Private ReadOnly TypeWords As New HashSet(Of String)(("INT INTEGER BIGINT SMALLINT TINYINT BIT DECIMAL NUMERIC MONEY SMALLMONEY FLOAT REAL " &
         "DATETIME DATETIME2 SMALLDATETIME DATE TIME NVARCHAR VARCHAR NCHAR CHAR TEXT NTEXT UNIQUEIDENTIFIER IMAGE VARBINARY BINARY XML").Split(" "c))
 
+    ' Names the database does not hold (aliases, names about to be created) keep the first spelling the batch uses,
+    ' since SQL Server matches them whatever their case.
+    <ThreadStatic> Private Unheld As Dictionary(Of String, String)
+
     Public Function Translate(Sql As String, Names As Catalog) As String
         If IsDriverSql(Sql) Then Return Sql
+        Unheld = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Dim Tokens As List(Of Token) = Clean(Tokenize(Sql))
         Dim Position As Integer = 0
-        Dim Nodes As List(Of Object) = ParseList(Tokens, Position, False)
+        Dim Nodes As List(Of Object) = InlineConstants(ParseList(Tokens, Position, False))
         If Nodes.Any(AddressOf IsDeclare) Then
             ' Variables live in a DO block; BEGIN/COMMIT have no place inside one.
             Return "DO $tsql$ DECLARE " & String.Join(" ", Nodes.Where(AddressOf IsDeclare).Select(Function(n) Declarations(n, Names))) &
@@ -392,6 +398,40 @@ Public Module TSqlTranslator
         Return Out.ToString()
     End Function
 
+    ''' <summary>
+    ''' A batch whose variables are only ever given one literal (DECLARE @a type [= 'v'], SET @a = 'v') runs as its other
+    ''' statements with the literals in place of the variables, so that a SELECT in it returns its rows (a DO block
+    ''' returns none). Any other batch is returned as it is.
+    ''' </summary>
+    Private Function InlineConstants(Nodes As List(Of Object)) As List(Of Object)
+        Dim Values As New Dictionary(Of String, Token)(StringComparer.OrdinalIgnoreCase)
+        Dim Rest As New List(Of Object)
+        For Each Node As Object In Nodes
+            Dim Statement As List(Of Token) = TryCast(Node, List(Of Token))
+            If Statement Is Nothing Then Return Nodes
+            Dim Words As List(Of Token) = Statement.Where(Function(t) t.Kind <> Kind.Space).ToList()
+            If IsDeclare(Node) Then
+                ' DECLARE @a type[(n)] [= literal]
+                If Words.Any(Function(t) IsSymbol(t, ",")) Then Return Nodes
+                Dim iEquals As Integer = Words.FindIndex(Function(t) IsSymbol(t, "="))
+                If iEquals >= 0 AndAlso (iEquals <> Words.Count - 2 OrElse Not IsLiteral(Words.Last)) Then Return Nodes
+                If iEquals >= 0 Then Values(Words(1).Text) = Words.Last
+            ElseIf Words.Count = 4 AndAlso IsWord(Words(0), "SET") AndAlso Words(1).Text.StartsWith("@") AndAlso IsSymbol(Words(2), "=") Then
+                If Not IsLiteral(Words(3)) OrElse Values.ContainsKey(Words(1).Text) Then Return Nodes
+                Values(Words(1).Text) = Words(3)
+            ElseIf Statement.Any(Function(t) t.Kind = Kind.Word AndAlso t.Text.StartsWith("@") AndAlso Not t.Text.StartsWith("@@") AndAlso Not Values.ContainsKey(t.Text)) Then
+                Return Nodes
+            Else
+                Rest.Add(Statement.Select(Function(t) If(t.Kind = Kind.Word AndAlso Values.ContainsKey(t.Text), Values(t.Text), t)).ToList())
+            End If
+        Next
+        Return If(Values.Count = 0, Nodes, Rest)
+    End Function
+
+    Private Function IsLiteral(t As Token) As Boolean
+        Return t.Kind = Kind.Str OrElse t.Kind = Kind.Number
+    End Function
+
     Private Function Variable(t As Token) As String
         Return "tsql_" & t.Text.Substring(1)
     End Function
@@ -516,7 +556,11 @@ Public Module TSqlTranslator
 
     Private Function Identifier(t As Token, Names As Catalog) As String
         Dim Held As String = Names.Resolve(t.Name)
-        Return """" & If(Held, t.Name).Replace("""", """""") & """"
+        If Held Is Nothing AndAlso Not Unheld.TryGetValue(t.Name, Held) Then
+            Held = t.Name
+            Unheld.Add(Held, Held)
+        End If
+        Return """" & Held.Replace("""", """""") & """"
     End Function
 
     ''' <summary>The statement's text with its names, functions, TOP and + rewritten.</summary>
