@@ -102,6 +102,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$proxy_port) 2>/dev/null; then
 fi
 
 # --- DSNs: /etc/odbc.ini for unixODBC, value names in Mono's HKLM for the DSN lists ---
+touch /etc/odbc.ini    # odbcinst writes only into an existing file
 regdir="/etc/mono/registry/LocalMachine/software/odbc/odbc.ini/odbc data sources"
 mkdir -p "$regdir"
 values="<values>"
