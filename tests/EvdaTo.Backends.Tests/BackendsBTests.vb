@@ -51,7 +51,16 @@ Public Class BackendsBTests
         Dim Backend = Create(Type, ClassName)
         Assert.True(Connects(Backend, DSN))
 
-        AnswerNext(Of Form)(Sub(FileDialog) FileDialog.DialogResult = DialogResult.Cancel)
+        AnswerNext(Of Form)(Sub(FileDialog)
+                                ' Mono's file dialog lists its folder on a worker thread that calls back into the
+                                ' dialog; closing it before that call ends the process, so the folder is listed first.
+                                Dim Listed As Date = Date.Now.AddSeconds(1.5)
+                                Do While Date.Now < Listed
+                                    Application.DoEvents()
+                                    Threading.Thread.Sleep(20)
+                                Loop
+                                FileDialog.DialogResult = DialogResult.Cancel
+                            End Sub)
         Assert.Equal(String.Empty, Backend.CreateDatabaseConnection())
     End Sub
 
