@@ -11,8 +11,9 @@ export runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xuni
 mapfile -t dlls < <(ls tests/*/bin/Debug/net48/*.Tests.dll)
 out=$(mktemp)
 # Each test assembly runs in its own runner, bounded in time. Mono can crash or hang while it unloads a test domain after
-# the tests have run; a runner that ends without its summary is run once more.
-xvfb-run -a bash -c '
+# the tests have run; a runner that ends without its summary is run once more. The display does not reset when its last
+# client leaves (-noreset): a runner that connects during that reset could not open it.
+xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" bash -c '
   for dll in "$@"; do
     for try in 1 2; do
       timeout 300 mono "$runner" "$dll" -noshadow -parallel none > "$dll.log" 2>&1
