@@ -46,10 +46,13 @@ Friend Module ROWriterSchema
         Return Customers
     End Function
 
-    Friend Function CustomerOfVehicle(Vehicle As VehicleItem) As OdbcCommand
+    Friend Function CustomerOfVehicle(Backend As ShopManagement, Vehicle As VehicleItem) As CustomerItem
+        If Vehicle Is Nothing OrElse Vehicle.VehicleID = String.Empty Then Return Nothing
         Dim Command As New OdbcCommand("SELECT CUST_NO FROM Vehicle WHERE VEH_NO = ?")
         Command.Parameters.AddWithValue("@VEH_NO", Vehicle.VehicleID)
-        Return Command
+        Dim CustomerID As Object = Backend.DatabaseConnection.Scalar(Command)
+        If CustomerID Is Nothing OrElse IsDBNull(CustomerID) Then Return Nothing
+        Return Backend.GetCustomer(New CustomerItem(CStr(CustomerID)))
     End Function
 
     ''' <summary>
@@ -112,10 +115,11 @@ Friend Module ROWriterSchema
     End Function
 
     ''' <summary>
-    ''' A due item for the vehicle; a canned job gives its operation code (category plus labor op,
-    ''' as GetRecommendations joins it).
+    ''' A due item for the vehicle, under a new row_GUID that becomes the recommendation's ID; a canned
+    ''' job gives its operation code (category plus labor op, as GetRecommendations joins it).
     ''' </summary>
-    Friend Function InsertDue(Recommendation As RecommendationItem, RowGuid As Guid) As OdbcCommand
+    Friend Function InsertDue(Backend As ShopManagement, Recommendation As RecommendationItem) As RecommendationItem
+        Dim RowGuid As Guid = Guid.NewGuid
         Dim Command As New OdbcCommand("INSERT INTO Due (row_GUID, DUE_DATE, CHECK_DESC, CUST, VEH, OPERATION) VALUES (?, ?, ?, ?, ?, ?)")
         Command.Parameters.AddWithValue("@row_GUID", RowGuid)
         Command.Parameters.AddWithValue("@DUE_DATE", Recommendation.RecommendDate)
@@ -123,7 +127,9 @@ Friend Module ROWriterSchema
         Command.Parameters.AddWithValue("@CUST", If(Recommendation.Customer Is Nothing, String.Empty, Recommendation.Customer.CustomerID))
         Command.Parameters.AddWithValue("@VEH", If(Recommendation.Vehicle Is Nothing, String.Empty, Recommendation.Vehicle.VehicleID))
         Command.Parameters.AddWithValue("@OPERATION", If(Recommendation.CannedJob Is Nothing, String.Empty, Recommendation.CannedJob.CategoryID & Recommendation.CannedJob.Name))
-        Return Command
+        Backend.DatabaseConnection.Execute(Command)
+        Recommendation.RecommendationID = RowGuid.ToString
+        Return Recommendation
     End Function
 
     Friend Function DeleteDue(RowGuid As Guid) As OdbcCommand

@@ -100,10 +100,7 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Function GetCustomerFromVehicle(Vehicle As VehicleItem) As CustomerItem
-        If Vehicle Is Nothing OrElse Vehicle.VehicleID = String.Empty Then Return Nothing
-        Dim CustomerID As Object = _DatabaseConnection.Scalar(ROWriterSchema.CustomerOfVehicle(Vehicle))
-        If CustomerID Is Nothing OrElse IsDBNull(CustomerID) Then Return Nothing
-        Return GetCustomer(New CustomerItem(CStr(CustomerID)))
+        Return ROWriterSchema.CustomerOfVehicle(Me, Vehicle)
     End Function
 
     ''' <summary>
@@ -344,10 +341,7 @@ Partial Public Class ShopManagementROWriter
 #Region "Recommendations"
 
     Public Overrides Function InsertRecommendation(Recommendation As RecommendationItem) As RecommendationItem
-        Dim RowGuid As Guid = Guid.NewGuid
-        _DatabaseConnection.Execute(ROWriterSchema.InsertDue(Recommendation, RowGuid))
-        Recommendation.RecommendationID = RowGuid.ToString
-        Return Recommendation
+        Return ROWriterSchema.InsertDue(Me, Recommendation)
     End Function
 
     Public Overrides Sub DeleteRecommendation(Recommendation As RecommendationItem)

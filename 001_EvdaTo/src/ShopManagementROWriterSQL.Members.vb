@@ -110,10 +110,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Function GetCustomerFromVehicle(Vehicle As VehicleItem) As CustomerItem
-        If Vehicle Is Nothing OrElse Vehicle.VehicleID = String.Empty Then Return Nothing
-        Dim CustomerID As Object = _DatabaseConnection.Scalar(ROWriterSchema.CustomerOfVehicle(Vehicle))
-        If CustomerID Is Nothing OrElse IsDBNull(CustomerID) Then Return Nothing
-        Return GetCustomer(New CustomerItem(CStr(CustomerID)))
+        Return ROWriterSchema.CustomerOfVehicle(Me, Vehicle)
     End Function
 
     ''' <summary>
@@ -214,10 +211,7 @@ Partial Public Class ShopManagementROWriterSQL
         " FROM Due LEFT JOIN Labor_Op ON Labor_Op.Catagory + Labor_Op.Labor_op = Due.OPERATION LEFT JOIN Catagory ON Catagory.Catagory = Labor_Op.Catagory "
 
     Public Overrides Function InsertRecommendation(Recommendation As RecommendationItem) As RecommendationItem
-        Dim RowGuid As Guid = Guid.NewGuid
-        _DatabaseConnection.Execute(ROWriterSchema.InsertDue(Recommendation, RowGuid))
-        Recommendation.RecommendationID = RowGuid.ToString
-        Return Recommendation
+        Return ROWriterSchema.InsertDue(Me, Recommendation)
     End Function
 
     Public Overrides Sub DeleteRecommendation(Recommendation As RecommendationItem)
