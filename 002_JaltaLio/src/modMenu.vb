@@ -64,9 +64,12 @@ Module modMenu
         pList = System.Diagnostics.Process.GetProcesses
         For i As Integer = 0 To pList.Length - 1
             p = pList(i)
-            If LCase(p.ProcessName) = LCase("lanvilia") Then
-                iInstances = iInstances + 1
-            End If
+            Try
+                If LCase(p.ProcessName) = LCase("lanvilia") Then
+                    iInstances = iInstances + 1
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
 
         If iInstances < 2 Then

@@ -148,9 +148,12 @@ Module modMenu
 
     For Each p As System.Diagnostics.Process In _
         System.Diagnostics.Process.GetProcesses()
-      If LCase(p.ProcessName) = LCase("lanvilia") Then
-        iProcessCount = iProcessCount + 1
-      End If
+      Try
+        If LCase(p.ProcessName) = LCase("lanvilia") Then
+          iProcessCount = iProcessCount + 1
+        End If
+      Catch ex As InvalidOperationException
+      End Try
     Next
 
     'Ready, keep it.

@@ -32,8 +32,10 @@ Public Class UpdateJobTests
         Dim start As New ProcessStartInfo("mono", """" & _app & "JaltaLio.exe""") With {.UseShellExecute = False, .WorkingDirectory = _app}
         start.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & _server.Port
         start.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using jaltaLio As Process = Process.Start(start)
+        ' Short-lived processes keep ending meanwhile, as when other programs start and end: JaltaLio counts the running ones at its start.
+        Using ending As Process = Process.Start("sh", "-c ""for i in 1 2 3 4; do while kill -0 $$ 2>/dev/null; do sleep 0.01; done & done; exec sleep 60"""), jaltaLio As Process = Process.Start(start)
             Assert.True(jaltaLio.WaitForExit(60000))
+            ending.Kill()
         End Using
     End Sub
 

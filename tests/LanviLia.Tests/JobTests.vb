@@ -57,10 +57,11 @@ Public Class JobTests
         Assert.False(File.Exists(AppFolder & "started.txt"))
     End Sub
 
-    ''' <summary>Child: LanviLia as started with /startup, Message Manager chosen, the update dialog answered; End ends it.</summary>
+    ''' <summary>Child: LanviLia as started with /startup (its Load's CheckStatus), Message Manager chosen, the update dialog answered; End ends it.</summary>
     Private Shared Sub ClickMessaging()
         Dim answer As String = Environment.GetEnvironmentVariable("LANVILIA_ANSWER")
         sCMD = {"LanviLia.exe", "/startup"}
+        CheckStatus()
         Dim answerer As New Windows.Forms.Timer With {.Interval = 200}
         AddHandler answerer.Tick, Sub()
                                       If Forms.frmUpdate.Visible Then
@@ -104,6 +105,8 @@ Public Class JobTests
         End If
 
         Dim server As WebStandIn.Server = WebStandIn.Server.Start(0, web)
+        'Short-lived processes keep ending meanwhile, as when other programs start and end: LanviLia counts the running ones at its start
+        Dim ending As Process = Process.Start("sh", "-c ""for i in 1 2 3 4; do while kill -0 $$ 2>/dev/null; do sleep 0.01; done & done; exec sleep 60""")
         Try
             Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" -method ""{2}.{3}"" -noshadow -parallel none",
                 Environment.GetCommandLineArgs()(0), GetType(JobTests).Assembly.Location, GetType(JobTests).FullName, job)) With {
@@ -117,6 +120,7 @@ Public Class JobTests
                 Assert.True(child.ExitCode = 0, output)
             End Using
         Finally
+            ending.Kill()
             server.Stop()
         End Try
     End Sub
