@@ -59,7 +59,7 @@ Public Class TeamChatHelper
             If My.Settings.IsMessageSoundEnabled = True Then
                 ' Sound errors are ignored so the notice still appears.
                 Try
-                    My.Computer.Audio.Play(My.Resources.notify2, AudioPlayMode.Background)
+                    My.Computer.Audio.Play(New IO.MemoryStream(My.Resources.notify2), AudioPlayMode.Background)
                 Catch ex As Exception
                 End Try
             End If
