@@ -4,7 +4,9 @@ Imports System.Windows.Automation
 
 ''' <summary>
 ''' Window functions of user32 for reading and filling another program's window, and the ODBC
-''' installer's SQLConfigDataSourceW. Where user32 is absent the calls throw DllNotFoundException.
+''' installer's SQLConfigDataSourceW. Where user32 is absent the calls throw DllNotFoundException
+''' (EntryPointNotFoundException under Mono); GetOpenWindows then finds no window and
+''' ShowWindowWithoutFocus shows the form plainly.
 ''' </summary>
 Public Class Win32Helper
 
@@ -83,11 +85,14 @@ Public Class Win32Helper
     ''' </summary>
     Public Shared Function GetOpenWindows() As List(Of String)
         Dim Titles As New List(Of String)
-        EnumWindows(Function(hWnd As IntPtr, lParam As IntPtr)
-                        Dim Title As New StringBuilder(512)
-                        If IsWindowVisible(hWnd) AndAlso GetWindowTextW(hWnd, Title, Title.Capacity) > 0 Then Titles.Add(Title.ToString)
-                        Return True
-                    End Function, IntPtr.Zero)
+        Try
+            EnumWindows(Function(hWnd As IntPtr, lParam As IntPtr)
+                            Dim Title As New StringBuilder(512)
+                            If IsWindowVisible(hWnd) AndAlso GetWindowTextW(hWnd, Title, Title.Capacity) > 0 Then Titles.Add(Title.ToString)
+                            Return True
+                        End Function, IntPtr.Zero)
+        Catch ex As TypeLoadException
+        End Try
         Return Titles
     End Function
 
@@ -104,6 +109,10 @@ Public Class Win32Helper
     ''' Shows the form without taking the focus from the window the user is working in.
     ''' </summary>
     Public Shared Sub ShowWindowWithoutFocus(Form As Form)
-        ShowWindow(Form.Handle, SW_SHOWNOACTIVATE)
+        Try
+            ShowWindow(Form.Handle, SW_SHOWNOACTIVATE)
+        Catch ex As TypeLoadException
+            Form.Show()
+        End Try
     End Sub
 End Class

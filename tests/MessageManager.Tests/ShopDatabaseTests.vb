@@ -79,13 +79,18 @@ Public Class ShopDatabaseTests
         Assert.Equal(0, VendorRequests("shopinsertworkorderstatus"))
     End Sub
 
-    ' --- Team chat: the team window opens once and is brought back after that ---
+    ' --- Team chat: the team window opens once and is brought back after that; a chat with one employee opens ---
     <Fact>
     Public Sub TeamChat_ShowChatWindowOpensOneTeamWindow()
         Dim Helper As New TeamChatHelper
         Helper.ShowChatWindow()
         Helper.ShowChatWindow()
         Assert.Single(Application.OpenForms.OfType(Of TeamChatNewForm))
+        Dim Employee As New EmployeeItem("2") With {.Name = "CLUTCH, BO"}
+        MessageManagerHelper.ShowChatWindow(Employee, Employee.Name)
+        Dim Chat As TeamChatForm = Application.OpenForms.OfType(Of TeamChatForm).Single(Function(f) f.Text = Employee.Name)
+        Assert.True(Chat.Visible)
+        Chat.Close()
         Application.OpenForms.OfType(Of TeamChatNewForm).First.Close()
     End Sub
 
