@@ -29,7 +29,7 @@ Public Class WebRequestHelper
         Public Property ContentType As RequestContentType = RequestContentType.Json
         Public Property Data As String = String.Empty
         Public Property QueryStringParameters As List(Of KeyValuePair(Of String, String))
-        Public Property Headers As List(Of KeyValuePair(Of String, String))
+        Public Property Headers As New List(Of KeyValuePair(Of String, String))
         Public Property AllowRedirect As Boolean = False
         Public Property AllowUnsafeHeaderParsing As Boolean = False
         Public Property KeepAlive As Boolean = True
