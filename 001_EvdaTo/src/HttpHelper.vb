@@ -229,6 +229,7 @@ Public Class HttpHelper
             Dim Url = String.Format("{0}/shorten.aspx?url={1}", BaseUrl, HttpUtility.UrlEncode(URLToShorten))
             Dim Request As New WebRequestHelper
             Result = Request.MakeRequest(New WebRequestHelper.RequestParameters With {.Url = Url})
+            If Request.ErrorMessage <> String.Empty Then Throw New WebException(Request.ErrorMessage)
             Result = String.Format("{0}/{1}", BaseUrl, Result)
         Catch ex As Exception
             ' On failure the result is empty unless the caller asked for the original URL back.
