@@ -2,7 +2,8 @@ Imports System.Net
 Imports EvdaTo
 
 ' The library as a program joins it: config.ini, the shop database over ODBC, the vendor web hosts (web stand-in as
-' proxy) and the licence check.
+' proxy) with the web jobs (texts, short links, service-history sync, rewards, repair-information sign-in) and the
+' licence check.
 Public Class JoinTests
     Implements IDisposable
 
@@ -32,9 +33,89 @@ Public Class JoinTests
 
         Assert.Equal("127.0.0.1", HttpHelper.ExecuteRalroVexApi("ipaddress", New List(Of KeyValuePair(Of String, String)), "(555) 555-0100", "KEY-1"))
         Assert.Contains(_server.State.Requests, Function(r) r.StartsWith("GET https://vendor.example/api/api.aspx?request=ipaddress&ShopPhone=5555550100&ProductKey=KEY-1&LocalTime="))
-        Dim shortUrl As String = HttpHelper.UrlShorten(HttpHelper.UrlShorterType.ToYouAndMe, "https://shopservices.example/cal.ashx?id=1", False)
-        Assert.StartsWith("https://shortener-one.example/", shortUrl)
-        Assert.Equal("https://shopservices.example/cal.ashx?id=1", _server.State.ShortUrls(shortUrl.Split("/"c).Last))
+    End Sub
+
+    ''' <summary>The shop as a program connects to it: CymeRio on the shop database stand-in.</summary>
+    Private Shared Function Shop() As ShopManagement
+        INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
+        Return ShopManagement.Instance
+    End Function
+
+    Private Shared Function Pair(Key As String, Value As String) As KeyValuePair(Of String, String)
+        Return New KeyValuePair(Of String, String)(Key, Value)
+    End Function
+
+    <Fact>
+    Public Sub TextIsSentAsMessageManagerSendsIt()
+        Shop()
+        Dim text As New List(Of KeyValuePair(Of String, String)) From {Pair("smsnumber", "5550002222"), Pair("key", "k"), Pair("to", "5550003333"), Pair("message", "Your car is ready & washed")}
+        Assert.Equal("1", HttpHelper.ExecuteRalroVexApi("sendtextmessage", text, "", ""))
+        Assert.Equal("Your car is ready & washed", _server.State.SentTexts.Single().Body)
+    End Sub
+
+    <Fact>
+    Public Sub ShortLinkLeadsToThePageAndFailedShorteningGivesWhatTheCatchGives()
+        Const Calendar As String = "https://shopservices.example/api/cal.ashx?phone=5550001111"
+        Directory.CreateDirectory(Path.Combine(_web, "shopservices.example", "api"))
+        File.WriteAllText(Path.Combine(_web, "shopservices.example", "api", "cal.ashx"), "calendar")
+        Dim shortUrl As String = HttpHelper.UrlShorten(HttpHelper.UrlShorterType.VehTime, Calendar, True)
+        Assert.StartsWith("https://shortener-two.example/", shortUrl)
+        Assert.Equal("calendar", New WebRequestHelper().MakeRequest(New WebRequestHelper.RequestParameters With {.Url = shortUrl, .Method = WebRequestHelper.RequestMethod.HttpGet, .AllowRedirect = True}))
+
+        _server.Stop()    ' the shortener does not answer
+        Assert.Equal(Calendar, HttpHelper.UrlShorten(HttpHelper.UrlShorterType.VehTime, Calendar, True))
+        Assert.Equal("", HttpHelper.ToYouAndMeShortener(Calendar))
+    End Sub
+
+    Private Shared Function ReadBack(Of T)(Sync As ServiceHistoryApiHelper, Type As ShopManagement.ServiceHistoryObjectType) As String
+        Dim stored As String = Sync.MakeServiceHistoryGetRequest(Type, New List(Of KeyValuePair(Of String, String))).Response
+        Return ServiceHistoryUtilities.Serialize(Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of T))(stored, ServiceHistoryUtilities.GetJsonSettings()))
+    End Function
+
+    <Fact>
+    Public Sub ServiceHistorySyncUploadsTheShopsRecordsOnce()
+        ' CymeRio's own tables, as far as its employees and categories read them (an existing table stays)
+        Dim database As DatabaseConnectionManager = Shop().DatabaseConnection
+        database.Execute("CREATE TABLE dbo.Employee (EmployeeID int, UserEmployeeID int, Name nvarchar(50), DeletedBy int)")
+        database.Execute("CREATE TABLE dbo.ServiceCategory (ServiceCategoryId int, Name nvarchar(50))")
+        database.Execute("DELETE FROM dbo.Employee")
+        database.Execute("DELETE FROM dbo.ServiceCategory")
+        Dim rows As New Data.Odbc.OdbcCommand("INSERT INTO dbo.Employee (EmployeeID, Name) VALUES (?, ?), (?, ?)")
+        rows.Parameters.AddWithValue("?", 1) : rows.Parameters.AddWithValue("?", "ADA BRAKE") : rows.Parameters.AddWithValue("?", 2) : rows.Parameters.AddWithValue("?", "BO CLUTCH")
+        database.Execute(rows)
+        rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)")
+        rows.Parameters.AddWithValue("?", 7) : rows.Parameters.AddWithValue("?", "Brakes")
+        database.Execute(rows)
+
+        Dim sync As New ServiceHistoryApiHelper("KEY-1")
+        Assert.True(sync.IsAuthenticated)
+        sync.InvalidateCache()
+        sync.UploadHistory()
+        Assert.Equal(2, Shop().GetEmployees().Count)
+        Assert.Equal(ServiceHistoryUtilities.Serialize(Shop().GetEmployees()), ReadBack(Of EmployeeItem)(sync, ShopManagement.ServiceHistoryObjectType.Employee))
+        Assert.Equal(ServiceHistoryUtilities.Serialize(Shop().GetCategoryItems()), ReadBack(Of CategoryItem)(sync, ShopManagement.ServiceHistoryObjectType.Category))
+
+        Dim before As Integer = _server.State.Requests.Count
+        sync.UploadHistory()    ' nothing changed: nothing is sent again
+        Assert.DoesNotContain(_server.State.Requests.ToArray.Skip(before), Function(r) r.StartsWith("POST https://api.shopservice.example/"))
+    End Sub
+
+    <Fact>
+    Public Sub RewardsTransactionEarnsPoints()
+        Dim rewards As New BayIQHelper("user@shop.example", "secret", "1")
+        Assert.True(rewards.RegisterCustomer(New BayIQHelper.CustomerData With {.customer = New BayIQHelper.Customer With {.first_name = "Ann", .phone = "5550003333"}}).IsSuccess)
+        Dim sale As New BayIQHelper.TransactionData
+        sale.transaction.amount = 120.5
+        sale.transaction.vehicle.vehicle_id = rewards.RegisterVehicle(New BayIQHelper.VehicleData With {.vehicle = New BayIQHelper.Vehicle With {.name = "Ann's", .year = 2010, .make = "Ford"}, .user_id = 1}).id
+        Assert.True(rewards.RegisterTransaction(sale).IsSuccess)
+        Assert.Equal("120", CType(rewards.SearchCustomer("5550003333"), BayIQHelper.CustomerResponse).points)
+    End Sub
+
+    <Fact>
+    Public Sub RepairInformationSignsInWithTheShopsLogin()
+        Shop().Settings(SettingKey.CymeRioRepairUserName) = "tech"
+        Shop().Settings(SettingKey.CymeRioRepairPassword) = "pw"
+        Assert.True(New CymeRioHelper().Login())
     End Sub
 
     <Fact>
