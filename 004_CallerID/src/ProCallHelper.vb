@@ -10,11 +10,9 @@ Public Class ProCallHelper
     ''' </summary>
     Public Shared Sub DisplayCustomerInformationForm(Customer As CustomerItem, PhoneCall As PhoneCallItem)
         Dim Lines As New List(Of String) From {Customer.GetCustomerCompany(), Customer.GetFullAddress(), Customer.Email}
-        If Customer.Phones IsNot Nothing Then
-            For Each Phone As PhoneNumberItem In Customer.Phones
-                Lines.Add(Phone.toStringWithType())
-            Next
-        End If
+        For Each Phone As PhoneNumberItem In ShopManagement.Instance.GetCustomerPhones(Customer)
+            Lines.Add(Phone.toStringWithType())
+        Next
         Lines.Add(Customer.Note)
         Lines.Add("Call " & PhoneCall.CallDate.ToString("g") & " from " & PhoneCall.GetFormattedPhoneNumber() & " on line " & PhoneCall.LineNumber)
         ShowTextForm("Customer Information - " & Customer.GetCustomerCompany(), Lines)

@@ -33,7 +33,9 @@ Public Class CallPopupTests
 
         Assert.True(Popup.IsDisposed)
         Assert.Equal(0, ProCallHelper.PopupCount)
-        Assert.Contains("12 Main St Akron, OH", TakeForm("Customer Information - ADA BRAKE"))
+        Dim Information As String = TakeForm("Customer Information - ADA BRAKE")
+        Assert.Contains("12 Main St Akron, OH", Information)
+        Assert.Contains("(555) 010-0001 <Phone>", Information)
         Assert.StartsWith("Thank you for calling AKRON AUTO CARE.", TakeForm("Call Script"))
     End Sub
 
