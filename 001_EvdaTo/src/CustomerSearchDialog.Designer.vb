@@ -48,6 +48,7 @@ Partial Class CustomerSearchDialog
         Me.CustomersListBox.Location = New System.Drawing.Point(12, 42)
         Me.CustomersListBox.Size = New System.Drawing.Size(460, 248)
         Me.CustomersListBox.IntegralHeight = False
+        Me.CustomersListBox.FormattingEnabled = True
         '
         'OkButton
         '

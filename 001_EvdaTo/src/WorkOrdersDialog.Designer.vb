@@ -41,6 +41,7 @@ Partial Class WorkOrdersDialog
         Me.WorkOrdersListBox.Location = New System.Drawing.Point(12, 30)
         Me.WorkOrdersListBox.Size = New System.Drawing.Size(460, 260)
         Me.WorkOrdersListBox.IntegralHeight = False
+        Me.WorkOrdersListBox.FormattingEnabled = True
         '
         'OkButton
         '

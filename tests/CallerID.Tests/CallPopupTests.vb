@@ -74,14 +74,17 @@ Public Class CallPopupTests
         Assert.Equal("CUSTOMER NOT FOUND - DOUBLE-CLICK TO SEARCH", Popup.FooterLabel.Text)
         Assert.False(Popup.IsDisposed)
 
+        Dim Shown As String = Nothing
         AnswerNext(Of CustomerSearchDialog)(Sub(Dialog)
                                                 Find(Of TextBox)(Dialog, "SearchTextBox").Text = "BRAKE"
                                                 Click(Dialog, "SearchButton")
                                                 Dim List As ListBox = Find(Of ListBox)(Dialog, "CustomersListBox")
                                                 List.SelectedIndex = List.Items.Cast(Of CustomerItem).ToList.FindIndex(Function(c) c.CustomerID = CustomerID("ADA"))
+                                                Shown = List.Text
                                                 Click(Dialog, "OkButton")
                                             End Sub)
         RaiseClick(Popup.HeaderLabel, Twice:=True)
+        Assert.StartsWith("ADA BRAKE 12 Main St Akron, OH", Shown)
 
         AssertSavedAndOpened(Record, Popup, "ADA", "ADA BRAKE", "(555) 010-0009 on line 1")
     End Sub
