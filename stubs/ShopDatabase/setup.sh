@@ -101,6 +101,21 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$proxy_port) 2>/dev/null; then
   for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$proxy_port) 2>/dev/null && break; sleep 0.1; done
 fi
 
+# T-SQL's IIF, DATEADD, DATEDIFF (the proxy sends the date part as a string; a number as a date counts days from
+# 1900-01-01) and + between strings, in each database behind the proxy.
+while IFS='|' read -r dsn db _; do
+  if [[ "$sqlserver" == *" $dsn "* ]]; then psql_as -d "$db" <<'SQL'
+CREATE OR REPLACE FUNCTION iif(boolean, anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $1 THEN $2 ELSE $3 END';
+CREATE OR REPLACE FUNCTION tsql_datetime(d anycompatible) RETURNS timestamp LANGUAGE plpgsql STABLE AS $$BEGIN IF pg_typeof(d) = 'integer'::regtype THEN RETURN DATE '1900-01-01' + d; END IF; RETURN d; END$$;
+CREATE OR REPLACE FUNCTION dateadd(unit text, n integer, d anycompatible) RETURNS timestamp LANGUAGE sql STABLE AS $$SELECT tsql_datetime(d) + n * ('1 ' || unit)::interval$$;
+-- a and b in two type families, so that a may be the number 0 where b is a date
+CREATE OR REPLACE FUNCTION datediff(unit text, a anyelement, b anycompatible) RETURNS integer LANGUAGE sql STABLE AS $$SELECT ((extract(epoch FROM date_trunc(unit, tsql_datetime(b))) - extract(epoch FROM date_trunc(unit, tsql_datetime(a)))) / extract(epoch FROM ('1 ' || unit)::interval))::integer$$;
+DROP OPERATOR IF EXISTS + (text, text);
+CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
+SQL
+  fi
+done <<< "$families"
+
 # --- DSNs: /etc/odbc.ini for unixODBC, value names in Mono's HKLM for the DSN lists ---
 touch /etc/odbc.ini    # odbcinst writes only into an existing file
 regdir="/etc/mono/registry/LocalMachine/software/odbc/odbc.ini/odbc data sources"
