@@ -1,17 +1,63 @@
 Imports EvdaTo
 
 ''' <summary>
-''' Needs stubs/ShopDatabase/setup.sh: the SQL Server stand-in (SqlServerProxy) on 127.0.0.1:14330 behind the
-''' BOT_CYMERIO DSN.
+''' Needs stubs/ShopDatabase/setup.sh: the SQL Server stand-in (SqlServerProxy) on 127.0.0.1:14330 behind the SQL
+''' Server backends' DSNs. The vendor's tables and rows, which the shop program would hold, are made by the tests.
 ''' </summary>
 Public Class SqlServerStandInTests
 
-    Private Shared Function StartCymeRio() As ShopManagement
+    Private Shared ReadOnly Random As New Random()
+    Private ReadOnly Id As Integer = Random.Next(100000, 999999)
+
+    Private Shared Function Start(System As String, DSN As String, Optional Location As String = "") As ShopManagement
         IO.File.Delete(Utilities.AppPath & "config.ini")
-        INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
+        INIHelper.WriteConfig(System, DSN)
+        If Location <> "" Then INIHelper.Write(Utilities.AppPath & "config.ini", "Config", "Location", Location)
         ShopManagement.DisposeInstance()
         Return ShopManagement.Instance
     End Function
+
+    ''' <summary>CymeRio with the vendor's Customer, Vehicle and Appointment tables.</summary>
+    Private Shared Function StartCymeRio() As ShopManagement
+        Dim Shop As ShopManagement = Start("CymeRio Manage", "BOT_CYMERIO")
+        Vendor(Shop, "BOT_CYMERIO", "CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
+        Tables(Shop, "BOT_CYMERIO", "Vehicle (VehicleID int, CustomerID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20), UnitNumber nvarchar(10), License nvarchar(10), Color nvarchar(10), Trans nvarchar(10), Engine nvarchar(10), VIN nvarchar(17))",
+               "Appointment (AppointmentID int, CustomerID int, VehicleID int, JobName nvarchar(50), AppointmentDate datetime, StartTime datetime, EndTime datetime, ServiceCategory nvarchar(20), TimeOfDay nvarchar(10), Deleted bit)")
+        Return Shop
+    End Function
+
+    ''' <summary>MaxxTraxx with the vendor's Customers, InvoiceHeader, Status and Employees tables.</summary>
+    Private Shared Function StartMaxxTraxx() As ShopManagement
+        Dim Shop As ShopManagement = Start("MaxxTraxx", "BOT_MAXXTRAXX")
+        Tables(Shop, "BOT_MAXXTRAXX", "Customers (ID int, FirstName nvarchar(20), LastName nvarchar(20), SortName nvarchar(40))",
+               "InvoiceHeader (ID int, InvNum int, CuID int, StaID int, IsPosted bit, InvoiceDate int)", "[Status] (ID int, [Description] nvarchar(40))", "Employees (ID int, CusID int)")
+        Return Shop
+    End Function
+
+    ''' <summary>Runs the vendor's SQL on the started backend's database (a table that is there already stays).</summary>
+    Private Shared Sub Vendor(Shop As ShopManagement, DSN As String, ParamArray Sql As String())
+        For Each Statement As String In Sql
+            Connection(Shop, DSN).Execute(Statement)
+        Next
+    End Sub
+
+    Private Shared Function Connection(Shop As ShopManagement, DSN As String) As DatabaseConnectionManager
+        Dim Settings As DatabaseConnectionSettings = Shop.GetDatabaseConnectionSettings
+        Settings.DSN = DSN
+        Return New DatabaseConnectionManager(Settings)
+    End Function
+
+    ''' <summary>Makes each vendor table "Name (column type, ...)", or adds the columns it lacks to one another test made.</summary>
+    Private Shared Sub Tables(Shop As ShopManagement, DSN As String, ParamArray Definitions As String())
+        For Each Definition As String In Definitions
+            Dim Name As String = Definition.Substring(0, Definition.IndexOf(" ("))
+            Vendor(Shop, DSN, "CREATE TABLE " & Definition)
+            Dim Held As List(Of String) = Connection(Shop, DSN).FillList("SELECT column_name FROM information_schema.columns WHERE table_name = '" & Name.Trim("["c, "]"c) & "'")
+            Vendor(Shop, DSN, Definition.Substring(Name.Length + 2, Definition.Length - Name.Length - 3).Split(","c).
+                Where(Function(c) Not Held.Contains(c.Trim().Split(" "c)(0).Trim("["c, "]"c, """"c), StringComparer.OrdinalIgnoreCase)).
+                Select(Function(c) "ALTER TABLE " & Name & " ADD " & c).ToArray())
+        Next
+    End Sub
 
     <Fact>
     Public Sub InstanceChecksTablesLoadsSettingsAndPhonesHomeWithoutReseeding()
@@ -29,19 +75,98 @@ Public Class SqlServerStandInTests
     <Fact>
     Public Sub GetCustomersFromPhoneFindsTheCustomerWithThatNumber()
         Dim shop As ShopManagement = StartCymeRio()
-        ' The vendor's own Customer table, as the shop program would hold it.
-        Dim settings As DatabaseConnectionSettings = shop.GetDatabaseConnectionSettings
-        settings.DSN = "BOT_CYMERIO"
-        Dim connection As New DatabaseConnectionManager(settings)
-        connection.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
         Dim digits As String = "555" & New Random().Next(1000000, 9999999).ToString()
         Dim stored As String = "(" & digits.Substring(0, 3) & ") " & digits.Substring(3, 3) & "-" & digits.Substring(6)
-        connection.Execute("INSERT INTO dbo.Customer (NameFirst, NameLast, Zip, Cell) VALUES ('Ada', 'Brake', '12345', '" & stored & "')")
+        Vendor(shop, "BOT_CYMERIO", "INSERT INTO dbo.Customer (NameFirst, NameLast, Zip, Cell) VALUES ('Ada', 'Brake', '12345', '" & stored & "')")
 
         Dim customers As List(Of CustomerItem) = shop.GetCustomersFromPhone(New PhoneNumberItem(digits), False)
 
         Assert.Equal("Ada", Assert.Single(customers).FirstName)
         Assert.Equal("  12345", customers(0).Zip)
+    End Sub
+
+    ' --- The backends' own T-SQL through the stand-in ---
+
+    <Fact>
+    Public Sub CymeRioGetVehiclesReadsTheNumberColumns()
+        Dim Shop As ShopManagement = StartCymeRio()
+        Vendor(Shop, "BOT_CYMERIO", "INSERT INTO Vehicle (VehicleID, CustomerID, [Year], Make) VALUES (" & Id & ", " & Id & ", '2019', 'FORD')")
+        Dim Vehicle As VehicleItem = Assert.Single(Shop.GetVehicles(New VehicleSearchParameters With {.CustomerId = Id.ToString}))
+        Assert.Equal("2019 FORD", Vehicle.Year & " " & Vehicle.Make)
+    End Sub
+
+    <Fact>
+    Public Sub CymeRioGetAppointmentsCountsTheScheduledHours()
+        Dim Shop As ShopManagement = StartCymeRio()
+        Dim Today As String = Date.Today.ToString("yyyy-MM-dd")
+        Vendor(Shop, "BOT_CYMERIO", "INSERT INTO Appointment (AppointmentID, JobName, AppointmentDate, StartTime, EndTime, Deleted) VALUES (" & Id & ", 'BRAKES " & Id & "', '" & Today & "', '" & Today & " 10:00', '" & Today & " 11:30', 0)")
+        Assert.Equal(1.5D, Assert.Single(Shop.GetAppointments(Date.Today, Date.Today).Where(Function(a) a.Note = "BRAKES " & Id)).Hours)
+    End Sub
+
+    <Fact>
+    Public Sub CustomerSearchIgnoresCase()
+        Dim Shop As ShopManagement = StartCymeRio()
+        Vendor(Shop, "BOT_CYMERIO", "INSERT INTO Customer (NameFirst, NameLast) VALUES ('ADA', 'DRUM" & Id & "')")
+        Assert.Equal("ADA", Assert.Single(Shop.GetCustomers("drum" & Id)).FirstName)
+    End Sub
+
+    <Fact>
+    Public Sub ROWriterSqlListsTheWorkInProgress()
+        Dim Shop As ShopManagement = Start("RO Writer SQL (2.x)", "BOT_ROWSQL")
+        Dim Columns As String = "RO_NO int, CUST_NO nvarchar(10), VEH_NO nvarchar(10), MILAGE nvarchar(10), MileageIn nvarchar(10), RODATE datetime, Status nvarchar(1), REC_Status int, COMMENTS nvarchar(50), " &
+            String.Join(", ", "Hours Total Tax DISCOUNTS SUPPLIES NTX_PARTS TAX_PARTS NTX_LABOR TAX_LABOR NTX_SUBLET TAX_SUBLET CRD_CRG CASH ""CHECK"" CREDIT_CRD CHARGE ADVANCE".Split(" "c).Select(Function(c) c & " money"))
+        Tables(Shop, "BOT_ROWSQL", "RO (" & Columns & ")", "ERO (" & Columns & ")", "Customer (CUST_NO nvarchar(10), BNAME nvarchar(40), FNAME nvarchar(20), LNAME nvarchar(20))",
+               "Vehicle (VEH_NO nvarchar(10), [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
+        Vendor(Shop, "BOT_ROWSQL", "INSERT INTO RO (RO_NO, CUST_NO, MILAGE, Status, REC_Status) VALUES (" & Id & ", 'C" & Id & "', '', 'O', 1)")
+        Dim Order As WorkOrderItem = Assert.Single(Shop.GetWorkInProgress().Where(Function(w) w.WorkOrderID = Id.ToString))
+        Assert.Equal("C" & Id, Order.Customer.CustomerID)
+    End Sub
+
+    <Fact>
+    Public Sub VastFindsTheCustomerByPhoneAndTheShop()
+        Dim Location As String = (Id Mod 9000 + 1000).ToString    ' Vast's SharedSettings keep four characters
+        Dim Shop As ShopManagement = Start("Vast", "BOT_VAST", Location)
+        Dim Phone As String = "555" & Id & "1"
+        Tables(Shop, "BOT_VAST", "CUSTOMER (CUSTOMER_NUMBER int, FIRST_NAME nvarchar(20), LAST_NAME nvarchar(20), EMAILADDRESS nvarchar(40), ADDRESS nvarchar(40), CITY nvarchar(20), STATE nvarchar(2), ZIPCODE nvarchar(10), " &
+                   "DAY_AREA_CODE nvarchar(3), DAY_THREE nvarchar(3), DAY_FOUR nvarchar(4), NIGHT_AREA_CODE nvarchar(3), NIGHT_THREE nvarchar(3), NIGHT_FOUR nvarchar(4), OTHER_AREA_CODE nvarchar(3), OTHER_THREE nvarchar(3), OTHER_FOUR nvarchar(4))",
+               "COMPANY (COMPANY_NUMBER nvarchar(10), NAME nvarchar(40), ADDRESS nvarchar(40), CITY nvarchar(20), STATE nvarchar(2), ZIP_CODE nvarchar(10), AREA_CODE nvarchar(3), PHONE_NUMBER nvarchar(3), PHONE_NUMBER2 nvarchar(4))")
+        Vendor(Shop, "BOT_VAST", "INSERT INTO CUSTOMER (CUSTOMER_NUMBER, FIRST_NAME, DAY_AREA_CODE, DAY_THREE, DAY_FOUR) VALUES (" & Id & ", 'ADA', '555', '" & Phone.Substring(3, 3) & "', '" & Phone.Substring(6) & "')",
+               "DELETE FROM COMPANY WHERE COMPANY_NUMBER = '" & Location & "'",
+               "INSERT INTO COMPANY (COMPANY_NUMBER, NAME, ADDRESS, CITY, STATE, ZIP_CODE, AREA_CODE, PHONE_NUMBER, PHONE_NUMBER2) VALUES ('" & Location & "', 'AKRON AUTO', '12 MAIN ST', 'AKRON', 'OH', '44101', '555', '010', '0100')")
+        Dim Customer As CustomerItem = Assert.Single(Shop.GetCustomersFromPhone(New PhoneNumberItem(Phone), False))
+        Assert.Equal("ADA", Customer.FirstName)
+        Assert.Equal(Phone, Shop.GetCustomerPhones(Customer).Single(Function(p) p.PhoneType = "Work").PhoneNumber)
+        Assert.Equal("5550100100", Shop.GetShop().Phone)
+        Assert.Contains(Shop.GetShops(), Function(s) s.LocationID = Location)
+    End Sub
+
+    <Fact>
+    Public Sub MaxxTraxxStatusTrackerListsTheStatusChange()
+        Dim Shop As ShopManagement = StartMaxxTraxx()
+        ' The last row stands for the one the backend's trigger on InvoiceHeader writes on SQL Server.
+        Vendor(Shop, "BOT_MAXXTRAXX", "INSERT INTO [Status] (ID, [Description]) VALUES (" & Id & ", 'WAITING ON PARTS')",
+               "INSERT INTO InvoiceHeader (ID, InvNum, StaID) VALUES (" & Id & ", 7" & Id & ", " & Id & ")",
+               "INSERT INTO BOT_RepairOrderStatus (RepairOrderID, StatusID) VALUES (" & Id & ", " & Id & ")")
+        Dim Status As WorkOrderStatusItem = Assert.Single(Shop.GetStatusTrackerItems().Where(Function(s) s.WorkOrderId = Id.ToString))
+        Assert.Equal("Order #7" & Id & " WAITING ON PARTS", Status.WorkOrderNumber & " " & Status.StatusText)
+    End Sub
+
+    <Fact>
+    Public Sub MaxxTraxxQueuesAReviewRequestForAPostedInvoice()
+        Dim Shop As ShopManagement = StartMaxxTraxx()
+        ' InvoiceDate holds MaxxTraxx's day number, counted from 1800-12-28.
+        Vendor(Shop, "BOT_MAXXTRAXX", "INSERT INTO Customers (ID, SortName) VALUES (" & Id & ", 'CLUTCH, BO')",
+               "INSERT INTO InvoiceHeader (ID, CuID, StaID, IsPosted, InvoiceDate) VALUES (" & Id & ", " & Id & ", -2, 1, " & (Date.Today - New Date(1800, 12, 28)).Days & ")")
+        Shop.InsertTextMessageQueueReviewRequests()
+        Assert.Equal("CLUTCH, BO", Assert.Single(Shop.GetTextMessageQueueItems().Where(Function(q) q.Customer.CustomerID = Id.ToString)).ContactName)
+    End Sub
+
+    <Fact>
+    Public Sub MaxxTraxxTeamChatShowsTheMessage()
+        Dim Shop As ShopManagement = StartMaxxTraxx()
+        Vendor(Shop, "BOT_MAXXTRAXX", "INSERT INTO Customers (ID, FirstName, LastName) VALUES (" & Id & ", 'ADA', 'BRAKE')", "INSERT INTO Employees (ID, CusID) VALUES (" & Id & ", " & Id & ")")
+        Shop.InsertTeamChat(New TeamChatItem(New EmployeeItem(Id.ToString), Nothing, "BAY " & Id & " IS FREE"))
+        Assert.Contains("ADA BRAKE: </b></font><font face='Calibri'  color='#000000'>BAY " & Id & " IS FREE", Shop.GetTeamChat(New EmployeeItem(Id.ToString), Nothing))
     End Sub
 
 End Class
