@@ -86,6 +86,20 @@ Public Class JoinTests
         rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)")
         rows.Parameters.AddWithValue("?", 7) : rows.Parameters.AddWithValue("?", "Brakes")
         database.Execute(rows)
+        ' and its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); tables that other
+        ' tests make too as they make them. No appointments: one would be sent again on every sync (empty CannedJobs).
+        database.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
+        database.Execute("CREATE TABLE dbo.Vehicle (VehicleID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
+        database.Execute("CREATE TABLE dbo.ERC (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType int, CreateDate datetime, [timestamp] datetime, timepromised datetime, ERCStatus nvarchar(10))")
+        database.Execute("CREATE TABLE dbo.ERCHistory (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType nvarchar(3), PostedDate datetime)")
+        database.Execute("DELETE FROM dbo.ERCHistory")
+        database.Execute("DELETE FROM dbo.Appointment")
+        rows = New Data.Odbc.OdbcCommand("DELETE FROM dbo.ERC WHERE ERCID = ?; INSERT INTO dbo.ERC (ERCID, RONumber, MileageIn, MileageOut, ERCType) VALUES (?, ?, ?, ?, ?); " &
+            "INSERT INTO dbo.ERCHistory (ERCID, RONumber, MileageIn, MileageOut, ERCType, PostedDate) SELECT ERCID, RONumber, MileageIn, MileageOut, ?, ? FROM dbo.ERC WHERE ERCID = ?")
+        For Each value As Object In {6001, 6001, "6001", 81200, 81210, 87, "ROI", Today.AddDays(-3), 6001}
+            rows.Parameters.AddWithValue("?", value)
+        Next
+        database.Execute(rows)
 
         Dim sync As New ServiceHistoryApiHelper("KEY-1")
         Assert.True(sync.IsAuthenticated)
@@ -94,6 +108,8 @@ Public Class JoinTests
         Assert.Equal(2, Shop().GetEmployees().Count)
         Assert.Equal(ServiceHistoryUtilities.Serialize(Shop().GetEmployees()), ReadBack(Of EmployeeItem)(sync, ShopManagement.ServiceHistoryObjectType.Employee))
         Assert.Equal(ServiceHistoryUtilities.Serialize(Shop().GetCategoryItems()), ReadBack(Of CategoryItem)(sync, ShopManagement.ServiceHistoryObjectType.Category))
+        Dim order As WorkOrderItem = Shop().GetWorkOrders(Now.AddYears(-10), Now).Single()
+        Assert.Equal(ServiceHistoryUtilities.Serialize({Shop().GetWorkOrder(order)}), ReadBack(Of WorkOrderItem)(sync, ShopManagement.ServiceHistoryObjectType.WorkOrder))    ' as filled for the upload
 
         Dim before As Integer = _server.State.Requests.Count
         sync.UploadHistory()    ' nothing changed: nothing is sent again

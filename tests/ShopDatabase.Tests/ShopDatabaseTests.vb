@@ -52,7 +52,7 @@ Public Class ShopDatabaseTests
         settings.DSN = config.DSN
         Dim connection As New DatabaseConnectionManager(settings)
         Assert.True(connection.IsValidConnection())
-        Assert.Equal(0, connection.FillDataTable("SELECT TOP 1 ERCID FROM ERCHistory").Columns.Count)
+        Assert.Equal(0, connection.FillDataTable("SELECT TOP 1 ERCID FROM NoSuchTable").Columns.Count)
     End Sub
 
 End Class
