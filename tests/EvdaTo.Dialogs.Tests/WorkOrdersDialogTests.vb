@@ -28,10 +28,7 @@ Public Class WorkOrdersDialogTests
         Dim Settings As DatabaseConnectionSettings = ShopManagement.Instance.GetDatabaseConnectionSettings
         Settings.DSN = "BOT_CYMERIO"
         Dim Database As New DatabaseConnectionManager(Settings)
-        ' an existing table stays (Execute drops the error); dbo.Customer as tests/CallerID.Tests makes it
-        Database.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
-        Database.Execute("CREATE TABLE dbo.Vehicle (VehicleID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
-        Database.Execute("CREATE TABLE dbo.ERC (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType int, CreateDate datetime, [timestamp] datetime, timepromised datetime, ERCStatus nvarchar(10))")
+        CymeRioTables.Create(Database)
         Run(Database, "DELETE FROM dbo.ERC WHERE ERCID = ?", 5001)
         Run(Database, "DELETE FROM dbo.Vehicle WHERE VehicleID = ?", 5001)
         Run(Database, "DELETE FROM dbo.Customer WHERE NameLast = ?", "DRUM")

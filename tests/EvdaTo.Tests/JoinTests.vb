@@ -86,11 +86,9 @@ Public Class JoinTests
         rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)")
         rows.Parameters.AddWithValue("?", 7) : rows.Parameters.AddWithValue("?", "Brakes")
         database.Execute(rows)
-        ' and its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); tables that other
-        ' tests make too as they make them. No appointments: one would be sent again on every sync (empty CannedJobs).
-        database.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
-        database.Execute("CREATE TABLE dbo.Vehicle (VehicleID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
-        database.Execute("CREATE TABLE dbo.ERC (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType int, CreateDate datetime, [timestamp] datetime, timepromised datetime, ERCStatus nvarchar(10))")
+        ' and its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); dbo.ERC as every
+        ' test makes it. No appointments: one would be sent again on every sync (empty CannedJobs).
+        CymeRioTables.Create(database)
         database.Execute("CREATE TABLE dbo.ERCHistory (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType nvarchar(3), PostedDate datetime)")
         database.Execute("DELETE FROM dbo.ERCHistory")
         database.Execute("DELETE FROM dbo.Appointment")

@@ -20,7 +20,7 @@ Public Class SqlServerStandInTests
     ''' <summary>CymeRio with the vendor's Customer, Vehicle and Appointment tables.</summary>
     Private Shared Function StartCymeRio() As ShopManagement
         Dim Shop As ShopManagement = Start("CymeRio Manage", "BOT_CYMERIO")
-        Vendor(Shop, "BOT_CYMERIO", "CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
+        CymeRioTables.Create(Connection(Shop, "BOT_CYMERIO"))
         Tables(Shop, "BOT_CYMERIO", "Vehicle (VehicleID int, CustomerID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20), UnitNumber nvarchar(10), License nvarchar(10), Color nvarchar(10), Trans nvarchar(10), Engine nvarchar(10), VIN nvarchar(17))",
                "Appointment (AppointmentID int, CustomerID int, VehicleID int, JobName nvarchar(50), AppointmentDate datetime, StartTime datetime, EndTime datetime, ServiceCategory nvarchar(20), TimeOfDay nvarchar(10), Deleted bit)")
         Return Shop
