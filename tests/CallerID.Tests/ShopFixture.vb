@@ -19,13 +19,10 @@ Friend Module ShopFixture
         INIHelper.WriteConfig("CymeRio Manage", "BOT_CYMERIO")
         Assert.NotNull(ShopManagement.Instance)
         CymeRioTables.Create(Database)
-        Database.Execute("CREATE TABLE dbo.SHOP (NameShop nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Phone nvarchar(20))")
         Run("DELETE FROM dbo.Customer WHERE Phone IN (?, ?) OR Cell IN (?, ?)", "(555) 010-0001", "(555) 010-0002", "(555) 010-0001", "(555) 010-0002")
         AddCustomer("ADA", "BRAKE", "12 Main St", "(555) 010-0001", Nothing)
         AddCustomer("BO", "CLUTCH", "3 Oak Ave", "(555) 010-0002", Nothing)
         AddCustomer("CY", "CLUTCH", "3 Oak Ave", Nothing, "(555) 010-0002")
-        Run("DELETE FROM dbo.SHOP")
-        Run("INSERT INTO dbo.SHOP (NameShop, Address1, City, [State], Zip, Phone) VALUES (?, ?, ?, ?, ?, ?)", "AKRON AUTO CARE", "1 Shop Rd", "Akron", "OH", "44101", "(555) 010-0100")
         _Ready = True
     End Sub
 

@@ -47,7 +47,7 @@ Public Class JoinTests
 
     <Fact>
     Public Sub TextIsSentAsMessageManagerSendsIt()
-        Shop()
+        CymeRioTables.Create(Shop().DatabaseConnection)    ' the shop's phone goes with the text
         Dim text As New List(Of KeyValuePair(Of String, String)) From {Pair("smsnumber", "5550002222"), Pair("key", "k"), Pair("to", "5550003333"), Pair("message", "Your car is ready & washed")}
         Assert.Equal("1", HttpHelper.ExecuteRalroVexApi("sendtextmessage", text, "", ""))
         Assert.Equal("Your car is ready & washed", _server.State.SentTexts.Single().Body)
