@@ -8,6 +8,7 @@ Friend Module CymeRioTables
         Database.Execute("CREATE TABLE dbo.Customer ([CustomerID] [int] IDENTITY(1,1) NOT NULL, NameFirst nvarchar(50), NameLast nvarchar(50), BusName nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Email nvarchar(50), Phone nvarchar(20), BusPhone nvarchar(20), Cell nvarchar(20), Pager nvarchar(20))")
         Database.Execute("CREATE TABLE dbo.Vehicle (VehicleID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
         Database.Execute("CREATE TABLE dbo.ERC (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType int, CreateDate datetime, [timestamp] datetime, timepromised datetime, ERCStatus nvarchar(10))")
+        Database.Execute("CREATE TABLE dbo.Appointment (AppointmentID int, CustomerID int, VehicleID int, JobName nvarchar(50), AppointmentDate datetime, StartTime datetime, EndTime datetime, ServiceCategory nvarchar(20), TimeOfDay nvarchar(10), Deleted bit)")
         Database.Execute("CREATE TABLE dbo.SHOP (NameShop nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Phone nvarchar(20))")
         Database.Execute("DELETE FROM dbo.SHOP")
         Dim Shop As New Data.Odbc.OdbcCommand("INSERT INTO dbo.SHOP (NameShop, Address1, City, [State], Zip, Phone) VALUES (?, ?, ?, ?, ?, ?)")

@@ -566,6 +566,7 @@ Public Class ServiceHistoryApiHelper
                         Else
                             'Clone and clean current value
                             Dim CleanCurrentHistoryItem As T = historyItem.Clone(True)
+                            ServiceHistoryUtilities.SetEmptyChildrenToNull(CleanCurrentHistoryItem)
                             'Compare value with Cache
                             If ServiceHistoryUtilities.IsChanged(CachedItem, CleanCurrentHistoryItem) Then
                                 'Process changes

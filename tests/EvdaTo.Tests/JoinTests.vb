@@ -86,12 +86,17 @@ Public Class JoinTests
         rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)")
         rows.Parameters.AddWithValue("?", 7) : rows.Parameters.AddWithValue("?", "Brakes")
         database.Execute(rows)
-        ' and its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); dbo.ERC as every
-        ' test makes it. No appointments: one would be sent again on every sync (empty CannedJobs).
+        ' its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); dbo.ERC as every
+        ' test makes it; and one coming appointment, with no canned jobs.
         CymeRioTables.Create(database)
         database.Execute("CREATE TABLE dbo.ERCHistory (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType nvarchar(3), PostedDate datetime)")
         database.Execute("DELETE FROM dbo.ERCHistory")
         database.Execute("DELETE FROM dbo.Appointment")
+        rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.Appointment (AppointmentID, JobName, AppointmentDate, StartTime, EndTime, Deleted) VALUES (?, ?, ?, ?, ?, ?)")
+        For Each value As Object In {901, "OIL CHANGE", Today.AddDays(2), Today.AddDays(2).AddHours(9), Today.AddDays(2).AddHours(10), 0}
+            rows.Parameters.AddWithValue("?", value)
+        Next
+        database.Execute(rows)
         rows = New Data.Odbc.OdbcCommand("DELETE FROM dbo.ERC WHERE ERCID = ?; INSERT INTO dbo.ERC (ERCID, RONumber, MileageIn, MileageOut, ERCType) VALUES (?, ?, ?, ?, ?); " &
             "INSERT INTO dbo.ERCHistory (ERCID, RONumber, MileageIn, MileageOut, ERCType, PostedDate) SELECT ERCID, RONumber, MileageIn, MileageOut, ?, ? FROM dbo.ERC WHERE ERCID = ?")
         For Each value As Object In {6001, 6001, "6001", 81200, 81210, 87, "ROI", Today.AddDays(-3), 6001}
@@ -108,6 +113,7 @@ Public Class JoinTests
         Assert.Equal(ServiceHistoryUtilities.Serialize(Shop().GetCategoryItems()), ReadBack(Of CategoryItem)(sync, ShopManagement.ServiceHistoryObjectType.Category))
         Dim order As WorkOrderItem = Shop().GetWorkOrders(Now.AddYears(-10), Now).Single()
         Assert.Equal(ServiceHistoryUtilities.Serialize({Shop().GetWorkOrder(order)}), ReadBack(Of WorkOrderItem)(sync, ShopManagement.ServiceHistoryObjectType.WorkOrder))    ' as filled for the upload
+        Assert.Contains("""OIL CHANGE""", ReadBack(Of AppointmentItem)(sync, ShopManagement.ServiceHistoryObjectType.Appointment))
 
         Dim before As Integer = _server.State.Requests.Count
         sync.UploadHistory()    ' nothing changed: nothing is sent again

@@ -21,8 +21,7 @@ Public Class SqlServerStandInTests
     Private Shared Function StartCymeRio() As ShopManagement
         Dim Shop As ShopManagement = Start("CymeRio Manage", "BOT_CYMERIO")
         CymeRioTables.Create(Connection(Shop, "BOT_CYMERIO"))
-        Tables(Shop, "BOT_CYMERIO", "Vehicle (VehicleID int, CustomerID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20), UnitNumber nvarchar(10), License nvarchar(10), Color nvarchar(10), Trans nvarchar(10), Engine nvarchar(10), VIN nvarchar(17))",
-               "Appointment (AppointmentID int, CustomerID int, VehicleID int, JobName nvarchar(50), AppointmentDate datetime, StartTime datetime, EndTime datetime, ServiceCategory nvarchar(20), TimeOfDay nvarchar(10), Deleted bit)")
+        Tables(Shop, "BOT_CYMERIO", "Vehicle (VehicleID int, CustomerID int, [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20), UnitNumber nvarchar(10), License nvarchar(10), Color nvarchar(10), Trans nvarchar(10), Engine nvarchar(10), VIN nvarchar(17))")
         Return Shop
     End Function
 
