@@ -1,7 +1,7 @@
 ''' <summary>
 ''' CymeRio's own tables, with the columns CymeRio reads, as every test project makes them in the shop database stand-in:
 ''' one shape whichever project runs first. An existing table stays (Execute drops the error). dbo.SHOP holds the one
-''' shop GetShop reads, whose phone the vendor API calls send.
+''' shop GetShop reads, whose phone the vendor API calls send. NewCommand is the command the tests write rows with.
 ''' </summary>
 Friend Module CymeRioTables
     Friend Sub Create(Database As EvdaTo.DatabaseConnectionManager)
@@ -11,10 +11,16 @@ Friend Module CymeRioTables
         Database.Execute("CREATE TABLE dbo.Appointment (AppointmentID int, CustomerID int, VehicleID int, JobName nvarchar(50), AppointmentDate datetime, StartTime datetime, EndTime datetime, ServiceCategory nvarchar(20), TimeOfDay nvarchar(10), Deleted bit)")
         Database.Execute("CREATE TABLE dbo.SHOP (NameShop nvarchar(50), Address1 nvarchar(50), City nvarchar(50), [State] nvarchar(2), Zip nvarchar(10), Phone nvarchar(20))")
         Database.Execute("DELETE FROM dbo.SHOP")
-        Dim Shop As New Data.Odbc.OdbcCommand("INSERT INTO dbo.SHOP (NameShop, Address1, City, [State], Zip, Phone) VALUES (?, ?, ?, ?, ?, ?)")
-        For Each Value As String In {"AKRON AUTO CARE", "1 Shop Rd", "Akron", "OH", "44101", "(555) 010-0100"}
-            Shop.Parameters.AddWithValue("?", Value)
-        Next
-        Database.Execute(Shop)
+        Database.Execute(NewCommand("INSERT INTO dbo.SHOP (NameShop, Address1, City, [State], Zip, Phone) VALUES (?, ?, ?, ?, ?, ?)",
+                                    "AKRON AUTO CARE", "1 Shop Rd", "Akron", "OH", "44101", "(555) 010-0100"))
     End Sub
+
+    ''' <summary>The command for Sql with one "?" parameter per value (Nothing as NULL).</summary>
+    Friend Function NewCommand(Sql As String, ParamArray Values As Object()) As Data.Odbc.OdbcCommand
+        Dim Command As New Data.Odbc.OdbcCommand(Sql)
+        For Each Value As Object In Values
+            Command.Parameters.AddWithValue("?", If(Value, DBNull.Value))
+        Next
+        Return Command
+    End Function
 End Module

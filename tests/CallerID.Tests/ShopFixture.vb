@@ -1,5 +1,4 @@
 Imports System.Data
-Imports System.Data.Odbc
 Imports System.Windows.Forms
 Imports EvdaTo
 
@@ -38,14 +37,6 @@ Friend Module ShopFixture
         Run("INSERT INTO dbo.Customer (NameFirst, NameLast, Address1, City, [State], Zip, Email, Phone, Cell) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?)",
             First, Last, Address, "Akron", "OH", "44101", "", Phone, Cell)
     End Sub
-
-    Private Function NewCommand(Sql As String, ParamArray Values As Object()) As OdbcCommand
-        Dim Command As New OdbcCommand(Sql)
-        For Each Value As Object In Values
-            Command.Parameters.AddWithValue("?", If(Value, DBNull.Value))
-        Next
-        Return Command
-    End Function
 
     Private Sub Run(Sql As String, ParamArray Values As Object())
         Database.Execute(NewCommand(Sql, Values))

@@ -1,4 +1,3 @@
-Imports System.Data.Odbc
 Imports System.Windows.Forms
 Imports EvdaTo
 
@@ -15,11 +14,7 @@ Public Class WorkOrdersDialogTests
     End Sub
 
     Private Shared Sub Run(Database As DatabaseConnectionManager, Sql As String, ParamArray Values As Object())
-        Dim Command As New OdbcCommand(Sql)
-        For Each Value As Object In Values
-            Command.Parameters.AddWithValue("?", Value)
-        Next
-        Database.Execute(Command)
+        Database.Execute(NewCommand(Sql, Values))
     End Sub
 
     <Fact>

@@ -80,29 +80,19 @@ Public Class JoinTests
         database.Execute("CREATE TABLE dbo.ServiceCategory (ServiceCategoryId int, Name nvarchar(50))")
         database.Execute("DELETE FROM dbo.Employee")
         database.Execute("DELETE FROM dbo.ServiceCategory")
-        Dim rows As New Data.Odbc.OdbcCommand("INSERT INTO dbo.Employee (EmployeeID, Name) VALUES (?, ?), (?, ?)")
-        rows.Parameters.AddWithValue("?", 1) : rows.Parameters.AddWithValue("?", "ADA BRAKE") : rows.Parameters.AddWithValue("?", 2) : rows.Parameters.AddWithValue("?", "BO CLUTCH")
-        database.Execute(rows)
-        rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)")
-        rows.Parameters.AddWithValue("?", 7) : rows.Parameters.AddWithValue("?", "Brakes")
-        database.Execute(rows)
+        database.Execute(NewCommand("INSERT INTO dbo.Employee (EmployeeID, Name) VALUES (?, ?), (?, ?)", 1, "ADA BRAKE", 2, "BO CLUTCH"))
+        database.Execute(NewCommand("INSERT INTO dbo.ServiceCategory (ServiceCategoryId, Name) VALUES (?, ?)", 7, "Brakes"))
         ' its work orders: an invoice, posted (dbo.ERCHistory) and as GetWorkOrder reads it (dbo.ERC); dbo.ERC as every
         ' test makes it; and one coming appointment, with no canned jobs.
         CymeRioTables.Create(database)
         database.Execute("CREATE TABLE dbo.ERCHistory (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType nvarchar(3), PostedDate datetime)")
         database.Execute("DELETE FROM dbo.ERCHistory")
         database.Execute("DELETE FROM dbo.Appointment")
-        rows = New Data.Odbc.OdbcCommand("INSERT INTO dbo.Appointment (AppointmentID, JobName, AppointmentDate, StartTime, EndTime, Deleted) VALUES (?, ?, ?, ?, ?, ?)")
-        For Each value As Object In {901, "OIL CHANGE", Today.AddDays(2), Today.AddDays(2).AddHours(9), Today.AddDays(2).AddHours(10), 0}
-            rows.Parameters.AddWithValue("?", value)
-        Next
-        database.Execute(rows)
-        rows = New Data.Odbc.OdbcCommand("DELETE FROM dbo.ERC WHERE ERCID = ?; INSERT INTO dbo.ERC (ERCID, RONumber, MileageIn, MileageOut, ERCType) VALUES (?, ?, ?, ?, ?); " &
-            "INSERT INTO dbo.ERCHistory (ERCID, RONumber, MileageIn, MileageOut, ERCType, PostedDate) SELECT ERCID, RONumber, MileageIn, MileageOut, ?, ? FROM dbo.ERC WHERE ERCID = ?")
-        For Each value As Object In {6001, 6001, "6001", 81200, 81210, 87, "ROI", Today.AddDays(-3), 6001}
-            rows.Parameters.AddWithValue("?", value)
-        Next
-        database.Execute(rows)
+        database.Execute(NewCommand("INSERT INTO dbo.Appointment (AppointmentID, JobName, AppointmentDate, StartTime, EndTime, Deleted) VALUES (?, ?, ?, ?, ?, ?)",
+                                    901, "OIL CHANGE", Today.AddDays(2), Today.AddDays(2).AddHours(9), Today.AddDays(2).AddHours(10), 0))
+        database.Execute(NewCommand("DELETE FROM dbo.ERC WHERE ERCID = ?; INSERT INTO dbo.ERC (ERCID, RONumber, MileageIn, MileageOut, ERCType) VALUES (?, ?, ?, ?, ?); " &
+            "INSERT INTO dbo.ERCHistory (ERCID, RONumber, MileageIn, MileageOut, ERCType, PostedDate) SELECT ERCID, RONumber, MileageIn, MileageOut, ?, ? FROM dbo.ERC WHERE ERCID = ?",
+            6001, 6001, "6001", 81200, 81210, 87, "ROI", Today.AddDays(-3), 6001))
 
         Dim sync As New ServiceHistoryApiHelper("KEY-1")
         Assert.True(sync.IsAuthenticated)
