@@ -84,13 +84,13 @@ Public Class AppointmentItem
     ''' Two items are equal when they have the same type and ID, whatever their other fields hold.
     ''' DetailEquals compares the full JSON instead.
     ''' </summary>
-    Public Overrides Function Equals(ServiceHistoryItem As Object) As Boolean
+    Public Overrides Function Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
         If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
             Return False
         End If
         Return ServiceHistoryItem.GetServiceHistoryId = Me.GetServiceHistoryId
     End Function
-    Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean
+    Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
             Return False
         End If
