@@ -634,7 +634,7 @@ Public Class BayIQHelper
 
             If Post.Results <> String.Empty Then
 
-                Dim JObject As JObject = JObject.Parse(Post.Results)
+                Dim JObject As JObject = TryCast(JToken.Parse(Post.Results), JObject)
 
                 If JObject IsNot Nothing Then
 
@@ -779,6 +779,7 @@ Public Class BayIQHelper
         End If
 
         Dim ExportCount As Integer = 0
+        Dim FailedCount As Integer = 0
 
         Dim WorkOrderItemList = ShopManagement.Instance.GetWorkOrders(StartDate, EndDate)
 
@@ -815,8 +816,8 @@ Public Class BayIQHelper
                     ' the loop, and ExportCount counts attempts, not accepted imports.
                     Dim Response = ProcessResponse(MakeRequest(ImportData, Actions.import))
 
-                    If Response IsNot Nothing Then
-
+                    If Response IsNot Nothing AndAlso Not Response.IsSuccess Then
+                        FailedCount += 1
                     End If
 
                     ExportCount += 1
@@ -825,6 +826,10 @@ Public Class BayIQHelper
 
             Next
 
+        End If
+
+        If FailedCount > 0 Then
+            Dialogs.ShowMessageBox(FailedCount & " work order(s) could not be exported.", "Report Pro")
         End If
 
     End Sub
