@@ -37,13 +37,13 @@ Public Class CategoryItem
     ''' Same type and ID counts as equal even if the Category text differs. DetailEquals compares
     ''' the full serialized content.
     ''' </summary>
-    Public Overrides Function Equals(ServiceHistoryItem As Object) As Boolean
+    Public Overrides Function Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
         If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
             Return False
         End If
         Return ServiceHistoryItem.GetServiceHistoryId = Me.GetServiceHistoryId
     End Function
-    Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean
+    Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
             Return False
         End If
