@@ -45,12 +45,12 @@ Public Class ColorHelper
         Dim hi As Integer = Convert.ToInt32(Math.Floor(InputHSV.Hue / 60)) Mod 6
         Dim f As Double = InputHSV.Hue / 60 - Math.Floor(InputHSV.Hue / 60)
 
-        InputHSV.Value = InputHSV.Value * 255
+        Dim scaledValue As Double = InputHSV.Value * 255
         ' Convert.ToInt32 rounds to the nearest whole number rather than truncating.
-        Dim v As Integer = Convert.ToInt32(InputHSV.Value)
-        Dim p As Integer = Convert.ToInt32(InputHSV.Value * (1 - InputHSV.Saturation))
-        Dim q As Integer = Convert.ToInt32(InputHSV.Value * (1 - f * InputHSV.Saturation))
-        Dim t As Integer = Convert.ToInt32(InputHSV.Value * (1 - (1 - f) * InputHSV.Saturation))
+        Dim v As Integer = Convert.ToInt32(scaledValue)
+        Dim p As Integer = Convert.ToInt32(scaledValue * (1 - InputHSV.Saturation))
+        Dim q As Integer = Convert.ToInt32(scaledValue * (1 - f * InputHSV.Saturation))
+        Dim t As Integer = Convert.ToInt32(scaledValue * (1 - (1 - f) * InputHSV.Saturation))
 
         If hi = 0 Then
             Return System.Drawing.Color.FromArgb(255, v, t, p)
