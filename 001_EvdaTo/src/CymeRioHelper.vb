@@ -669,11 +669,11 @@ Public Class CymeRioHelper
 
                 ' If both raw content and an article are present, the article wins because it is
                 ' assigned second.
-                If _embedded.data.content IsNot Nothing Then
+                If _embedded.data IsNot Nothing AndAlso _embedded.data.content IsNot Nothing Then
                     ret.Content = StyleHtml(_embedded.data.content)
                 End If
 
-                If _embedded.data.article IsNot Nothing Then
+                If _embedded.data IsNot Nothing AndAlso _embedded.data.article IsNot Nothing Then
                     ret.Content = StyleHtml(_embedded.data.article.content)
                     ret.Name = _embedded.data.article.title
                 End If
@@ -1301,6 +1301,8 @@ Public Class CymeRioHelper
                     End If
                 End If
                 If Veh IsNot Nothing Then
+                    _Specifications = Nothing
+                    _ServiceReminderIndicators = Nothing
                     _Vehicle = Veh
                     ret = True
                 End If
@@ -1399,6 +1401,7 @@ Public Class CymeRioHelper
                 position = Html.IndexOf(strLead, position)
                 Dim strHref As String = ParseHelper.GetStringBetween(Html, strLead, strEnd, position)
                 If strHref <> String.Empty Then
+                    position = position + strLead.Length
                     If strHref.StartsWith("/ADAG") Then
                         Dim StartURL As String = "https://my.cymerio.com" & strHref
                         Dim Directory As String = FileHelper.GetTempDirectory("CymeRioImageCache")
@@ -1453,7 +1456,7 @@ Public Class CymeRioHelper
     End Function
 
     ''' <summary>
-    ''' Cached per vehicle and cleared by GetFirstVehicle.
+    ''' Cached per vehicle and cleared by GetFirstVehicle and SetVehicle.
     ''' </summary>
     Private _Specifications As List(Of CymeRioResult)
 
