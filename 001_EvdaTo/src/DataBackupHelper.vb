@@ -27,9 +27,10 @@ Public Class DataBackupHelper
                 Dim Folder = AppPath() & "Backup\"
                 If Not Directory.Exists(Folder) Then Directory.CreateDirectory(Folder)
 
-                ' The file is named by weekday, for example "Monday.txt". Because AppendToFile is
-                ' set, a run adds to an existing file of the same name rather than replacing it.
+                ' The file is named by weekday, for example "Monday.txt". An existing file of the
+                ' same name is removed first, and AppendToFile lets each table add to the new file.
                 Dim Filename = DateTime.Today.DayOfWeek.ToString() + ".txt"
+                If File.Exists(Folder & Filename) Then File.Delete(Folder & Filename)
 
                 Dim sb As New StringBuilder
 
