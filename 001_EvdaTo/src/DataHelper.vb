@@ -10,7 +10,9 @@ Public Class DataHelper
         Dim sb As New System.Text.StringBuilder
 
         For i = 0 To Table.Columns.Count - 1
-            sb.Append(Qualifier & Table.Columns(i).ColumnName & Qualifier)
+            Dim c As String = Table.Columns(i).ColumnName
+            If Not String.IsNullOrEmpty(Qualifier) Then c = c.Replace(Qualifier, Qualifier & Qualifier)
+            sb.Append(Qualifier & c & Qualifier)
             sb.Append(If(i = Table.Columns.Count - 1, Environment.NewLine, Delimiter))
         Next
 
@@ -22,6 +24,7 @@ Public Class DataHelper
                     ' Only CR LF pairs become a space, so a lone LF or CR stays in the value.
                     t = t.Replace(vbNewLine, " ")
                 End If
+                If Not String.IsNullOrEmpty(Qualifier) Then t = t.Replace(Qualifier, Qualifier & Qualifier)
                 sb.Append(Qualifier & t & Qualifier)
                 sb.Append(If(i = Table.Columns.Count - 1, Environment.NewLine, Delimiter))
             Next
