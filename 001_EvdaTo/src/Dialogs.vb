@@ -89,7 +89,7 @@ Public Class Dialogs
     End Function
 
     Public Shared Sub HideLoadingDialog(frm As LoadingForm)
-        frm.Hide()
+        frm.Close()
     End Sub
 
     Public Shared Sub ShowToastNotification(Parent As Control, Description As String)
