@@ -94,7 +94,7 @@ Public Class EngineItem
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
         Return ServiceHistoryUtilities.CloneServiceHistory(Me, IsPopulated)
     End Function
-    Public Function toKeyValuePair() As KeyValuePair(Of String, String)
+    Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' Key and value are both the id as text, e.g. 42 gives ("42", "42").
         Dim KVP As New KeyValuePair(Of String, String)(EngineId, EngineId)
         Return KVP
