@@ -132,9 +132,19 @@ Public Class FileHelper
             Dim iconHandle = SafeNativeMethods.ExtractAssociatedIconA(New HandleRef(Nothing, IntPtr.Zero), buf, index) ' Returns nothing if index is invalid
             ' A zero handle means no icon, and Nothing is returned.
             If iconHandle <> IntPtr.Zero Then
-                Return System.Drawing.Icon.FromHandle(iconHandle)
+                Try
+                    Using ico = System.Drawing.Icon.FromHandle(iconHandle)
+                        Return CType(ico.Clone(), Icon)
+                    End Using
+                Finally
+                    DestroyIcon(iconHandle)
+                End Try
             End If
         End If
         Return Nothing
+    End Function
+
+    <DllImport("user32.dll", SetLastError:=True)>
+    Private Shared Function DestroyIcon(hIcon As IntPtr) As <MarshalAs(UnmanagedType.Bool)> Boolean
     End Function
 End Class
