@@ -62,10 +62,11 @@ Public Class HttpHelper
     End Function
 
     ''' <summary>
-    ''' InputBox returns an empty string on cancel, and the session is still opened.
+    ''' InputBox returns an empty string on cancel, and no session is opened then.
     ''' </summary>
     Public Shared Sub OpenSupportTicket(ModuleName As String)
         Dim Description As String = InputBox("Please enter a description of your request", ModuleName)
+        If Description = String.Empty Then Exit Sub
         OpenSupportTicket(ModuleName, Description)
     End Sub
 
@@ -132,8 +133,8 @@ Public Class HttpHelper
                 Parameters.ProductKey = ProductKeyHelper.GetProductKey()
             End If
 
-            ' The list is the caller's own reference when it comes through the list overload, so
-            ' the caller sees these additions.
+            ' The list overload passes a copy of the caller's list, so the caller does not see
+            ' these additions.
             Parameters.AdditionalParametersList.Add(New Generic.KeyValuePair(Of String, String)("ShopPhone", Parameters.ShopPhone))
             Parameters.AdditionalParametersList.Add(New Generic.KeyValuePair(Of String, String)("ProductKey", Parameters.ProductKey))
             ' Formatted with the current culture, so the text varies by machine settings.
@@ -181,7 +182,7 @@ Public Class HttpHelper
     End Function
 
     Public Shared Function ExecuteRalroVexApi(RequestType As String, AdditionalParameters As List(Of KeyValuePair(Of String, String)), Optional ShopPhone As String = "", Optional ProductKey As String = "") As String
-        Return ExecuteRalroVexApi(New RalroVexApiParameters With {.RequestType = RequestType, .AdditionalParametersList = AdditionalParameters, .ShopPhone = ShopPhone, .ProductKey = ProductKey})
+        Return ExecuteRalroVexApi(New RalroVexApiParameters With {.RequestType = RequestType, .AdditionalParametersList = New List(Of KeyValuePair(Of String, String))(AdditionalParameters), .ShopPhone = ShopPhone, .ProductKey = ProductKey})
     End Function
 
     ''' <summary>
@@ -193,7 +194,8 @@ Public Class HttpHelper
     End Sub
 
     Public Shared Sub ExecuteRalroVexApiAsync(RequestType As String, AdditionalParameters As List(Of KeyValuePair(Of String, String)))
-        Dim thread As System.Threading.Thread = New System.Threading.Thread(Sub() ExecuteRalroVexApi(RequestType, AdditionalParameters))
+        Dim ParametersCopy As New List(Of KeyValuePair(Of String, String))(AdditionalParameters)
+        Dim thread As System.Threading.Thread = New System.Threading.Thread(Sub() ExecuteRalroVexApi(RequestType, ParametersCopy))
         thread.Start()
     End Sub
 
