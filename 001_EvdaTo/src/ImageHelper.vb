@@ -123,7 +123,9 @@ Public Class ImageHelper
 
             Try
                 Dim request As String = "<?xml version=""1.0"" encoding=""utf-8""?><root><shopphone>{0}</shopphone><itemid>0</itemid><type>3</type><image>{1}</image></root>"
-                request = String.Format(request, ShopManagement.Instance.GetShop.Phone, ImageToString(ResizeImage(Image.FromFile(LogoPath), 200, 100)))
+                Using loaded As Image = Image.FromFile(LogoPath), resized As Image = ResizeImage(loaded, 200, 100)
+                    request = String.Format(request, ShopManagement.Instance.GetShop.Phone, ImageToString(resized))
+                End Using
 
                 Dim items As New List(Of KeyValuePair(Of String, String))
                 items.Add(New KeyValuePair(Of String, String)("request", "imageupload"))
@@ -209,9 +211,13 @@ Public Class ImageHelper
         Dim rawimg As New MemoryStream(imgarray) 'memorystream used to hold image's data from serialized array
         Dim rimg As Image
         If ImageText = String.Empty Then
-            rimg = New Bitmap(New Bitmap(16, 16), ImageSize)
+            Using src As New Bitmap(16, 16)
+                rimg = New Bitmap(src, ImageSize)
+            End Using
         Else
-            rimg = New Bitmap(Bitmap.FromStream(rawimg), ImageSize)
+            Using src As Image = Bitmap.FromStream(rawimg)
+                rimg = New Bitmap(src, ImageSize)
+            End Using
         End If
 
         Return rimg
@@ -271,7 +277,10 @@ Public Class ImageHelper
 
     Public Shared Function SafeImageFromFile(path As String) As Image
         Using fs As New FileStream(path, FileMode.Open, FileAccess.Read)
-            Dim img As Image = Image.FromStream(fs)
+            Dim ms As New MemoryStream()
+            fs.CopyTo(ms)
+            ms.Position = 0
+            Dim img As Image = Image.FromStream(ms)
             Return img
         End Using
     End Function
