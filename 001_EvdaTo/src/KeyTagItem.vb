@@ -35,7 +35,7 @@ Public Class KeyTagItem
         Try
             Dim json As Newtonsoft.Json.Linq.JObject = JObject.Parse(JsonText)
             Customer = json("Customer")
-            Vehicle = json("Vehicle")
+            Vehicle = json("VehicleYMM")
             VIN = json("VIN")
             License = json("License")
             Other = json("Other")
