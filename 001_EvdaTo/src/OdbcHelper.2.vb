@@ -47,7 +47,7 @@ Public Class OdbcHelper
 
             If IO.File.Exists(FireBirdPath) Then
                 Try
-                    Shell("""" & FireBirdPath & """", AppWinStyle.NormalFocus, False)
+                    Shell("""" & FireBirdPath & """", AppWinStyle.NormalFocus, True)
                 Catch
                     ShowMessageBox("ERROR: Cannot launch the required firebird_odbc.exe installation, please run it manually before proceeding.")
                 End Try
