@@ -30,7 +30,7 @@ Public Class OdbcHelper
                 wd.Close()
             End If
             If IO.File.Exists(FireBirdODBC) Then
-                Try : Shell("""" & FireBirdODBC & """", AppWinStyle.NormalFocus) : Catch : Dialogs.ShowMessageBox("ERROR: Cannot launch the required firebird_odbc.exe installation, please run it manually before proceeding.") : End Try
+                Try : Shell("""" & FireBirdODBC & """", AppWinStyle.NormalFocus, True) : Catch : Dialogs.ShowMessageBox("ERROR: Cannot launch the required firebird_odbc.exe installation, please run it manually before proceeding.") : End Try
             End If
         End If
 
