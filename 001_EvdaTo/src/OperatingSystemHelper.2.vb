@@ -116,6 +116,7 @@ Public Class OperatingSystemHelper
             Dim CurrentProcess As Process = Process.GetCurrentProcess
 
             For Each ProcessName As Process In Process.GetProcesses()
+                Try
                 If ProcessName.ProcessName = CurrentProcess.ProcessName Then
                     If ProcessName.Id <> CurrentProcess.Id Then
                         ProcessName.Kill()
@@ -130,6 +131,9 @@ Public Class OperatingSystemHelper
                         Attempts += 0
                     End If
                 End If
+                Catch exKill As Exception
+                    WriteLog("Kill Error: " & exKill.Message)
+                End Try
             Next
         Catch ex As Exception
         End Try
@@ -248,6 +252,7 @@ Public Class OperatingSystemHelper
             End If
 
             Result.Sort()
+            key.Close()
         End If
 
         Return Result
