@@ -69,9 +69,11 @@ Public Class OperatingSystemHelper
             For Each p As Process In Process.GetProcesses
                 If p.ProcessName = CurrentProcess.ProcessName Then
                     If Not p.Id = CurrentProcess.Id Then
-                        p.Kill()
-                        p.WaitForExit(5000)
-                        Dim i As Integer = 0 : Do : p.Refresh() : i += 1 : Threading.Thread.Sleep(10) : Loop Until p.HasExited Or i > 500
+                        Try
+                            p.Kill()
+                            p.WaitForExit(5000)
+                            Dim i As Integer = 0 : Do : p.Refresh() : i += 1 : Threading.Thread.Sleep(10) : Loop Until p.HasExited Or i > 500
+                        Catch : End Try
                     End If
                 End If
             Next
@@ -141,7 +143,7 @@ Public Class OperatingSystemHelper
     Public Shared Function GetUsers(ByVal IncludeGuestAccount As Boolean) As List(Of String)
         Dim Result As New List(Of String)
         Dim keyLocation As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion\ProfileList"
-        Dim RegKey_ProfileList As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(keyLocation)
+        Using RegKey_ProfileList As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(keyLocation)
         If RegKey_ProfileList IsNot Nothing Then
             Dim subkeyNames() As String = RegKey_ProfileList.GetSubKeyNames()
             For Each skName As String In subkeyNames
@@ -156,6 +158,7 @@ Public Class OperatingSystemHelper
             Else : Result.Remove("Guest") : End If
             Result.Sort()
         End If
+        End Using
         Return Result
     End Function
     Public Shared Function IsAdministrator() As Boolean
