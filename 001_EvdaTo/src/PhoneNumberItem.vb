@@ -247,7 +247,7 @@ Public Class PhoneNumberLabelItem
         Return Description
     End Function
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Return True
+        Return String.Empty
     End Function
     Public Overloads Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Not Me.GetType Is ServiceHistoryItem.GetType Then
