@@ -32,7 +32,7 @@ Public Class RecommendationItem
         If ServiceHistoryItem Is Nothing OrElse Not Me.GetType() Is ServiceHistoryItem.GetType() Then Return False
         Dim Recommendation As RecommendationItem = TryCast(ServiceHistoryItem, RecommendationItem)
         If Recommendation Is Nothing Then Return False
-        Return (Recommendation.Vehicle.GetServiceHistoryId & "|" & Recommendation.GetServiceHistoryId = Vehicle.GetServiceHistoryId & "|" & GetServiceHistoryId)
+        Return (Recommendation.Vehicle?.GetServiceHistoryId & "|" & Recommendation.GetServiceHistoryId = Vehicle?.GetServiceHistoryId & "|" & GetServiceHistoryId)
     End Function
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Not Me.GetType() Is ServiceHistoryItem.GetType() Then Return False
