@@ -35,6 +35,8 @@ Public Class RecurringBackgroundWorker
         If currentTime > scheduleTime Then
             scheduleTime = scheduleTime.AddDays(1)
         End If
+        _DelayedStartTimer.Enabled = False
+        _DelayedStartTimer.Dispose()
         _DelayedStartTimer = New System.Windows.Forms.Timer
 
         AddHandler _DelayedStartTimer.Tick, Sub()
