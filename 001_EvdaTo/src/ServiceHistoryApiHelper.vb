@@ -55,7 +55,8 @@ Public Class ServiceHistoryApiHelper
                                                     ev.ErrorContext.Handled = True
                                                 End Sub)
                     Dim serializer = JsonSerializer.Create(serializerSettings)
-                    ServiceHistoryList = serializer.Deserialize(cacheReader, ServiceHistoryList.GetType)
+                    Dim LoadedList = serializer.Deserialize(cacheReader, ServiceHistoryList.GetType)
+                    If LoadedList IsNot Nothing Then ServiceHistoryList = LoadedList
                 End Using
             End If
         End Sub
@@ -84,6 +85,7 @@ Public Class ServiceHistoryApiHelper
                             End If
                         Next
                         If Not FoundInCurrentCache Then
+                            _IsSaveNeeded = True
                             CurrentCacheList.Add(ServiceHistoryToCacheList(x))
                         End If
                     Next
@@ -436,7 +438,8 @@ Public Class ServiceHistoryApiHelper
                    .Data = ServiceHistoryUtilities.Serialize(PostData)
                 }
 
-        Return CType(MakeApiRequest(requestData), IEnumerable(Of T))
+        Dim requestResults As WebRequestHelper.RequestResponse = MakeApiRequest(requestData)
+        Return JsonConvert.DeserializeObject(Of List(Of T))(requestResults.Response, ServiceHistoryUtilities.GetJsonSettings())
     End Function
 
     Public Function MakeServiceHistoryGetRequest(ObjectType As ShopManagement.ServiceHistoryObjectType, QueryStringParameters As List(Of KeyValuePair(Of String, String))) As WebRequestHelper.RequestResponse
