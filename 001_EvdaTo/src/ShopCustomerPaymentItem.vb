@@ -87,7 +87,7 @@
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
-        Return ServiceHistoryUtilities.CloneServiceHistory(Of EmployeeItem)(Me, IsPopulated)
+        Return ServiceHistoryUtilities.CloneServiceHistory(Of ShopCustomerPaymentItem)(Me, IsPopulated)
     End Function
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
