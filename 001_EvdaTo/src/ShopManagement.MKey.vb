@@ -28,7 +28,7 @@ Partial Public Class ShopManagementMKey
         sql += "		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sql += "		isNull(cus.Cust_FName, '') AS FirstName, "
         sql += "		isNull(cus.Cust_LName, '') AS LastName, "
-        sql += "		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sql += "		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sql += "		isNull(veh.Make, '') AS VehicleMake, "
         sql += "		isNull(veh.Model, '') AS VehicleModel, "
         sql += "		wo.rec_date AS OrderDate, "
@@ -68,7 +68,7 @@ Partial Public Class ShopManagementMKey
         sql += "         		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sql += "         		isNull(cus.Cust_FName, '') AS FirstName, "
         sql += "         		isNull(cus.Cust_LName, '') AS LastName, "
-        sql += "         		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sql += "         		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sql += "         		isNull(veh.Make, '') AS VehicleMake, "
         sql += "         		isNull(veh.Model, '') AS VehicleModel, "
         sql += "         		wo.rec_date AS OrderDate, "
@@ -105,7 +105,7 @@ Partial Public Class ShopManagementMKey
         sql += "         		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sql += "         		isNull(cus.Cust_FName, '') AS FirstName, "
         sql += "         		isNull(cus.Cust_LName, '') AS LastName, "
-        sql += "         		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sql += "         		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sql += "         		isNull(veh.Make, '') AS VehicleMake, "
         sql += "         		isNull(veh.Model, '') AS VehicleModel, "
         ' Unlike the other two overloads, OrderDate here is the closing date, which matches
@@ -120,9 +120,8 @@ Partial Public Class ShopManagementMKey
         sql += "         		ON wo.CUST_ID = cus.Cust_ID "
         sql += "         		INNER JOIN Vehicle veh "
         sql += "         		ON wo.Vehicle_ID = veh.Vehicle_ID "
-        ' Both ends are inclusive to the minute: from midnight on StartDate to 23:59:00 on
-        ' EndDate. A close_date of 23:59:30 on EndDate falls outside the range.
-        sql += "         WHERE  wo.close_date >= '{0} 0:0' AND wo.close_date <= '{1} 23:59'      "
+        ' From midnight on StartDate up to, but not including, midnight after EndDate.
+        sql += "         WHERE  wo.close_date >= '{0} 0:0' AND wo.close_date < DATEADD(day, 1, '{1}')      "
         sql += "         ORDER BY wo.ID DESC "
 
         ' Only the date part of each argument is used; the format drops any time of day.
@@ -245,7 +244,7 @@ Partial Public Class ShopManagementMKey
                      "                          dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN" & _
                      "                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN" & _
                      "                          dbo.LineClass ON dbo.BOT_MPI_Point.CategoryID = dbo.LineClass.ID" & _
-                     " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'" & _
+                     " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_Point.IsDeleted, 0) = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'" & _
         " ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
         ' {0} is the shop phone from GetShop and {1} is the template header ID.
@@ -286,10 +285,9 @@ Partial Public Class ShopManagementMKey
         sql += "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         sql += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
         ' The loop below starts a new group whenever MPIGroupID changes, so one group's rows
-        ' must be adjacent. Sorting by group SequenceNo gives that only while sibling groups
-        ' have different sequence numbers. With a tie the rows can interleave, and the same
-        ' group is added twice.
-        sql += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        ' must be adjacent. Sorting by group SequenceNo and then MPIGroupID gives that even
+        ' when sibling groups share a sequence number.
+        sql += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         ' This placeholder is never added to the list. The first row replaces it as long as
         ' that row's MPIGroupID differs from the placeholder's.
