@@ -47,7 +47,7 @@ Partial Public Class ShopManagementMitchellSE
                          INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
                          SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL
                          FROM SM.BOT_Mobile_MPI_Header
-                         WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL
+                         WHERE CustID = @CustomerID
                          
                          INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
                          SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection
