@@ -168,8 +168,8 @@ Partial Public Class ShopManagementMKey
 				Inspection.Odometer = .Item("Odometer")
 				Inspection.DateTimeStamp = .Item("DateTimeStamp")
 				Inspection.OrderTotalBeforeInspection = Utilities.CheckDbNull(.Item("OrderTotalBeforeInspection"), 0)
-				Inspection.Title = .Item("ReportTitle")
-				Inspection.Status = .Item("InspectionStatus")
+				Inspection.Title = Utilities.CheckDbNull(.Item("ReportTitle"), String.Empty)
+				Inspection.Status = Utilities.CheckDbNull(.Item("InspectionStatus"), String.Empty)
 				Inspection.StartDateTime = Utilities.CheckDbNull(.Item("StartDateTime"), Nothing)
 				Inspection.EndDateTime = Utilities.CheckDbNull(.Item("EndDateTime"), Nothing)
 				Inspection.OrderRevisionID = Utilities.CheckDbNull(.Item("OrderRevisionID"), String.Empty)
@@ -187,7 +187,7 @@ Partial Public Class ShopManagementMKey
 		sSQL &= "                              BOT_Mobile_MPI_Header.YellowTotal, BOT_Mobile_MPI_Header.RedTotal, BOT_Mobile_MPI_Header.NoneTotal, ISNULL(BOT_Mobile_MPI_Header.Technician, '') AS Technician,"
 		sSQL &= "                              ISNULL(BOT_Mobile_MPI_Header.ReportTitle, '') AS ReportTitle, ISNULL(BOT_Mobile_MPI_Header.InspectionStatus, '') AS InspectionStatus,"
 		sSQL &= "                              ISNULL(CONVERT(nvarchar(4), Vehicle.veh_year), '') AS VehicleYear, ISNULL(Vehicle.Make, '') AS VehicleMake,"
-		sSQL &= "                                      ISNULL(Vehicle.Model, '') AS VehicleModel, Vehicle.vehicle_id AS VehicleID, customer_table.cust_id AS CustID,"
+		sSQL &= "                                      ISNULL(Vehicle.Model, '') AS VehicleModel, Vehicle.vehicle_id AS VehicleID, customer_table.id AS CustID,"
 		sSQL &= "                                      ISNULL(customer_table.cust_FName, '') AS FirstName, ISNULL(customer_table.cust_LName, '') AS LastName,  ''  AS Company"
 		sSQL &= "          FROM            BOT_Mobile_MPI_Header INNER JOIN"
 		sSQL &= "                              customer_table ON BOT_Mobile_MPI_Header.CustID = customer_table.id INNER JOIN"
@@ -270,7 +270,7 @@ Partial Public Class ShopManagementMKey
 		sSQL &= " 		Hdr.CustID, Hdr.VehicleID, "
 		sSQL &= " 		customer_table.cust_FName AS CustomerFirstName, customer_table.cust_LName AS CustomerLastName, "
 		sSQL &= " 		'' AS CustomerCompany, "
-		sSQL &= " 		ISNULL(Vehicle.veh_year, '') AS VehicleYear, IsNull(Vehicle.Make,'') AS VehicleMake, IsNull(Vehicle.Model,'') AS VehicleModel, "
+		sSQL &= " 		ISNULL(CONVERT(nvarchar(4), Vehicle.veh_year), '') AS VehicleYear, IsNull(Vehicle.Make,'') AS VehicleMake, IsNull(Vehicle.Model,'') AS VehicleModel, "
 		sSQL &= " 		Hdr.Odometer, Hdr.GreenTotal, Hdr.YellowTotal, Hdr.RedTotal, Hdr.NoneTotal, "
 		sSQL &= " 		Hdr.TechnicianID, Hdr.Technician, Hdr.DateTimeStamp, '{1}' AS ShopPhone, "
 		sSQL &= " 		ISNULL(ReportTitle, '') AS ReportTitle, ISNULL(Vehicle.VIN, '') AS VIN, ISNULL(Vehicle.TAG_NUMBER, '') AS License "
