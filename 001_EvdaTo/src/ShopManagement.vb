@@ -849,6 +849,7 @@ Public MustInherit Class ShopManagement
         Private _ShopManage As ShopManagement
         Private _SettingsDictionary As Dictionary(Of String, Object)
         Private _CachedSettingsDictionary As Dictionary(Of String, Object)
+        Private ReadOnly _SettingsLock As New Object
 
         ''' <summary>
         ''' Defaults are set first so every known key exists before the stored values are applied
@@ -861,17 +862,22 @@ Public MustInherit Class ShopManagement
         End Sub
 
         Protected Function RefreshSetting(Key As String) As Object
-            Dim Value As Object = _SettingsDictionary(Key)
+            Dim Value As Object
+            SyncLock _SettingsLock
+                Value = _SettingsDictionary(Key)
+            End SyncLock
             Dim SingleSettingDictionary As New Dictionary(Of String, Object)
             SingleSettingDictionary.Add(Key, Value)
             _ShopManage.GetSettings(SingleSettingDictionary)
         End Function
 
         Public Sub RefreshSettings()
-            _ShopManage.GetSettings(_SettingsDictionary)
-            ' Copies the loaded values into a new dictionary. Later edits to the working copy then
-            ' show up as differences from this snapshot.
-            _CachedSettingsDictionary = New Dictionary(Of String, Object)(_SettingsDictionary)
+            SyncLock _SettingsLock
+                _ShopManage.GetSettings(_SettingsDictionary)
+                ' Copies the loaded values into a new dictionary. Later edits to the working copy then
+                ' show up as differences from this snapshot.
+                _CachedSettingsDictionary = New Dictionary(Of String, Object)(_SettingsDictionary)
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -881,10 +887,14 @@ Public MustInherit Class ShopManagement
         ''' </summary>
         Default Public Property Setting(Key As String) As Object
             Get
-                Return _SettingsDictionary(Key)
+                SyncLock _SettingsLock
+                    Return _SettingsDictionary(Key)
+                End SyncLock
             End Get
             Set(value As Object)
-                _SettingsDictionary(Key) = value
+                SyncLock _SettingsLock
+                    _SettingsDictionary(Key) = value
+                End SyncLock
             End Set
         End Property
 
@@ -898,7 +908,9 @@ Public MustInherit Class ShopManagement
         ''' Writes only this key, on the calling thread.
         ''' </summary>
         Public Sub SetSettingAndSave(Key As String, Value As Object)
-            _SettingsDictionary(Key) = Value
+            SyncLock _SettingsLock
+                _SettingsDictionary(Key) = Value
+            End SyncLock
             Save(Key)
         End Sub
 
@@ -917,19 +929,24 @@ Public MustInherit Class ShopManagement
         Private Sub SaveNonAsync()
             ' Iterates over a copy taken now. Changes made while the save runs are not included,
             ' and the loop cannot fail because the working dictionary changed.
-            Dim NewSettingsDictionary As New Dictionary(Of String, Object)(_SettingsDictionary)
+            Dim NewSettingsDictionary As Dictionary(Of String, Object)
+            SyncLock _SettingsLock
+                NewSettingsDictionary = New Dictionary(Of String, Object)(_SettingsDictionary)
+            End SyncLock
             For Each NewSetting In NewSettingsDictionary
                 Dim SettingChanged As Boolean = True
                 ' A key missing from the snapshot always counts as changed, so newly assigned keys
                 ' get written.
-                If _CachedSettingsDictionary.ContainsKey(NewSetting.Key) Then
-                    Dim OldValue As Object = _CachedSettingsDictionary(NewSetting.Key)
-                    ' VB = on two Objects compares their values, not their references, so an
-                    ' unchanged value loaded again is not rewritten.
-                    If OldValue = NewSetting.Value Then
-                        SettingChanged = False
+                SyncLock _SettingsLock
+                    If _CachedSettingsDictionary.ContainsKey(NewSetting.Key) Then
+                        Dim OldValue As Object = _CachedSettingsDictionary(NewSetting.Key)
+                        ' VB = on two Objects compares their values, not their references, so an
+                        ' unchanged value loaded again is not rewritten.
+                        If OldValue = NewSetting.Value Then
+                            SettingChanged = False
+                        End If
                     End If
-                End If
+                End SyncLock
                 If SettingChanged Then
                     Save(NewSetting.Key)
                 End If
@@ -951,8 +968,14 @@ Public MustInherit Class ShopManagement
         Public Sub Save(Key As String)
             ' The snapshot is updated after the write, so the next SaveNonAsync does not write
             ' this key again unless it changes.
-            _ShopManage.InsertOrUpdateSetting(Key, _SettingsDictionary(Key))
-            _CachedSettingsDictionary(Key) = _SettingsDictionary(Key)
+            Dim Value As Object
+            SyncLock _SettingsLock
+                Value = _SettingsDictionary(Key)
+            End SyncLock
+            _ShopManage.InsertOrUpdateSetting(Key, Value)
+            SyncLock _SettingsLock
+                _CachedSettingsDictionary(Key) = Value
+            End SyncLock
         End Sub
 
         ''' <summary>
