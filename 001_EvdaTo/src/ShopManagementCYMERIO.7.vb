@@ -80,6 +80,9 @@ Partial Public Class ShopManagementCymeRio
         Dim oDataTable = _DatabaseConnection.FillDataTable(sSQL)
         If oDataTable.Rows.Count = 1 Then
             oScoreCard = New ScoreCardItem
+            For Each oColumn As DataColumn In oDataTable.Columns
+                If IsDBNull(oDataTable.Rows(0).Item(oColumn)) Then oDataTable.Rows(0).Item(oColumn) = 0
+            Next
             With oDataTable.Rows(0)
                 oScoreCard.isPassedRuleCheckRequired = .Item("IsPassedRuleCheckRequired")
                 oScoreCard.totalRed = .Item("TotalRed")
@@ -137,7 +140,7 @@ Partial Public Class ShopManagementCymeRio
             RecommendationID = Point.Recommendation.RecommendationID
         End If
         If RecommendationID <> String.Empty Then
-            Dim odbc As New OdbcCommand("DELETE FROM Recommendation WHERE RecommendationID = ?")
+            Dim odbc As New OdbcCommand("DELETE FROM Recommendation WHERE RecID = ?")
             odbc.Parameters.AddWithValue("@RecommendationID", RecommendationID)
             _DatabaseConnection.Execute(odbc)
         End If
