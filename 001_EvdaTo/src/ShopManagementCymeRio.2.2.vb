@@ -70,13 +70,13 @@ Partial Public Class ShopManagementCymeRio
         If tables.Contains("BOT_LSP_BlackOut") = False Then
             _DatabaseConnection.Execute("CREATE TABLE  BOT_LSP_BlackOut(BlackOutID int PRIMARY KEY IDENTITY, BlackOutDate datetime)")
             ' All holiday rows are sent in one batch wrapped in one transaction, after the table
-            ' exists. Dates use a fixed yyyy-MM-dd pattern rather than the current culture. Two
+            ' exists. Dates use a fixed yyyyMMdd pattern rather than the current culture. Two
             ' holidays give BEGIN TRANSACTION, two INSERT lines and COMMIT TRANSACTION; an empty
             ' list gives only BEGIN and COMMIT.
             Dim sqlTran As String = String.Empty
             sqlTran &= "BEGIN TRANSACTION" & Environment.NewLine
             For Each iDate As Date In Utilities.HolidayList()
-                sqlTran &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", iDate.ToString("yyyy-MM-dd")) & Environment.NewLine
+                sqlTran &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", iDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
             Next
             sqlTran &= "COMMIT TRANSACTION"
             _DatabaseConnection.Execute(sqlTran)
@@ -562,13 +562,13 @@ Partial Public Class ShopManagementCymeRio
         If isUpgrade Then
             Dim sqlUpgrade As String = String.Empty
             sqlUpgrade &= " DECLARE @MPIHeaderID int"
-            sqlUpgrade &= " ---- CREATE HEADER"
+            sqlUpgrade &= " ---- CREATE HEADER" & Environment.NewLine
             sqlUpgrade &= " INSERT INTO dbo.BOT_MPI_Header(ReportTitle)"
             sqlUpgrade &= " SELECT TOP 1 ReportTitle FROM dbo.BOT_Report_CategoryInterval"
             ' SCOPE_IDENTITY returns the identity made by the insert just above in this batch, and
             ' every group below is tied to that one header.
             sqlUpgrade &= " SET @MPIHeaderID = (SELECT SCOPE_IDENTITY())"
-            sqlUpgrade &= " ---- CREATE GROUPS"
+            sqlUpgrade &= " ---- CREATE GROUPS" & Environment.NewLine
             sqlUpgrade &= " CREATE TABLE #tmpGroups("
             sqlUpgrade &= " 	GroupName nvarchar(255)"
             sqlUpgrade &= " )"
