@@ -84,7 +84,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "   LEFT OUTER JOIN Vehicle ON Appointment.VehicleID = Vehicle.VehicleID  "
         SQL &= "   WHERE Appointment.Deleted = 0 "
         SQL &= "     And AppointMent.CustomerID = '{0}' "
-        SQL &= "     and Appointment.AppointmentDate > '{1} 00:00:00'  "
+        SQL &= "     and Appointment.AppointmentDate >= '{1} 00:00:00'  "
 
 
         Return ParseAppointmentsDataTable(
@@ -113,7 +113,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "   LEFT OUTER JOIN Customer ON Appointment.CustomerID = Customer.CustomerID "
         SQL &= "   LEFT OUTER JOIN Vehicle ON Appointment.VehicleID = Vehicle.VehicleID  "
         SQL &= "   WHERE Appointment.Deleted = 0"
-        SQL &= "     And AppointmentDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:00'"
+        SQL &= "     And AppointmentDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:59'"
 
         Return ParseAppointmentsDataTable(
             _DatabaseConnection.FillDataTable(
