@@ -59,6 +59,10 @@ Partial Public Class ShopManagementCymeRio
         mSQL &= "  FROM            dbo.BOT_Mobile_TeamChat LEFT OUTER JOIN"
         mSQL &= "                           dbo.Employee ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employee.EmployeeId"
         mSQL &= "  WHERE BOT_Mobile_TeamChat.IsDeleted = 0 AND DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())  "
+        If CurrentUser IsNot Nothing AndAlso ChattingWithEmployee IsNot Nothing Then
+            mSQL &= String.Format(" AND ((BOT_Mobile_TeamChat.SentFromUserID = '{0}' AND BOT_Mobile_TeamChat.SentToUserID = '{1}') OR (BOT_Mobile_TeamChat.SentFromUserID = '{1}' AND BOT_Mobile_TeamChat.SentToUserID = '{0}')) ",
+                                  Replace(CurrentUser.EmployeeID.ToString, "'", "''"), Replace(ChattingWithEmployee.EmployeeID.ToString, "'", "''"))
+        End If
         mSQL &= " ORDER BY DateTimeStamp"
 
         Dim mResultsTable As DataTable = _DatabaseConnection.FillDataTable(mSQL)
@@ -545,7 +549,7 @@ Partial Public Class ShopManagementCymeRio
             "
 
         mSQL = String.Format(mSQL, CInt(Appointment.AppointmentID),
-                              Appointment.AppointmentDate, Appointment.AppointmentEndDate)
+                              CDate(Appointment.AppointmentDate).ToString("s"), CDate(Appointment.AppointmentEndDate).ToString("s"))
 
         Dim mSqlCommand As New OdbcCommand(mSQL)
         mSqlCommand.Parameters.AddWithValue("@JobName", If(Utilities.Truncate(Appointment.Note, 100), String.Empty))
