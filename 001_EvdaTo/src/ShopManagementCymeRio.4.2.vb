@@ -73,6 +73,11 @@ Partial Public Class ShopManagementCymeRio
         SQL += "  FROM            dbo.BOT_Mobile_TeamChat LEFT OUTER JOIN"
         SQL += "                           dbo.Employee ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employee.EmployeeId"
         SQL += "  WHERE BOT_Mobile_TeamChat.IsDeleted = 0 AND DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())  "
+        If CurrentUser IsNot Nothing AndAlso ChattingWithEmployee IsNot Nothing Then
+            SQL += String.Format(" AND ((BOT_Mobile_TeamChat.SentFromUserID = '{0}' AND BOT_Mobile_TeamChat.SentToUserID = '{1}') OR (BOT_Mobile_TeamChat.SentFromUserID = '{1}' AND BOT_Mobile_TeamChat.SentToUserID = '{0}')) ",
+                                 Replace(CurrentUser.EmployeeID.ToString, "'", "''"),
+                                 Replace(ChattingWithEmployee.EmployeeID.ToString, "'", "''"))
+        End If
         SQL += " ORDER BY DateTimeStamp"
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
@@ -162,7 +167,7 @@ Partial Public Class ShopManagementCymeRio
         Dim response As DataTable
         response = _DatabaseConnection.FillDataTable(SQL)
         If response.Rows.Count > 0 Then
-            Dim newItem As New TitleDescriptionItem(response.Rows(0).Item("TemplateID"), response.Rows(0).Item("TemplateMessage"), response.Rows(0).Item("TemplateMessage"))
+            Dim newItem As New TitleDescriptionItem(response.Rows(0).Item("TemplateID"), response.Rows(0).Item("TemplateName"), response.Rows(0).Item("TemplateMessage"))
 
             Return newItem
         Else
@@ -599,8 +604,8 @@ Partial Public Class ShopManagementCymeRio
 
         SQL = String.Format(SQL, Appointment.AppointmentID,
                                  Utilities.Parameter(Utilities.Truncate(Appointment.Note, 100)),
-                                 Appointment.AppointmentDate,
-                                 Appointment.AppointmentEndDate)
+                                 Appointment.AppointmentDate.ToString("s"),
+                                 Appointment.AppointmentEndDate.ToString("s"))
 
         _DatabaseConnection.Execute(SQL)
     End Sub
