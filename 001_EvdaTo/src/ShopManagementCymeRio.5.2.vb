@@ -133,10 +133,7 @@ Partial Public Class ShopManagementCymeRio
         sql &= "                   FROM dbo.ERC Head"
         sql &= "                   LEFT OUTER JOIN dbo.Customer c ON c.CustomerID = Head.CustomerID"
         sql &= "                   LEFT OUTER JOIN dbo.Vehicle v ON v.VehicleID = head.VehicleID"
-        sql &= "                   WHERE CAST(Head.EstimateNumber AS nvarchar(50)) LIKE '%{0}%' OR"
-        sql &= " 						CAST(Head.RONumber AS nvarchar(50)) LIKE '%{0}%' OR"
-        sql &= " 						ISNULL(c.BusName,'')  LIKE '%{0}%' OR"
-        sql &= "                   		ISNULL(c.NameLast,'')  LIKE '%{0}%' "
+        sql &= "                   WHERE Head.CreateDate >= '{0} 0:0' AND Head.CreateDate < '{1} 0:0' "
         sql &= "                   UNION ALL"
         sql &= "          		          select Head.ERCID AS OrderID, "
         sql &= "                   		Head.EstimateNumber AS OrderNumber,"
@@ -157,10 +154,10 @@ Partial Public Class ShopManagementCymeRio
         sql &= "                   LEFT OUTER JOIN dbo.Customer c ON c.CustomerID = Head.CustomerID"
         sql &= "                   LEFT OUTER JOIN dbo.Vehicle v ON v.VehicleID = head.VehicleID"
         sql &= "          		 WHERE   Head.ERCType = 'ROI'  AND "
-        ' The bounds run from midnight of StartDate to 23:59 of EndDate. A single-day search
-        ' passes the same date for both.
-        sql &= " 						    Head.PostedDate >= '{0} 0:0' AND Head.PostedDate <= '{1} 23:59' "
-        sql = String.Format(sql, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        ' The bounds run from midnight of StartDate up to, but not including, midnight after
+        ' EndDate. A single-day search passes the same date for both.
+        sql &= " 						    Head.PostedDate >= '{0} 0:0' AND Head.PostedDate < '{1} 0:0' "
+        sql = String.Format(sql, StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
     End Function
 
@@ -295,7 +292,7 @@ Partial Public Class ShopManagementCymeRio
     ''' </summary>
     Public Overrides Function GetInspectionTemplatePublishData(ByVal MPIHeaderID As String) As DataTable
 
-        Dim sql As String = " DECLARE @ShopPhone NVARCHAR(20) SET @ShopPhone = '{0}' SELECT        @ShopPhone AS ShopPhone, dbo.BOT_MPI_Header.ReportTitle, dbo.BOT_MPI_Group.GroupName, dbo.BOT_MPI_Point.Description, dbo.BOT_MPI_Point.MonthInterval, dbo.BOT_MPI_Point.MileInterval,                           ISNULL(dbo.Category.Description, '') AS Category,  						 ISNULL(dbo.BOT_MPI_PointCannedItem.CannedItemType, -1) AS CannedItemType, ISNULL(dbo.BOT_MPI_PointCannedItem.Title, '') AS Title,  						 ISNULL(dbo.BOT_MPI_PointCannedItem.Description, '') AS CannedItemDescription,                           ISNULL(dbo.BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, ISNULL(dbo.BOT_MPI_PointCannedItem.IsDefaultRed, '') As IsDefaultRed FROM            dbo.BOT_MPI_Header INNER JOIN                          dbo.BOT_MPI_Group ON dbo.BOT_MPI_Header.MPIHeaderID = dbo.BOT_MPI_Group.MPIHeaderID INNER JOIN                          dbo.BOT_MPI_GroupPoint ON dbo.BOT_MPI_Group.MPIGroupID = dbo.BOT_MPI_GroupPoint.MPIGroupID INNER JOIN                          dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN                          dbo.Category ON dbo.BOT_MPI_Point.CategoryID = dbo.Category.CategoryId WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1} ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
+        Dim sql As String = " DECLARE @ShopPhone NVARCHAR(20) SET @ShopPhone = '{0}' SELECT        @ShopPhone AS ShopPhone, dbo.BOT_MPI_Header.ReportTitle, dbo.BOT_MPI_Group.GroupName, dbo.BOT_MPI_Point.Description, dbo.BOT_MPI_Point.MonthInterval, dbo.BOT_MPI_Point.MileInterval,                           ISNULL(dbo.Category.Description, '') AS Category,  						 ISNULL(dbo.BOT_MPI_PointCannedItem.CannedItemType, -1) AS CannedItemType, ISNULL(dbo.BOT_MPI_PointCannedItem.Title, '') AS Title,  						 ISNULL(dbo.BOT_MPI_PointCannedItem.Description, '') AS CannedItemDescription,                           ISNULL(dbo.BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, ISNULL(dbo.BOT_MPI_PointCannedItem.IsDefaultRed, '') As IsDefaultRed FROM            dbo.BOT_MPI_Header INNER JOIN                          dbo.BOT_MPI_Group ON dbo.BOT_MPI_Header.MPIHeaderID = dbo.BOT_MPI_Group.MPIHeaderID INNER JOIN                          dbo.BOT_MPI_GroupPoint ON dbo.BOT_MPI_Group.MPIGroupID = dbo.BOT_MPI_GroupPoint.MPIGroupID INNER JOIN                          dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN                          dbo.Category ON dbo.BOT_MPI_Point.CategoryID = dbo.Category.CategoryId WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_Point.IsDeleted, 0) = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1} ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
         ' The shop phone fills {0} and is returned as the ShopPhone column on every row. The
         ' header id fills {1}.
         Return _DatabaseConnection.FillDataTable(String.Format(sql, Utilities.Parameter(GetShop().Phone), IdValue(MPIHeaderID)))
@@ -340,7 +337,7 @@ Partial Public Class ShopManagementCymeRio
         ' ISNULL on Point.IsDeleted is needed because point-less groups carry NULL there, and a
         ' plain IsDeleted = 0 test would drop them.
         sql &= "                  WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        sql &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        sql &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
 
         ' This placeholder exists only so the first comparison below has a group id to test
@@ -350,8 +347,8 @@ Partial Public Class ShopManagementCymeRio
         For Each Row As DataRow In Results.Rows
 
             ' A new group is started whenever the group id changes, so this assumes each group's
-            ' rows arrive together. The ORDER BY sorts by group SequenceNo, so two groups with
-            ' equal SequenceNo can interleave and add the same group more than once.
+            ' rows arrive together. The ORDER BY sorts by group SequenceNo and then group id, so
+            ' two groups with equal SequenceNo do not interleave.
             If CurrentGroup.MPIGroupID <> Row.Item("MPIGroupID").ToString Then
 
                 CurrentGroup = New InspectionGroupItem(Row.Item("MPIGroupID"), Row.Item("GroupName"), Row.Item("GroupSequence"))
