@@ -129,10 +129,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "                   FROM dbo.ERC Head"
         SQL &= "                   LEFT OUTER JOIN dbo.Customer c ON c.CustomerID = Head.CustomerID"
         SQL &= "                   LEFT OUTER JOIN dbo.Vehicle v ON v.VehicleID = head.VehicleID"
-        SQL &= "                   WHERE CAST(Head.EstimateNumber AS nvarchar(50)) LIKE '%{0}%' OR"
-        SQL &= " 						CAST(Head.RONumber AS nvarchar(50)) LIKE '%{0}%' OR"
-        SQL &= " 						ISNULL(c.BusName,'')  LIKE '%{0}%' OR"
-        SQL &= "                   		ISNULL(c.NameLast,'')  LIKE '%{0}%' "
+        SQL &= "                   WHERE Head.CreateDate >= '{0} 0:0' AND Head.CreateDate < DATEADD(day, 1, '{1}') "
         SQL &= "                   UNION ALL"
         SQL &= "          		          select Head.ERCID AS OrderID, "
         SQL &= "                   		Head.EstimateNumber AS OrderNumber,"
@@ -153,7 +150,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "                   LEFT OUTER JOIN dbo.Customer c ON c.CustomerID = Head.CustomerID"
         SQL &= "                   LEFT OUTER JOIN dbo.Vehicle v ON v.VehicleID = head.VehicleID"
         SQL &= "          		 WHERE   Head.ERCType = 'ROI'  AND "
-        SQL &= " 						    Head.PostedDate >= '{0} 0:0' AND Head.PostedDate <= '{1} 23:59' "
+        SQL &= " 						    Head.PostedDate >= '{0} 0:0' AND Head.PostedDate < DATEADD(day, 1, '{1}') "
         SQL = String.Format(SQL,
                             StartDate.ToString("yyyy-MM-dd"),
                             EndDate.ToString("yyyy-MM-dd"))
@@ -261,7 +258,7 @@ Partial Public Class ShopManagementCymeRio
             "                         dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN " &
             "                         dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN " &
             "                         dbo.Category ON dbo.BOT_MPI_Point.CategoryID = dbo.Category.CategoryId " &
-            "WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1} " &
+            "WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_Point.IsDeleted, 0) = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1} " &
             "ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
         Return _DatabaseConnection.FillDataTable(String.Format(SQL, Utilities.Parameter(GetShop.Phone), IdValue(MPIHeaderID)))
@@ -288,7 +285,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "                                           BOT_MPI_Header INNER JOIN"
         SQL &= "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         SQL &= "                  WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim CurrentGroup As New InspectionGroupItem
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, IdValue(MPIHeaderID)))
