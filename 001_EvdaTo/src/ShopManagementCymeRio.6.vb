@@ -246,7 +246,9 @@ Partial Public Class ShopManagementCymeRio
 
             With Inspection
                 .MPIID = MPIID
-                .WorkOrder = GetWorkOrder(New WorkOrderItem(r("RepairOrderID")))
+                If Not IsDBNull(r("RepairOrderID")) Then
+                    .WorkOrder = GetWorkOrder(New WorkOrderItem(r("RepairOrderID")))
+                End If
                 .Customer = GetCustomer(New CustomerItem(r("CustID")))
                 .Vehicle = GetVehicle(New VehicleItem(r("VehicleID")))
 
