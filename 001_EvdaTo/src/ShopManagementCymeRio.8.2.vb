@@ -123,7 +123,7 @@ Partial Public Class ShopManagementCymeRio
                         .LineType = LineItemItem.LineItemType.Part
                         .IsTire = True
                 End Select
-                .Quantity = CheckDbNull(row("Quantity"), 0)
+                If row("LineType") <> 68 Then .Quantity = CheckDbNull(row("Quantity"), 0)
                 .Cost = CheckDbNull(row("Cost"), 0)
                 .PartNumber = CheckDbNull(row("PartNumber"), String.Empty)
                 .TotalSale = CheckDbNull(row("TotalSale"), 0)
@@ -208,7 +208,7 @@ Partial Public Class ShopManagementCymeRio
 
         ' The date range applies only when both dates are set. One date alone filters nothing.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
         If Not Customer Is Nothing AndAlso Customer.CustomerID <> String.Empty Then
             ' Single quotes are doubled because the ID is placed inside a quoted SQL literal.
@@ -306,8 +306,8 @@ Partial Public Class ShopManagementCymeRio
 					SELECT SUM(TotalSpent) AS TotalSpent, AVG(AverageSpent) AS AverageSpent, SUM(TotalVisits) AS TotalVisits, MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited
 					FROM (
 						SELECT SUM(Total) AS TotalSpent, AVG(Total) AS AverageSpent, COUNT(ERCID) AS TotalVisits, MIN(CreateDate) AS FirstVisited, MAX(CreateDate) AS LastVisited
-             			FROM ERCHistory
-             			WHERE ERCHistory.CustomerID = @CustID  
+             			FROM ERC
+             			WHERE ERC.CustomerID = @CustID  
 
 						UNION ALL
 
