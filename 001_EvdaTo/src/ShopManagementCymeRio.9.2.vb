@@ -33,7 +33,7 @@ Partial Public Class ShopManagementCymeRio
               INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
               SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL
               FROM BOT_Mobile_MPI_Header
-              WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL
+              WHERE CustID = @CustomerID
  			 INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
               SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection
               FROM BOT_Mobile_MPI_Header
@@ -92,12 +92,12 @@ Partial Public Class ShopManagementCymeRio
               SELECT 14, ERCLineItem.LineItemID, ERC.VehicleID, BOT_Mobile_TechWorksheet.DateTimeStamp, 'Line Item Completed', ERCLineItem.Description, '', ERCLineItem.Retail
               FROM            BOT_Mobile_TechWorksheet INNER JOIN
                                        ERCLineItem ON BOT_Mobile_TechWorksheet.LineItemID = ERCLineItem.LineItemId AND ERCLineItem.Include = 1 INNER JOIN
-                                       ERC ON ERCLineItem.LineItemId = ERC.ERCID
+                                       ERC ON ERCLineItem.ERCID = ERC.ERCID
               WHERE ERC.CustomerID = @CustomerID   AND BOT_Mobile_TechWorksheet.IsComplete = 1
               UNION ALL
               SELECT 14, ERCLineItemHistory.LineItemID, ERCHistory.VehicleID, ERCLineItemHistory.TimeStamp, 'Line Item Completed', ERCLineItemHistory.Description, '', ERCLineItemHistory.Retail
               FROM            ERCLineItemHistory  INNER JOIN
-                                       ERCHistory ON ERCLineItemHistory.LineItemId = ERCHistory.ERCID  AND ERCLineItemHistory.Include = 1
+                                       ERCHistory ON ERCLineItemHistory.ERCID = ERCHistory.ERCID  AND ERCLineItemHistory.Include = 1
               WHERE ERCHistory.CustomerID = @CustomerID   
  			 INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
               SELECT 15, ERC.ERCID, ERC.VehicleID, PaymentDate, 'Payment', '', '', Amount
@@ -249,8 +249,8 @@ Partial Public Class ShopManagementCymeRio
         End If
 
         If Parameters.EndDate <> Nothing Then
-            ' The end date is included up to 23:59 of that day. The start date begins at midnight.
-            SQLWhereClause &= String.Format(" AND  ro.DatePosted <= '{0} 23:59' ", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            ' The end date is included up to midnight after that day. The start date begins at midnight.
+            SQLWhereClause &= String.Format(" AND  ro.DatePosted < DateAdd(Day, 1, '{0}') ", Parameters.EndDate.ToString("yyyy-MM-dd"))
             If SQLOrderBy = String.Empty Then SQLOrderBy = " ORDER BY ro.DatePosted "
         End If
 
