@@ -150,7 +150,7 @@ Partial Public Class ShopManagementCymeRio
                         .IsTire = True
                 End Select
 
-                .Quantity = Utilities.CheckDbNull(dr("Quantity"), 0)
+                If dr("LineType") <> 68 Then .Quantity = Utilities.CheckDbNull(dr("Quantity"), 0)
                 .Cost = Utilities.CheckDbNull(dr("Cost"), 0)
                 .PartNumber = Utilities.CheckDbNull(dr("PartNumber"), String.Empty)
                 .TotalSale = Utilities.CheckDbNull(dr("TotalSale"), 0)
@@ -263,9 +263,9 @@ Partial Public Class ShopManagementCymeRio
         ' An unset Date equals Date.MinValue, so the range filter applies only when both dates
         ' are given.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            ' Both bounds are exclusive. A call at exactly midnight on the start day, or at
-            ' 23:59:30 on the end day, falls outside the range.
-            sql += String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            ' The range covers whole days: from midnight of the start day up to, but not
+            ' including, midnight after the end day.
+            sql += String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
@@ -378,8 +378,8 @@ Partial Public Class ShopManagementCymeRio
 					SELECT SUM(TotalSpent) AS TotalSpent, AVG(AverageSpent) AS AverageSpent, SUM(TotalVisits) AS TotalVisits, MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited
 					FROM (
 						SELECT SUM(Total) AS TotalSpent, AVG(Total) AS AverageSpent, COUNT(ERCID) AS TotalVisits, MIN(CreateDate) AS FirstVisited, MAX(CreateDate) AS LastVisited
-             			FROM ERCHistory
-             			WHERE ERCHistory.CustomerID = @CustID  
+             			FROM ERC
+             			WHERE ERC.CustomerID = @CustID  
 
 						UNION ALL
 
