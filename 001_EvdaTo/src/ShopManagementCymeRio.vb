@@ -82,12 +82,12 @@ Partial Public Class ShopManagementCymeRio
         If Not Tables.Contains("BOT_LSP_BlackOut") Then
             _DatabaseConnection.Execute("CREATE TABLE  BOT_LSP_BlackOut(BlackOutID int PRIMARY KEY IDENTITY, BlackOutDate datetime)")
             ' All holiday inserts go in one batch between BEGIN and COMMIT, sent in a single
-            ' call. Only the date part is written, as yyyy-MM-dd text. An empty holiday list
+            ' call. Only the date part is written, as yyyyMMdd text. An empty holiday list
             ' leaves the table empty.
             Dim dates As String = String.Empty
             dates &= "BEGIN TRANSACTION" & Environment.NewLine
             For Each dt As Date In Utilities.HolidayList()
-                dates &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", dt.ToString("yyyy-MM-dd")) & Environment.NewLine
+                dates &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", dt.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
             Next
 
             dates &= "COMMIT TRANSACTION"
@@ -563,7 +563,7 @@ Partial Public Class ShopManagementCymeRio
         If CreateInitialGroupPoint Then
             Dim bldr As String = String.Empty
             bldr &= " DECLARE @MPIHeaderID int"
-            bldr &= " ---- CREATE HEADER"
+            bldr &= " /* CREATE HEADER */"
             ' Only ReportTitle is given; IsDeleted and DateTimeStamp are NOT NULL and are
             ' filled by the defaults added when the table was created. If
             ' BOT_Report_CategoryInterval has no rows, no header is inserted and @MPIHeaderID
@@ -572,7 +572,7 @@ Partial Public Class ShopManagementCymeRio
             bldr &= " INSERT INTO dbo.BOT_MPI_Header(ReportTitle)"
             bldr &= " SELECT TOP 1 ReportTitle FROM dbo.BOT_Report_CategoryInterval"
             bldr &= " SET @MPIHeaderID = (SELECT SCOPE_IDENTITY())"
-            bldr &= " ---- CREATE GROUPS"
+            bldr &= " /* CREATE GROUPS */"
             bldr &= " CREATE TABLE #tmpGroups("
             bldr &= " 	GroupName nvarchar(255)"
             bldr &= " )"
