@@ -46,7 +46,7 @@ Partial Public Class ShopManagementMKey
         ' always empty strings.
         SQL &= vbTab & "'' AS LastName, "
         SQL &= vbTab & "'' AS FirstName, "
-        SQL &= vbTab & "isNull(v.veh_year, '') AS VehicleYear, "
+        SQL &= vbTab & "isNull(CONVERT(nvarchar(4), v.veh_year), '') AS VehicleYear, "
         SQL &= vbTab & "isNull(v.Make, '') AS VehicleMake, "
         SQL &= vbTab & "isNull(v.Model, '') AS VehicleModel, "
         SQL &= vbTab & "a.AppDate AS AppointmentDate, "
@@ -68,9 +68,9 @@ Partial Public Class ShopManagementMKey
                     "a.[Status] <> 'Available' " &
                     " AND  " &
                     " a.AppDate BETWEEN " &
-                    " '{0} 0:0:0' AND '{1} 23:59'"
+                    " '{0} 0:0:0' AND '{1} 23:59:59'"
         ' Any literal brace added to this SQL must be doubled, because String.Format runs over the
-        ' whole statement. The range covers StartDate from midnight through 23:59 of EndDate.
+        ' whole statement. The range covers StartDate from midnight through 23:59:59 of EndDate.
         SQL = String.Format(SQL, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
         Return ParseAppointmentsDataTable(_DatabaseConnection.FillDataTable(SQL))
     End Function
@@ -88,7 +88,7 @@ Partial Public Class ShopManagementMKey
         SQL &= vbTab & "c.Name AS Company, "
         SQL &= vbTab & "'' AS LastName, "
         SQL &= vbTab & "'' AS FirstName, "
-        SQL &= vbTab & "isNull(v.veh_year, '') AS VehicleYear, "
+        SQL &= vbTab & "isNull(CONVERT(nvarchar(4), v.veh_year), '') AS VehicleYear, "
         SQL &= vbTab & "isNull(v.Make, '') AS VehicleMake, "
         SQL &= vbTab & "isNull(v.Model, '') AS VehicleModel, "
         SQL &= vbTab & "a.AppDate AS AppointmentDate, "
@@ -339,7 +339,7 @@ Partial Public Class ShopManagementMKey
         ' When no template has the ID, Nothing is returned.
         If templates.Rows.Count > 0 Then
             TitleDescItem = New TitleDescriptionItem(templates.Rows(0)("TemplateID"),
-                                                                templates.Rows(0)("TemplateMessage"),
+                                                                templates.Rows(0)("TemplateName"),
                                                                 templates.Rows(0)("TemplateMessage")
                                                                 )
         End If
