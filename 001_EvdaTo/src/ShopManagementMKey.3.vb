@@ -66,7 +66,7 @@ Partial Public Class ShopManagementMKey
         ' the result set.
         query_string &= vbTab & "'' AS LastName, "
         query_string &= vbTab & "'' AS FirstName, "
-        query_string &= vbTab & "isNull(v.veh_year, '') AS VehicleYear, "
+        query_string &= vbTab & "isNull(CONVERT(nvarchar(4), v.veh_year), '') AS VehicleYear, "
         query_string &= vbTab & "isNull(v.Make, '') AS VehicleMake, "
         query_string &= vbTab & "isNull(v.Model, '') AS VehicleModel, "
         query_string &= vbTab & "a.AppDate AS AppointmentDate, "
@@ -83,9 +83,9 @@ Partial Public Class ShopManagementMKey
         query_string &= "INNER JOIN Services s "
         query_string &= vbTab & "ON a.ServiceID = s.ServiceID "
         ' Dates are formatted as yyyy-MM-dd so the literals parse the same under any culture. The
-        ' window runs from midnight on StartDate to 23:59 on EndDate. Slots with status
+        ' window runs from midnight on StartDate to 23:59:59 on EndDate. Slots with status
         ' 'Available' are left out.
-        query_string &= "WHERE a.[Status] <> 'Available'  AND   a.AppDate BETWEEN  '{0} 0:0:0' AND '{1} 23:59'"
+        query_string &= "WHERE a.[Status] <> 'Available'  AND   a.AppDate BETWEEN  '{0} 0:0:0' AND '{1} 23:59:59'"
 
         Return ParseAppointmentsDataTable(_DatabaseConnection.FillDataTable(String.Format(query_string, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))))
     End Function
@@ -105,7 +105,7 @@ Partial Public Class ShopManagementMKey
         query_string &= vbTab & "c.Name AS Company, "
         query_string &= vbTab & "'' AS LastName, "
         query_string &= vbTab & "'' AS FirstName, "
-        query_string &= vbTab & "isNull(v.veh_year, '') AS VehicleYear, "
+        query_string &= vbTab & "isNull(CONVERT(nvarchar(4), v.veh_year), '') AS VehicleYear, "
         query_string &= vbTab & "isNull(v.Make, '') AS VehicleMake, "
         query_string &= vbTab & "isNull(v.Model, '') AS VehicleModel, "
         query_string &= vbTab & "a.AppDate AS AppointmentDate, "
@@ -331,7 +331,7 @@ Partial Public Class ShopManagementMKey
 
         query_string &= "SELECT" & vbTab & "isNull(HOME_PHONE, '') AS [Home], "
         query_string &= vbTab & vbTab & "isNull(WORK_PHONE, '') AS [Work], "
-        query_string &= vbTab & vbTab & "isNull(OTHE_PHONE, '') AS [Other Phone], "
+        query_string &= vbTab & vbTab & "isNull(OTHE_PHONE, '') AS [Other], "
         query_string &= vbTab & vbTab & "isNull(MOBI_PHONE, '') AS [Cell], "
         query_string &= vbTab & vbTab & "isNull(BEEP_PHONE, '') AS [Cell 2], "
         query_string &= vbTab & vbTab & "isNull(FAX_PHONE, '') AS [Fax] "
@@ -435,7 +435,7 @@ Partial Public Class ShopManagementMKey
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSql)
 
         If dt.Rows.Count > 0 Then
-            ttItem = New TitleDescriptionItem(CStr(dt.Rows(0)("TemplateID")), CStr(dt.Rows(0)("TemplateMessage")), CStr(dt.Rows(0)("TemplateMessage")))
+            ttItem = New TitleDescriptionItem(CStr(dt.Rows(0)("TemplateID")), CStr(dt.Rows(0)("TemplateName")), CStr(dt.Rows(0)("TemplateMessage")))
         End If
 
         Return ttItem
