@@ -50,7 +50,7 @@ Partial Public Class ShopManagementMKey
         Query.Append(" SELECT TOP 1 AppointmentID")
         Query.Append(" FROM Appointment ")
         Query.Append(" WHERE Appointment.[Status] = 'Available' AND  AppDate  >= @StartDate")
-        Query.Append(" 			AND CAST('1960-01-01 ' + TimeSlot AS datetime) >= CAST('1960-01-01 ' + @StartTime AS datetime) ")
+        Query.Append(" 			AND (CAST(AppDate AS DATE) > CAST(@StartDate AS DATE) OR CAST('1960-01-01 ' + TimeSlot AS datetime) >= CAST('1960-01-01 ' + @StartTime AS datetime)) ")
         Query.Append(" 			AND Appointment.ResourceID = @ResourceID")
         Query.Append(" ORDER BY CAST(CONVERT(char(10), AppDate,126) + ' ' + TimeSlot As datetime)")
         Dim CommandText As String = String.Format(Query.ToString, Appointment.AppointmentDate.ToString("yyyy-MM-dd"), Appointment.AppointmentDate.ToString("hh:mm tt"), Utilities.Parameter(Appointment.CalendarName))
@@ -97,6 +97,7 @@ Partial Public Class ShopManagementMKey
         CommandText1 &= " 			SET @Vehicle = (SELECT TOP 1 VEHICLE_ID FROM vehicle WHERE ID = @VehicleID)"
         CommandText1 &= " 			UPDATE Appointment"
         CommandText1 &= " 				SET CustomerID = @Customer,"
+        CommandText1 &= " 					[Status] = 'Scheduled',"
         CommandText1 &= " 					VehicleID = @Vehicle,"
         CommandText1 &= " 					ServiceID = @ServiceID,"
         CommandText1 &= " 					EstimateID = '',"
@@ -137,7 +138,7 @@ Partial Public Class ShopManagementMKey
     End Sub
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        Dim Command As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        Dim Command As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
         _DatabaseConnection.Execute(Command)
     End Sub
 #End Region
