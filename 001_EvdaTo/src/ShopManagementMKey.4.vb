@@ -53,8 +53,8 @@ Partial Public Class ShopManagementMKey
             CMD &= " SET @ResourceID = (SELECT TOP 1 ResourceID FROM Resources WHERE ResourceName = '{2}')"
             CMD &= " SELECT TOP 1 AppointmentID"
             CMD &= " FROM Appointment "
-            CMD &= " WHERE Appointment.[Status] = 'Available' AND  AppDate  >= @StartDate"
-            CMD &= " 			AND CAST('1960-01-01 ' + TimeSlot AS datetime) >= CAST('1960-01-01 ' + @StartTime AS datetime) "
+            CMD &= " WHERE Appointment.[Status] = 'Available' AND  (CAST(AppDate AS date) > @StartDate"
+            CMD &= " 			OR (CAST(AppDate AS date) = @StartDate AND CAST('1960-01-01 ' + TimeSlot AS datetime) >= CAST('1960-01-01 ' + @StartTime AS datetime))) "
             CMD &= " 			AND Appointment.ResourceID = @ResourceID"
             CMD &= " ORDER BY CAST(CONVERT(char(10), AppDate,126) + ' ' + TimeSlot As datetime)"
             CMD = String.Format(CMD, Appointment.AppointmentDate.ToString("yyyy-MM-dd"), Appointment.AppointmentDate.ToString("hh:mm tt"), Utilities.Parameter(Appointment.CalendarName))
@@ -96,6 +96,7 @@ Partial Public Class ShopManagementMKey
                 CMD &= " 			SET @Vehicle = (SELECT TOP 1 VEHICLE_ID FROM vehicle WHERE ID = @VehicleID)"
                 CMD &= " 			UPDATE Appointment"
                 CMD &= " 				SET CustomerID = @Customer,"
+                CMD &= " 					[Status] = 'Scheduled',"
                 CMD &= " 					VehicleID = @Vehicle,"
                 CMD &= " 					ServiceID = @ServiceID,"
                 CMD &= " 					EstimateID = '',"
@@ -132,7 +133,7 @@ Partial Public Class ShopManagementMKey
     End Sub
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        Dim CMD As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        Dim CMD As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
         _DatabaseConnection.Execute(CMD)
     End Sub
 
