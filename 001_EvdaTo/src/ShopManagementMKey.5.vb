@@ -20,7 +20,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sqlQuery &= "		isNull(cus.Cust_FName, '') AS FirstName, "
         sqlQuery &= "		isNull(cus.Cust_LName, '') AS LastName, "
-        sqlQuery &= "		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sqlQuery &= "		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sqlQuery &= "		isNull(veh.Make, '') AS VehicleMake, "
         sqlQuery &= "		isNull(veh.Model, '') AS VehicleModel, "
         sqlQuery &= "		wo.rec_date AS OrderDate, "
@@ -52,7 +52,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "         		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sqlQuery &= "         		isNull(cus.Cust_FName, '') AS FirstName, "
         sqlQuery &= "         		isNull(cus.Cust_LName, '') AS LastName, "
-        sqlQuery &= "         		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sqlQuery &= "         		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sqlQuery &= "         		isNull(veh.Make, '') AS VehicleMake, "
         sqlQuery &= "         		isNull(veh.Model, '') AS VehicleModel, "
         sqlQuery &= "         		wo.rec_date AS OrderDate, "
@@ -87,7 +87,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "         		isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sqlQuery &= "         		isNull(cus.Cust_FName, '') AS FirstName, "
         sqlQuery &= "         		isNull(cus.Cust_LName, '') AS LastName, "
-        sqlQuery &= "         		isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sqlQuery &= "         		isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sqlQuery &= "         		isNull(veh.Make, '') AS VehicleMake, "
         sqlQuery &= "         		isNull(veh.Model, '') AS VehicleModel, "
         ' This overload reports close_date as OrderDate, while the other two use rec_date. The
@@ -104,7 +104,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "         		ON wo.Vehicle_ID = veh.Vehicle_ID "
         ' Takes whole calendar days from StartDate through EndDate by the yyyy-MM-dd text of each
         ' date. Times on either Date argument are dropped.
-        sqlQuery &= "         WHERE  wo.close_date >= '{0} 0:0' AND wo.close_date <= '{1} 23:59'      "
+        sqlQuery &= "         WHERE  wo.close_date >= '{0} 0:0' AND wo.close_date < DATEADD(day, 1, '{1}')      "
         sqlQuery &= "         ORDER BY wo.ID DESC "
 
         sqlQuery = String.Format(sqlQuery, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
@@ -251,7 +251,7 @@ Partial Public Class ShopManagementMKey
         ' The ISNULL on the canned item's IsDeleted keeps points that have no canned items, since
         ' the left join gives those rows NULL there. Placeholder {0} is the shop phone and {1} is
         ' the header ID.
-        sqlQuery &= " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}"
+        sqlQuery &= " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (dbo.BOT_MPI_Point.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}"
         ' Rows come out in the same group-then-point order used by the template editor.
         sqlQuery &= " ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
@@ -292,7 +292,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "                                           BOT_MPI_Header INNER JOIN"
         sqlQuery &= "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         sqlQuery &= "                  WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        sqlQuery &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        sqlQuery &= "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         ' Starts as an empty item so the first row's MPIGroupID always differs from it and opens
         ' the first group.
@@ -301,8 +301,8 @@ Partial Public Class ShopManagementMKey
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(String.Format(sqlQuery, IdValue(MPIHeaderID)))
 
         ' Groups are built by watching for a change in MPIGroupID between rows. This relies on all
-        ' rows of one group arriving together, which the ORDER BY on group SequenceNo provides
-        ' only while no two groups share a sequence number.
+        ' rows of one group arriving together, which the ORDER BY on group SequenceNo and then
+        ' MPIGroupID provides even when groups share a sequence number.
         For Each R As DataRow In Results.Rows
             If Group.MPIGroupID <> R("MPIGroupID").ToString() Then
                 Group = New InspectionGroupItem(R("MPIGroupID"), R("GroupName"), R("GroupSequence"))
