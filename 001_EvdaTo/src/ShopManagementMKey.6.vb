@@ -194,8 +194,8 @@ Partial Public Class ShopManagementMKey
             I.Odometer = Row.Item("Odometer")
             I.DateTimeStamp = Row.Item("DateTimeStamp")
             I.OrderTotalBeforeInspection = Utilities.CheckDbNull(Row.Item("OrderTotalBeforeInspection"), 0)
-            I.Title = Row.Item("ReportTitle")
-            I.Status = Row.Item("InspectionStatus")
+            I.Title = Utilities.CheckDbNull(Row.Item("ReportTitle"), String.Empty)
+            I.Status = Utilities.CheckDbNull(Row.Item("InspectionStatus"), String.Empty)
             ' Null start and end times become Nothing and a null order total becomes 0, so the
             ' assignments below do not fail on DBNull.
             I.StartDateTime = Utilities.CheckDbNull(Row.Item("StartDateTime"), Nothing)
@@ -214,7 +214,7 @@ Partial Public Class ShopManagementMKey
         Sql += "                              BOT_Mobile_MPI_Header.YellowTotal, BOT_Mobile_MPI_Header.RedTotal, BOT_Mobile_MPI_Header.NoneTotal, ISNULL(BOT_Mobile_MPI_Header.Technician, '') AS Technician,"
         Sql += "                              ISNULL(BOT_Mobile_MPI_Header.ReportTitle, '') AS ReportTitle, ISNULL(BOT_Mobile_MPI_Header.InspectionStatus, '') AS InspectionStatus,"
         Sql += "                              ISNULL(CONVERT(nvarchar(4), Vehicle.veh_year), '') AS VehicleYear, ISNULL(Vehicle.Make, '') AS VehicleMake,"
-        Sql += "                                      ISNULL(Vehicle.Model, '') AS VehicleModel, Vehicle.vehicle_id AS VehicleID, customer_table.cust_id AS CustID,"
+        Sql += "                                      ISNULL(Vehicle.Model, '') AS VehicleModel, Vehicle.vehicle_id AS VehicleID, customer_table.id AS CustID,"
         Sql += "                                      ISNULL(customer_table.cust_FName, '') AS FirstName, ISNULL(customer_table.cust_LName, '') AS LastName,  ''  AS Company"
         ' The inner joins leave out any header whose customer or vehicle row is missing.
         Sql += "          FROM            BOT_Mobile_MPI_Header INNER JOIN"
@@ -296,7 +296,7 @@ Partial Public Class ShopManagementMKey
         Sql += " 		Hdr.CustID, Hdr.VehicleID, "
         Sql += " 		customer_table.cust_FName AS CustomerFirstName, customer_table.cust_LName AS CustomerLastName, "
         Sql += " 		'' AS CustomerCompany, "
-        Sql += " 		ISNULL(Vehicle.veh_year, '') AS VehicleYear, IsNull(Vehicle.Make,'') AS VehicleMake, IsNull(Vehicle.Model,'') AS VehicleModel, "
+        Sql += " 		ISNULL(CONVERT(nvarchar(4), Vehicle.veh_year), '') AS VehicleYear, IsNull(Vehicle.Make,'') AS VehicleMake, IsNull(Vehicle.Model,'') AS VehicleModel, "
         Sql += " 		Hdr.Odometer, Hdr.GreenTotal, Hdr.YellowTotal, Hdr.RedTotal, Hdr.NoneTotal, "
         ' The shop phone is a literal repeated on each row, so every upload carries it without a
         ' join to shop data.
