@@ -73,7 +73,7 @@ Partial Public Class ShopManagementMKey
             Dim blackOuts = String.Empty
             blackOuts += "BEGIN TRANSACTION" + Environment.NewLine
             For Each blackOut In Utilities.HolidayList()
-                blackOuts += String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", blackOut.ToString("yyyy-MM-dd")) + Environment.NewLine
+                blackOuts += String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", blackOut.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)) + Environment.NewLine
             Next
             blackOuts += "COMMIT TRANSACTION"
             _DatabaseConnection.Execute(blackOuts)
