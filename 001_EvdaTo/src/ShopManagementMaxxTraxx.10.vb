@@ -27,7 +27,7 @@ Partial Public Class ShopManagementMaxxTraxx
             SQL += "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             SQL += "              SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             SQL += "              FROM BOT_Mobile_MPI_Header"
-            SQL += "              WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            SQL += "              WHERE CustID = @CustomerID"
 
             'Inspection Started
             SQL += "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
