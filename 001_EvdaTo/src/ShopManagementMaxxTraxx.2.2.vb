@@ -153,7 +153,7 @@ Partial Public Class ShopManagementMaxxTraxx
             sCmd = sCmd & "BEGIN TRANSACTION" & Environment.NewLine
 
             For Each dt As Date In Utilities.HolidayList()
-                sCmd = sCmd & String.Format(" INSERT INTO  dbo.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", dt.ToString("yyyy-MM-dd")) & Environment.NewLine
+                sCmd = sCmd & String.Format(" INSERT INTO  dbo.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", dt.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
             Next
 
             sCmd = sCmd & "COMMIT TRANSACTION"
@@ -365,12 +365,13 @@ Partial Public Class ShopManagementMaxxTraxx
             sCmd = sCmd & "              	INSERT INTO dbo.[BOT_RepairOrderStatus] (RepairOrderID, StatusID)"
             sCmd = sCmd & "              	SELECT ID, StaID "
             sCmd = sCmd & " 				FROM dbo.InvoiceHeader"
-            sCmd = sCmd & "                 WHERE ID = @RepairOrderID"
+            sCmd = sCmd & " 				OUTER APPLY (SELECT TOP 1 s.StatusID AS PrevStatusID FROM dbo.[BOT_RepairOrderStatus] s WHERE s.RepairOrderID = InvoiceHeader.ID ORDER BY s.DateTimeStamp DESC) p"
+            sCmd = sCmd & "                 WHERE ID IN (SELECT i.ID FROM inserted i)"
             sCmd = sCmd & " 					AND StaID IS NOT NULL"
             ' A row is written only when StaID is not null and differs from the last logged
             ' status, or when the order has no history yet. Example: with 3 already logged, an
             ' update to 3 writes nothing, and an update to 5 writes 5.
-            sCmd = sCmd & " 					AND (@StatusID <> @PrevStatusID OR @PrevStatusID IS NULL) "
+            sCmd = sCmd & " 					AND (StaID <> p.PrevStatusID OR p.PrevStatusID IS NULL) "
             sCmd = sCmd & "             END"
 
             Try
@@ -420,7 +421,7 @@ Partial Public Class ShopManagementMaxxTraxx
             ' The LEFT JOIN with IS NULL keeps a phase only if this order has no row for it yet,
             ' so each phase is logged once, when it is first reached. Example: an order moving A,
             ' then B, then back to A logs A and B only; the return to A adds nothing.
-            sCmd = sCmd & " 	WHERE InvoiceHeader.ID = @RepairOrderID  AND [BOT_RepairOrderPhase].InvType IS NULL"
+            sCmd = sCmd & " 	WHERE InvoiceHeader.ID IN (SELECT i.ID FROM inserted i)  AND [BOT_RepairOrderPhase].InvType IS NULL"
             sCmd = sCmd & " 	"
             sCmd = sCmd & " END"
 
