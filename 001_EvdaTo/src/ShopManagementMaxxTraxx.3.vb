@@ -192,11 +192,11 @@ Partial Public Class ShopManagementMaxxTraxx
 			sql &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
 			sql &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
 			sql &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-			sql &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID INNER JOIN"
+			sql &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
 			sql &= " 																		   Customers ON Employees.CusID = Customers.ID"
 			' "IsDeleted <> 1" also drops rows where IsDeleted is NULL, because that comparison is
-			' unknown. Customers is inner-joined after the outer join, so a message whose sender
-			' has no employee-to-customer link is not returned.
+			' unknown. Employees and Customers are both outer-joined, so a message whose sender
+			' has no employee-to-customer link is returned with a blank name.
 			sql &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())"
 			' Broadcast messages are the ones stored with no recipient, which InsertTeamChat
 			' writes as DBNull. This branch has no placeholders and is never passed through
@@ -220,7 +220,7 @@ Partial Public Class ShopManagementMaxxTraxx
 			sql &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
 			sql &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
 			sql &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-			sql &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID INNER JOIN"
+			sql &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
 			sql &= " 																		   Customers ON Employees.CusID = Customers.ID"
 			sql &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE()) "
 			sql &= "                                                        AND ("
@@ -259,7 +259,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
 		sql &= " SELECT    TOP 1 TeamChatID, SentFromUserID, SentToUserID, MessageText, DateTimeStamp, ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '')  AS SentFromUserName"
 		sql &= "   FROM dbo.BOT_Mobile_TeamChat LEFT OUTER JOIN"
-		sql &= "        dbo.Employees ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employees.ID INNER JOIN"
+		sql &= "        dbo.Employees ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employees.ID LEFT OUTER JOIN"
 		sql &= " 		 Customers ON Employees.CusID = Customers.ID"
 		sql &= "   WHERE BOT_Mobile_TeamChat.IsDeleted = 0  "
 		sql &= "   ORDER BY DateTimeStamp DESC"
@@ -362,7 +362,7 @@ Partial Public Class ShopManagementMaxxTraxx
 		' Odom takes the larger of Mileage and MileageOut, with NULL read as 0. Only invoices that
 		' have an InvoiceDate and at least one non-zero reading are considered. TOP 1 returns the
 		' first row in this ordering.
-		sql &= " ORDER BY CASE WHEN Mileage > MileageOut THEN Mileage ELSE MileageOut END"
+		sql &= " ORDER BY CASE WHEN ISNULL(Mileage, 0) > ISNULL(MileageOut, 0) THEN ISNULL(Mileage, 0) ELSE ISNULL(MileageOut, 0) END"
 
 		sql = String.Format(sql, Utilities.Parameter(Vehicle.VehicleID))
 
@@ -581,9 +581,10 @@ Partial Public Class ShopManagementMaxxTraxx
 
 	Public Overrides Sub DeleteBlackOutDate(BlackOutDate As Date)
 
-		' The time part is dropped and the day is written as yyyy-MM-dd, so the value does not
-		' depend on the client culture. Every row stored for that day is removed.
-		_DatabaseConnection.Execute(String.Format("DELETE FROM  BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}'  ", BlackOutDate.Date.ToString("yyyy-MM-dd")))
+		' The time part is dropped and the day is written as yyyyMMdd, so the value depends on
+		' neither the client culture nor the server login's date order. Every row stored for that
+		' day is removed.
+		_DatabaseConnection.Execute(String.Format("DELETE FROM  BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}'  ", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)))
 
 	End Sub
 
@@ -591,7 +592,7 @@ Partial Public Class ShopManagementMaxxTraxx
 	Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
 
 		' No check is made for an existing row for the same day before inserting.
-		_DatabaseConnection.Execute(String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd")))
+		_DatabaseConnection.Execute(String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)))
 
 	End Sub
 
