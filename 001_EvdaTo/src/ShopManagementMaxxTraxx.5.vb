@@ -74,7 +74,7 @@ Partial Public Class ShopManagementMaxxTraxx
             & "                         dbo.CatalogCategory ON dbo.BOT_MPI_Point.CategoryID = dbo.CatalogCategory.ID " _
             & "WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1} " _
             & "ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
-        Return _DatabaseConnection.FillDataTable(String.Format(SQL, GetShop.Phone, FormatSqlId(MPIHeaderID)))
+        Return _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(GetShop.Phone), FormatSqlId(MPIHeaderID)))
     End Function
 
     Public Overrides Sub DeleteInspectionTemplate(MPIHeaderID As String)
@@ -103,7 +103,7 @@ Partial Public Class ShopManagementMaxxTraxx
         SQL += "                                           BOT_MPI_Header INNER JOIN"
         SQL += "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         SQL += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         ' Grouping compares each row only with the previous group, so it relies on all rows of one
         ' group arriving one after another in the ORDER BY result.
