@@ -228,23 +228,23 @@ Partial Public Class ShopManagementMaxxTraxx
             scoreCard = New ScoreCardItem()
             Dim dr As DataRow = dt.Rows(0)
             scoreCard.isPassedRuleCheckRequired = dr("IsPassedRuleCheckRequired")
-            scoreCard.totalRed = dr("TotalRed")
-            scoreCard.totalRedWithRecs = dr("TotalRedWithRecs")
-            scoreCard.totalRedWithNotes = dr("TotalRedWithNote")
-            scoreCard.totalRedPictures = dr("TotalRedPictures")
-            scoreCard.totalYellow = dr("TotalYellow")
-            scoreCard.totalYellowWithRecs = dr("TotalYellowWithRecs")
-            scoreCard.totalYellowWithNotes = dr("TotalYellowWithNote")
-            scoreCard.totalYellowPictures = dr("TotalYellowPictures")
-            scoreCard.totalGreen = dr("TotalGreen")
-            scoreCard.totalGreenPictures = dr("TotalGreenPictures")
+            scoreCard.totalRed = CheckDbNull(dr("TotalRed"), 0)
+            scoreCard.totalRedWithRecs = CheckDbNull(dr("TotalRedWithRecs"), 0)
+            scoreCard.totalRedWithNotes = CheckDbNull(dr("TotalRedWithNote"), 0)
+            scoreCard.totalRedPictures = CheckDbNull(dr("TotalRedPictures"), 0)
+            scoreCard.totalYellow = CheckDbNull(dr("TotalYellow"), 0)
+            scoreCard.totalYellowWithRecs = CheckDbNull(dr("TotalYellowWithRecs"), 0)
+            scoreCard.totalYellowWithNotes = CheckDbNull(dr("TotalYellowWithNote"), 0)
+            scoreCard.totalYellowPictures = CheckDbNull(dr("TotalYellowPictures"), 0)
+            scoreCard.totalGreen = CheckDbNull(dr("TotalGreen"), 0)
+            scoreCard.totalGreenPictures = CheckDbNull(dr("TotalGreenPictures"), 0)
             scoreCard.ruleRedNote = dr("IsRedNoteRequired")
             scoreCard.ruleRedRec = dr("IsRedRecRequired")
             scoreCard.ruleYellowNote = dr("IsYellowNoteRequired")
             scoreCard.ruleYellowRec = dr("IsYellowRecRequired")
-            scoreCard.ruleRedPicturesRequired = dr("RedPicturesRequired")
-            scoreCard.ruleYellowPicturesRequired = dr("YellowPicturesRequired")
-            scoreCard.ruleGreenPicturesRequired = dr("GreenPicturesRequired")
+            scoreCard.ruleRedPicturesRequired = CheckDbNull(dr("RedPicturesRequired"), 0)
+            scoreCard.ruleYellowPicturesRequired = CheckDbNull(dr("YellowPicturesRequired"), 0)
+            scoreCard.ruleGreenPicturesRequired = CheckDbNull(dr("GreenPicturesRequired"), 0)
             scoreCard.isVehicleImageRequired = dr("IsVehicleImageRequired")
             scoreCard.isVehicleImage = dr("IsVehicleImage")
             scoreCard.Technician = dr("Technician")
@@ -310,9 +310,9 @@ Partial Public Class ShopManagementMaxxTraxx
             result.IsConfigOnDatabaseHostRequired = True
             ' Any failure here is swallowed, leaving IPAddress and Port unset.
             Try
-                Dim registrykey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Microsoft SQL Server").OpenSubKey("SS").OpenSubKey("MSSQLServer").OpenSubKey("SuperSocketNetLib").OpenSubKey("Tcp")
-                result.Port = registrykey.GetValue("TcpPort")
-                registrykey.Close()
+                Using registrykey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Microsoft SQL Server\SS\MSSQLServer\SuperSocketNetLib\Tcp")
+                    result.Port = registrykey.GetValue("TcpPort")
+                End Using
                 result.IPAddress = NetworkComputerHelper.GetLocalIPAddress()
             Catch ex As Exception
 
@@ -394,10 +394,9 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim list As New List(Of CloudPrintItem)
         ' Results are newest first.
         Dim sql As String = "SELECT * FROM BOT_LSP_AutoPrint WHERE DateTimeStamp > '{0}' AND UPPER(ComputerName) = '{1}' ORDER BY DateTimeStamp DESC"
-        ' The time is sent to the second while the filter uses strictly greater. For example,
-        ' a row stamped 10:00:00.500 with LastDate 10:00:00.500 is sent as '10:00:00' and
-        ' passes again. Computer names are compared in upper case on both sides.
-        sql = String.Format(sql, LastDate.ToString("yyyy-MM-dd HH:mm:ss"), Utilities.Parameter(ComputerName.ToUpper))
+        ' The time is sent to the millisecond and the filter uses strictly greater.
+        ' Computer names are compared in upper case on both sides.
+        sql = String.Format(sql, LastDate.ToString("yyyy-MM-dd HH:mm:ss.fff"), Utilities.Parameter(ComputerName.ToUpper))
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In dt.Rows
             Dim item As New CloudPrintItem()
