@@ -73,7 +73,7 @@ Partial Public Class ShopManagementMaxxTraxx
     ''' <remarks></remarks>
     Public Overrides Function GetCustomerExtendedStats(Customer As CustomerItem) As CustomerExtendedStatsItem
         Dim oResults As New CustomerExtendedStatsItem
-        If Customer IsNot Nothing Then
+        If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
             ' The balance is RemBalance from the highest-ID disbursement that is neither voided
             ' nor deleted. COALESCE turns "no such row" into 0.
             Dim sSQL As String = "
@@ -106,7 +106,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
 
                 "
-            ' Parsing to Integer means only a number reaches the SQL text. An empty or non-numeric
+            ' Parsing to Integer means only a number reaches the SQL text. A non-numeric
             ' CustomerID throws a FormatException here instead of returning empty stats.
             sSQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, sSQL, Integer.Parse(Customer.CustomerID, System.Globalization.CultureInfo.InvariantCulture))
             Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSQL)
@@ -158,11 +158,11 @@ Partial Public Class ShopManagementMaxxTraxx
             'Get inspection information
             'Inspection Header Created
             sSQL &= "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
-            ' This uses the same StartDateTime filter as the next insert, so only started
-            ' inspections get a "Created" event.
+            ' Every inspection header gets a "Created" event, whether or not it has been
+            ' started.
             sSQL &= "              SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             sSQL &= "              FROM BOT_Mobile_MPI_Header"
-            sSQL &= "              WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            sSQL &= "              WHERE CustID = @CustomerID"
             'Inspection Started
             sSQL &= "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             sSQL &= "              SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection"
