@@ -211,7 +211,7 @@ Partial Public Class ShopManagementMaxxTraxx
             ' the SQL literal. PaymentDate takes the database server's time.
             sql &= " SELECT {0},{1},104,'{2}',NULL,{3},'{4}','{5}',GETDATE(),NULL,0,0"
 
-            sql = String.Format(sql,
+            sql = String.Format(System.Globalization.CultureInfo.InvariantCulture, sql,
                 ToSqlInteger(Payment.WorkOrder.Customer.CustomerID),
                 ToSqlInteger(Payment.WorkOrder.WorkOrderID),
                 Payment.PaymentType.Description.Replace("'", "''"),
@@ -253,7 +253,7 @@ Partial Public Class ShopManagementMaxxTraxx
         ' The date filter applies only when both dates are set. It compares against yyyy-MM-dd
         ' text covering StartDate through EndDate by whole day.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
