@@ -141,9 +141,9 @@ Partial Public Class ShopManagementMaxxTraxx
             ' empty, only BEGIN and COMMIT are sent.
             sql &= "BEGIN TRANSACTION" & Environment.NewLine
             For Each HolidayDate As Date In Utilities.HolidayList()
-                ' The date is written as yyyy-MM-dd, so the literal does not follow the client's
-                ' culture settings.
-                sql &= String.Format(" INSERT INTO  dbo.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", HolidayDate.ToString("yyyy-MM-dd")) & Environment.NewLine
+                ' The date is written as yyyyMMdd, so the literal does not follow the client's
+                ' culture settings or the server login's date order.
+                sql &= String.Format(" INSERT INTO  dbo.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", HolidayDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
             Next
             sql &= "COMMIT TRANSACTION"
 
@@ -320,14 +320,15 @@ Partial Public Class ShopManagementMaxxTraxx
             sql1 &= " 				WHERE dbo.[BOT_RepairOrderStatus].[RepairOrderID] = @RepairOrderID"
             sql1 &= "                 ORDER BY DateTimeStamp DESC"
             sql1 &= "              	INSERT INTO dbo.[BOT_RepairOrderStatus] (RepairOrderID, StatusID)"
-            sql1 &= "              	SELECT ID, StaID "
-            sql1 &= " 				FROM dbo.InvoiceHeader"
-            sql1 &= "                 WHERE ID = @RepairOrderID"
-            sql1 &= " 					AND StaID IS NOT NULL"
+            sql1 &= "              	SELECT h.ID, h.StaID "
+            sql1 &= " 				FROM dbo.InvoiceHeader h INNER JOIN inserted i ON h.ID = i.ID"
+            sql1 &= " 				OUTER APPLY (SELECT TOP 1 r.StatusID FROM dbo.[BOT_RepairOrderStatus] r"
+            sql1 &= " 					WHERE r.[RepairOrderID] = h.ID ORDER BY r.DateTimeStamp DESC) p"
+            sql1 &= "                 WHERE h.StaID IS NOT NULL"
             ' A row is logged only when the new status differs from the latest logged one, or when
             ' none has been logged yet. Saving the same status twice adds one row. The values come
             ' from InvoiceHeader and rows with a null StaID are skipped.
-            sql1 &= " 					AND (@StatusID <> @PrevStatusID OR @PrevStatusID IS NULL) "
+            sql1 &= " 					AND (h.StaID <> p.StatusID OR p.StatusID IS NULL) "
             sql1 &= "             END"
             ' Errors are ignored here. The trigger name then stays absent from sys.triggers, so
             ' the next startup tries to create it again.
@@ -370,13 +371,13 @@ Partial Public Class ShopManagementMaxxTraxx
             sql1 &= " 	SELECT @RepairOrderID = i.ID, @InvType = i.InvType  FROM inserted i"
             sql1 &= " 	INSERT INTO [dbo].[BOT_RepairOrderPhase] (RepairOrderID, InvType, DateTimeStamp)"
             sql1 &= " 	SELECT InvoiceHeader.ID, InvoiceHeader.InvType, getdate()"
-            sql1 &= " 	FROM dbo.InvoiceHeader LEFT  JOIN"
+            sql1 &= " 	FROM dbo.InvoiceHeader INNER JOIN inserted i ON InvoiceHeader.ID = i.ID LEFT  JOIN"
             sql1 &= " 			dbo.[BOT_RepairOrderPhase] ON InvoiceHeader.ID = [BOT_RepairOrderPhase].RepairOrderID AND "
             sql1 &= " 					InvoiceHeader.InvType = [BOT_RepairOrderPhase].InvType"
             ' The LEFT JOIN with IS NULL logs each (order, InvType) pair only once, with the time
             ' it first appeared. For example, a change from A to B and back to A logs A and B; the
             ' return to A adds nothing.
-            sql1 &= " 	WHERE InvoiceHeader.ID = @RepairOrderID  AND [BOT_RepairOrderPhase].InvType IS NULL"
+            sql1 &= " 	WHERE [BOT_RepairOrderPhase].InvType IS NULL"
             sql1 &= " 	"
             sql1 &= " END"
             Try
