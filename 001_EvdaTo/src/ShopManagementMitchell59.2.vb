@@ -233,7 +233,7 @@ Class ShopManagementMitchell59
         Sql += " WHERE (((Schedule.sched) Between #{0}# AND #{1}#))"
         Sql += " ORDER BY Schedule.sched;"
 
-        Dim sCommand As String = String.Format(Sql, StartDate.ToString("MM/dd/yyyy") & " 00:00:00", EndDate.ToString("MM/dd/yyyy") & " 23:23:59")
+        Dim sCommand As String = String.Format(Sql, StartDate.ToString("MM/dd/yyyy") & " 00:00:00", EndDate.ToString("MM/dd/yyyy") & " 23:59:59")
 
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(sCommand)
 
@@ -617,8 +617,8 @@ Class ShopManagementMitchell59
     Public Overrides Function GetTextMessagesByCustomer(Customer As CustomerItem) As System.Collections.Generic.List(Of TextMessageItem)
 
         ' Oldest first, so the conversation reads top to bottom.
-        Dim sSQL As String = "SELECT DISTINCT  *  from BOT_Text_Transaction Where CustID = '{0}' ORDER BY TimeSent ASC"
-        sSQL = String.Format(sSQL, Utilities.Parameter(Customer.CustomerID))
+        Dim sSQL As String = "SELECT DISTINCT  *  from BOT_Text_Transaction Where CustID = {0} ORDER BY TimeSent ASC"
+        sSQL = String.Format(sSQL, Val(Customer.CustomerID))
 
         Return ParseTextMessageDataTable(_DatabaseConnection.FillDataTable(sSQL))
 
@@ -641,7 +641,7 @@ Class ShopManagementMitchell59
         If dt.Rows.Count > 0 Then
 
             ' Returns Nothing when no template has this ID.
-            Return New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateMessage"), dt.Rows(0)("TemplateMessage"))
+            Return New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateName"), dt.Rows(0)("TemplateMessage"))
 
         Else
 
@@ -1131,7 +1131,7 @@ Class ShopManagementMitchell59
 
         ' The time is dropped so the value matches the date-only rows written by
         ' InsertBlackOutDate and by the holiday seeding.
-        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}' ", BlackOutDate.Date.ToString("yyyy-MM-dd")))
+        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate =  #{0}# ", BlackOutDate.Date.ToString("yyyy-MM-dd")))
 
     End Sub
 
@@ -1154,7 +1154,7 @@ Class ShopManagementMitchell59
             ' Recommendation.Vehicle must be set, since its ID is read without a check.
             oCommand.Parameters.AddWithValue("@VehicleID", Recommendation.Vehicle.VehicleID)
             ' The stored time is always 7:00 PM on the chosen day, whatever time the item carried.
-            oCommand.Parameters.AddWithValue("@RecommendDate", DateTime.Parse(Recommendation.RecommendDate.ToString("MM/dd/yyyy") & " 7:00:00 PM"))
+            oCommand.Parameters.AddWithValue("@RecommendDate", DateTime.Parse(Recommendation.RecommendDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " 7:00:00 PM", System.Globalization.CultureInfo.InvariantCulture))
             oCommand.Parameters.AddWithValue("@Note", Recommendation.RecommendText)
             oCommand.Parameters.AddWithValue("@CategoryID", Recommendation.CategoryID)
 
@@ -1989,9 +1989,8 @@ Class ShopManagementMitchell59
                 If Directory.Exists(WorkstationDirectory) Then
 
                     If File.Exists(Utilities.AppPath & "bot_launcher.exe") Then
-                        ' File.Copy does not overwrite. If bot_launcher.exe already exists in the
-                        ' workstation folder, it throws an IOException.
-                        File.Copy(Utilities.AppPath & "bot_launcher.exe", WorkstationDirectory & "bot_launcher.exe")
+                        ' An existing bot_launcher.exe in the workstation folder is replaced.
+                        File.Copy(Utilities.AppPath & "bot_launcher.exe", WorkstationDirectory & "bot_launcher.exe", True)
                     End If
 
                 End If
