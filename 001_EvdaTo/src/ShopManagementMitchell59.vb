@@ -76,8 +76,8 @@ Class ShopManagementMitchell59
 
         If Not Tables.Contains("BOT_LSP_BlackOut") Then
             _DatabaseConnection.Execute("CREATE TABLE BOT_LSP_BlackOut(BlackOutID AutoIncrement, BlackOutDate date)")
-            ' Dates go in as yyyy-MM-dd text, date part only. DeleteBlackOutDate matches on the
-            ' same form.
+            ' Dates go in as yyyy-MM-dd text, date part only. DeleteBlackOutDate matches the same
+            ' day.
             For Each D As DateTime In Utilities.HolidayList()
                 _DatabaseConnection.Execute(String.Format(" INSERT INTO BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", D.ToString("yyyy-MM-dd")))
             Next
@@ -621,8 +621,8 @@ Class ShopManagementMitchell59
 
     Public Overrides Function GetTextMessagesByCustomer(Customer As CustomerItem) As List(Of TextMessageItem)
         ' Unlike GetTextMessages, this returns the full history, oldest first.
-        Dim SQL As String = "SELECT DISTINCT  *  from BOT_Text_Transaction Where CustID = '{0}' ORDER BY TimeSent ASC"
-        SQL = String.Format(SQL, Utilities.Parameter(Customer.CustomerID))
+        Dim SQL As String = "SELECT DISTINCT  *  from BOT_Text_Transaction Where CustID = {0} ORDER BY TimeSent ASC"
+        SQL = String.Format(SQL, SqlNumber(Customer.CustomerID))
         Return ParseTextMessageDataTable(_DatabaseConnection.FillDataTable(SQL))
     End Function
 
@@ -642,7 +642,7 @@ Class ShopManagementMitchell59
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         If Data.Rows.Count > 0 Then
-            Dim nTemplate = New TitleDescriptionItem(Data.Rows(0)("TemplateID"), Data.Rows(0)("TemplateMessage"), Data.Rows(0)("TemplateMessage"))
+            Dim nTemplate = New TitleDescriptionItem(Data.Rows(0)("TemplateID"), Data.Rows(0)("TemplateName"), Data.Rows(0)("TemplateMessage"))
             Return nTemplate
         Else
             Return Nothing
@@ -856,7 +856,7 @@ Class ShopManagementMitchell59
                     OrderNumber = _DatabaseConnection.Scalar(SQL)
                 End If
 
-                Result = GetWorkOrder(New WorkOrderItem(OrderNumber))
+                If OrderNumber IsNot Nothing Then Result = GetWorkOrder(New WorkOrderItem(OrderNumber))
 
             End If
 
@@ -1086,10 +1086,10 @@ Class ShopManagementMitchell59
     End Function
 
     ''' <summary>
-    ''' Matches on the date part only, in yyyy-MM-dd text form.
+    ''' Matches on the date part only, as a #yyyy-MM-dd# date literal.
     ''' </summary>
     Public Overrides Sub DeleteBlackOutDate(BlackOutDate As Date)
-        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}' ", BlackOutDate.Date.ToString("yyyy-MM-dd")))
+        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_LSP_BlackOut WHERE BlackOutDate =  #{0}# ", BlackOutDate.Date.ToString("yyyy-MM-dd")))
     End Sub
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
@@ -1108,7 +1108,7 @@ Class ShopManagementMitchell59
             SQL &= " 		SELECT ?, ?, ?, NOW(), ?, '1970-01-01'"
             Dim Command As New OdbcCommand(SQL)
             Command.Parameters.AddWithValue("@VehicleID", Recommendation.Vehicle.VehicleID)
-            Command.Parameters.AddWithValue("@RecommendDate", Date.Parse(Recommendation.RecommendDate.ToString("MM/dd/yyyy") & " 7:00:00 PM"))
+            Command.Parameters.AddWithValue("@RecommendDate", Date.Parse(Recommendation.RecommendDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " 7:00:00 PM", System.Globalization.CultureInfo.InvariantCulture))
             Command.Parameters.AddWithValue("@Note", Recommendation.RecommendText)
             Command.Parameters.AddWithValue("@CategoryID", Recommendation.CategoryID)
             _DatabaseConnection.Execute(Command)
@@ -1645,10 +1645,9 @@ Class ShopManagementMitchell59
 
                 If IO.Directory.Exists(sWorkstationPath) Then
                     If IO.File.Exists(Utilities.AppPath() & "bot_launcher.exe") Then
-                        ' File.Copy without overwrite throws IOException if the launcher is
-                        ' already in the target. That exception stops the loop for any ini files
-                        ' left.
-                        IO.File.Copy(Utilities.AppPath() & "bot_launcher.exe", sWorkstationPath & "bot_launcher.exe")
+                        ' A launcher already in the target is replaced, so the loop goes on to
+                        ' any ini files left.
+                        IO.File.Copy(Utilities.AppPath() & "bot_launcher.exe", sWorkstationPath & "bot_launcher.exe", True)
                     End If
 
                 End If
