@@ -35,10 +35,11 @@ Partial Public Class ShopManagementMitchellSE
         Dim ShopPhone = GetShop().Phone
         Dim SQL As String = String.Empty
         SQL &= " Declare @LastDate datetime"
-        ' The saved mark is cut to whole seconds, so one second is added to keep the row it came
-        ' from out of the next run. A row stamped 10:15:30.400 is saved as 10:15:30, and the next
-        ' query asks only for stamps after 10:15:31.
-        SQL &= " Set @LastDate = DATEADD(second, 1, '{0}')"
+        ' The saved mark keeps milliseconds, and one millisecond is added so the row it came from
+        ' is left out of the next run while later rows in the same second are still read. A row
+        ' stamped 10:15:30.400 is saved as 10:15:30.400, and the next query asks only for stamps
+        ' after 10:15:30.401.
+        SQL &= " Set @LastDate = DATEADD(millisecond, 1, '{0}')"
         ' Orders without a RecordNumber row show their RepairOrderID as the order number.
         SQL &= " SELECT  SM.RepairOrder.RepairOrderID, COALESCE(SM.RecordNUmber.RecordNumberID, SM.RepairOrder.RepairOrderID) AS WorkOrderNumber, BOT_RepairOrderStatus.StatusDescription, "
         SQL &= " 			BOT_RepairOrderStatus.DateTimeStamp"
@@ -50,7 +51,7 @@ Partial Public Class ShopManagementMitchellSE
         SQL &= " 			SM.BOT_RepairOrderStatus.DateTimeStamp > DATEADD(day, -2, getdate())"
         ' Newest first, so row 0 holds the latest stamp, which becomes the next run's mark.
         SQL &= " ORDER BY DateTimeStamp DESC"
-        SQL = String.Format(SQL, LastDateTime.ToString("yyyy-MM-dd HH:mm:ss"))
+        SQL = String.Format(SQL, LastDateTime.ToString("yyyy-MM-dd HH:mm:ss.fff"))
 
         Dim dt = _DatabaseConnection.FillDataTable(SQL)
         If dt.Rows.Count > 0 Then
@@ -66,7 +67,7 @@ Partial Public Class ShopManagementMitchellSE
                 ' The mark is saved while the rows are being read, before the caller gets the
                 ' list. Those rows will not come back on a later call even if the caller fails to
                 ' send them. An empty result leaves the old mark in place.
-                If idx = 0 Then Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", status.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss"))
+                If idx = 0 Then Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", status.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss.fff"))
             Next
 
         End If
@@ -303,7 +304,7 @@ Partial Public Class ShopManagementMitchellSE
                         End Select
                     Next
                 Catch ex As Exception
-
+                    TotalSet = False
                 End Try
             End If
 
@@ -352,7 +353,7 @@ Partial Public Class ShopManagementMitchellSE
                         Win32Helper.SelectComboboxItem(AutomationElement.FromHandle(element1), Payment.PaymentType.Description)
 
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
             End If
