@@ -69,7 +69,7 @@ Partial Public Class ShopManagementMitchellSE
                         End Select
                     Next
                 Catch ex As Exception
-
+                    sucess = False
                 End Try
             End If
 
@@ -115,7 +115,7 @@ Partial Public Class ShopManagementMitchellSE
                         Dim cbo As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, wndbutclass, Nothing)
                         Win32Helper.SelectComboboxItem(AutomationElement.FromHandle(cbo), Payment.PaymentType.Description)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
             End If
@@ -222,10 +222,10 @@ Partial Public Class ShopManagementMitchellSE
         SQL = String.Format(SQL, MaxCount)
 
         ' The filter applies only when both dates are set, since #12:00:00 AM# equals an unset
-        ' Date. Both bounds are exclusive: after midnight of StartDate and before 23:59 of
-        ' EndDate.
+        ' Date. The range covers whole days: from midnight of StartDate up to, but not
+        ' including, midnight after EndDate.
         If StartDate <> #12:00:00 AM# AndAlso EndDate <> #12:00:00 AM# Then
-            SQL += String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL += String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
