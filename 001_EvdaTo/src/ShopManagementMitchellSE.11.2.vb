@@ -61,7 +61,7 @@ Partial Public Class ShopManagementMitchellSE
         ' The date range applies only when both dates are set. If either is Date.MinValue, calls
         ' from all dates are returned.
         If StartDate <> Date.MinValue AndAlso EndDate <> Date.MinValue Then
-            sql += String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            sql += String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
@@ -248,7 +248,7 @@ Partial Public Class ShopManagementMitchellSE
                          INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
                          SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL
                          FROM SM.BOT_Mobile_MPI_Header
-                         WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL
+                         WHERE CustID = @CustomerID AND DateTimeStamp IS NOT NULL
                          
                          INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)
                          SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection
