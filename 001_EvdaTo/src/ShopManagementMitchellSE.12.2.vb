@@ -68,8 +68,8 @@ Partial Public Class ShopManagementMitchellSE
             Dim LastStatusDate As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
             ' The watermark is written as whole seconds, so the one-second shift stops the last
             ' reported change from matching again. For example, a saved 10:15:30 only admits
-            ' stamps after 10:15:31.
-            WhereClause &= $" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp > DateAdd(Second, 1, '{LastStatusDate.ToString("yyyy-MM-dd HH:mm:ss")}') "
+            ' stamps from 10:15:31 on.
+            WhereClause &= $" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp >= DateAdd(Second, 1, '{LastStatusDate.ToString("yyyy-MM-dd HH:mm:ss")}') "
             If OrderBy = String.Empty Then
                 OrderBy = " ORDER BY BOT_RepairOrderPhase.DateTimeStamp DESC "
             End If
@@ -77,8 +77,8 @@ Partial Public Class ShopManagementMitchellSE
 
         ' An unset Date equals the default DateTime, so a zero date adds no bound.
         If Parameters.StartDate <> Nothing Then
-            ' The start bound begins at midnight of StartDate; the end bound below stops at 23:59
-            ' of EndDate.
+            ' The start bound begins at midnight of StartDate; the end bound below covers the
+            ' whole of EndDate.
             WhereClause &= $" AND  ro.DatePosted >= '{Parameters.StartDate.ToString("yyyy-MM-dd")} 0:0' "
             If OrderBy = String.Empty Then
                 OrderBy = " ORDER BY ro.DatePosted "
@@ -86,7 +86,7 @@ Partial Public Class ShopManagementMitchellSE
         End If
 
         If Parameters.EndDate <> Nothing Then
-            WhereClause &= $" AND  ro.DatePosted <= '{Parameters.EndDate.ToString("yyyy-MM-dd")} 23:59' "
+            WhereClause &= $" AND  ro.DatePosted < '{Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd")}' "
             If OrderBy = String.Empty Then
                 OrderBy = " ORDER BY ro.DatePosted "
             End If
