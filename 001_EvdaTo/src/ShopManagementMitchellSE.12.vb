@@ -55,6 +55,9 @@ Partial Public Class ShopManagementMitchellSE
                 INSERT INTO SM.Addresses (AddressTypeId, Company, Address, City, State, ZipCode)
                 VALUES (@AddressTypeId, ?, ?, ?, ?, ?)
 
+                INSERT INTO SM.CustomerAddresses (CustID, AddressId)
+                VALUES (@CustID, SCOPE_IDENTITY())
+
                 INSERT INTO SM.CustomerTaxes (CustId, TaxId)
                 SELECT @CustID, TaxId
                 FROM SM.Tax
@@ -80,8 +83,6 @@ Partial Public Class ShopManagementMitchellSE
             Cmd.Parameters.AddWithValue("@City", Truncate(Customer.City.Trim, 25))
             Cmd.Parameters.AddWithValue("@State", Truncate(Customer.State.Trim, 20))
             Cmd.Parameters.AddWithValue("@ZipCode", Truncate(Customer.Zip.Trim, 10))
-
-            Cmd.Parameters.AddWithValue("@Note", Customer.Note.Trim)
 
             ' The batch ends with SELECT @CustID, which the phone inserts below need as their
             ' key.
