@@ -175,6 +175,9 @@ Partial Public Class ShopManagementMitchellSE
                 INSERT INTO SM.Addresses (AddressTypeId, Company, Address, City, State, ZipCode)
                 VALUES (@AddressTypeId, ?, ?, ?, ?, ?)
 
+                INSERT INTO SM.CustomerAddresses (CustId, AddressId)
+                VALUES (@CustID, SCOPE_IDENTITY())
+
                 INSERT INTO SM.CustomerTaxes (CustId, TaxId)
                 SELECT @CustID, TaxId
                 FROM SM.Tax
@@ -200,7 +203,6 @@ Partial Public Class ShopManagementMitchellSE
             myCommand.Parameters.AddWithValue("@City", Utilities.Truncate(Customer.City.Trim(), 25))
             myCommand.Parameters.AddWithValue("@State", Utilities.Truncate(Customer.State.Trim(), 20))
             myCommand.Parameters.AddWithValue("@ZipCode", Utilities.Truncate(Customer.Zip.Trim(), 10))
-            myCommand.Parameters.AddWithValue("@Note", Customer.Note.Trim())
 
             ' The ID comes from the batch's closing SELECT. The phone inserts below need it, so
             ' they can only run after this call.
