@@ -126,7 +126,7 @@ Partial Public Class ShopManagementMitchellSE
             ' creates the table. An empty holiday list leaves only the BEGIN and COMMIT.
             sqlHoliday &= "BEGIN TRANSACTION" & Environment.NewLine
             For Each holidayItem As Date In Utilities.HolidayList()
-                sqlHoliday &= String.Format(" INSERT INTO SM.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", holidayItem.ToString("yyyy-MM-dd")) & Environment.NewLine
+                sqlHoliday &= String.Format(" INSERT INTO SM.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", holidayItem.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
             Next
             sqlHoliday &= "COMMIT TRANSACTION"
             _DatabaseConnection.Execute(sqlHoliday)
@@ -687,17 +687,13 @@ Partial Public Class ShopManagementMitchellSE
             sql &= " 				 DECLARE @RepairOrderID int"
             sql &= " 				 DECLARE @StatusDescription nvarchar(21)"
             sql &= " 				 DECLARE @PrevStatusDescription nvarchar(21)"
-            sql &= " 				   SELECT @RepairOrderID = i.RepairOrderID FROM inserted i"
-            sql &= " 				   SELECT @StatusDescription = isNull(i.StatusDescription, '') FROM inserted i"
-            sql &= " 				   SET @PrevStatusDescription = 'BOT'"
-            sql &= " 				   SELECT TOP 1 @PrevStatusDescription = ISNULL([SM].[BOT_RepairOrderStatus].[StatusDescription], 'BOT')"
-            sql &= "              		FROM [SM].[BOT_RepairOrderStatus] WHERE [SM].[BOT_RepairOrderStatus].[RepairOrderID] = @RepairOrderID"
-            sql &= "              		ORDER BY DateTimeStamp DESC"
             sql &= " 				   INSERT INTO [SM].[BOT_RepairOrderStatus] (RepairOrderID, StatusDescription)"
-            sql &= " 				   SELECT RepairOrderID, StatusDescription FROM SM.RepairOrder "
-            sql &= "              		WHERE RepairOrderID = @RepairOrderID"
-            sql &= "              		AND @StatusDescription <> ''"
-            sql &= "              		AND @StatusDescription <> @PrevStatusDescription"
+            sql &= " 				   SELECT RO.RepairOrderID, RO.StatusDescription FROM SM.RepairOrder RO"
+            sql &= "              		INNER JOIN inserted i ON i.RepairOrderID = RO.RepairOrderID"
+            sql &= "              		WHERE isNull(i.StatusDescription, '') <> ''"
+            sql &= "              		AND isNull(i.StatusDescription, '') <> ISNULL((SELECT TOP 1 ISNULL(S.StatusDescription, 'BOT')"
+            sql &= "              		FROM [SM].[BOT_RepairOrderStatus] S WHERE S.RepairOrderID = i.RepairOrderID"
+            sql &= "              		ORDER BY S.DateTimeStamp DESC), 'BOT')"
             sql &= "              END"
             Try
                 _DatabaseConnection.Execute(sql)
@@ -734,7 +730,7 @@ Partial Public Class ShopManagementMitchellSE
             sql &= " 	FROM SM.RepairOrder LEFT  JOIN"
             sql &= " 			SM.[BOT_RepairOrderPhase] ON RepairOrder.RepairOrderID = [BOT_RepairOrderPhase].RepairOrderID AND "
             sql &= " 					RepairOrder.RepairOrderPhaseID = [BOT_RepairOrderPhase].RepairOrderPhaseID"
-            sql &= " 	WHERE RepairOrder.RepairOrderID = @RepairOrderID  AND [BOT_RepairOrderPhase].RepairOrderPhaseID IS NULL"
+            sql &= " 	WHERE RepairOrder.RepairOrderID IN (SELECT i.RepairOrderID FROM inserted i)  AND [BOT_RepairOrderPhase].RepairOrderPhaseID IS NULL"
             sql &= " 	"
             sql &= " END"
             Try
@@ -743,8 +739,9 @@ Partial Public Class ShopManagementMitchellSE
             End Try
         End If
 
-        ' Returns one value as a JSON token. NULL becomes the bare word null, text that parses as
-        ' a float goes out unquoted, and anything else is quoted. Backslashes are doubled before
+        ' Returns one value as a JSON token. NULL becomes the bare word null, text written as a
+        ' plain JSON number that parses as a float goes out unquoted, and anything else is quoted,
+        ' with control characters written as \u00XX escapes. Backslashes are doubled before
         ' quotes are escaped, so the backslash added before each quote is not doubled again; a"b\c
         ' becomes "a\"b\\c". Inside the VB literal, "" stands for one double quote in the SQL.
         If Not colFunctionNames.Contains("BOT_JsonEscape") Then
@@ -754,10 +751,21 @@ Partial Public Class ShopManagementMitchellSE
 	                    as begin
  
 	                     if (@value is null) return 'null'
-	                     if (TRY_PARSE( @value as float) is not null) return @value
+	                     if (TRY_PARSE( @value as float) is not null
+	                         and @value not like '%[^0-9.eE+-]%'
+	                         and @value not like '+%' and @value not like '-[^0-9]%' and @value not like '[.eE]%'
+	                         and @value not like '0[0-9]%' and @value not like '-0[0-9]%'
+	                         and @value not like '%.' and @value not like '%.[^0-9]%' and @value not like '%[^0-9].%') return @value
 
 	                     set @value=replace(@value,'\','\\')
 	                     set @value=replace(@value,'""','\""')
+
+	                     declare @i int
+	                     set @i=0
+	                     while @i<32 begin
+	                       set @value=replace(@value collate Latin1_General_BIN,nchar(@i),'\u00'+substring('0123456789abcdef',@i/16+1,1)+substring('0123456789abcdef',@i%16+1,1))
+	                       set @i=@i+1
+	                     end
 
 	                     return '""'+@value+'""'
                     end
