@@ -104,8 +104,8 @@ Partial Public Class ShopManagementMitchellSE
 				Dim LProcessList As List(Of Process) = Process.GetProcesses.ToList
 				For Each ProcessItem As Process In LProcessList
 					If ProcessItem.ProcessName.ToLower.Contains("shopstream") Then
-						DebugHelper.WriteLog("Window Handle Found via running processes... " & ProcessItem.Handle.ToString)
-						Mitchell1WindowHandle = ProcessItem.Handle
+						DebugHelper.WriteLog("Window Handle Found via running processes... " & ProcessItem.MainWindowHandle.ToString)
+						Mitchell1WindowHandle = ProcessItem.MainWindowHandle
 						Exit For
 					End If
 				Next
@@ -173,6 +173,9 @@ Partial Public Class ShopManagementMitchellSE
 							End Select
 						Next
 					Catch ex As Exception
+						DebugHelper.WriteLog("Batch Payment lookup failed: " & ex.Message)
+						WorkOrderFoundFromLookup = False
+						WorkOrderFromScreen = New WorkOrderItem()
 					End Try
 
 					If WorkOrderFoundFromLookup = False Then
