@@ -214,7 +214,7 @@ Partial Public Class ShopManagementMitchellSE
             ' clause ensures at least one reading is nonzero.
             SQL &= "   SELECT TOP 1 Odom = CASE WHEN ISNULL(OdometerIn, 0) > ISNULL(OdometerOut, 0) THEN ISNULL(OdometerIn, 0) ELSE ISNULL(OdometerOut, 0) END, DatePosted"
             SQL &= "   FROM SM.RepairOrder WHERE (ISNULL(OdometerIn, 0) <> 0 OR ISNULL(OdometerOut, 0) <> 0) AND DatePosted IS NOT NULL AND VehicleID = {0}"
-            SQL &= "   ORDER BY CASE WHEN OdometerIn > OdometerOut THEN OdometerIn ELSE OdometerOut END"
+            SQL &= "   ORDER BY CASE WHEN ISNULL(OdometerIn, 0) > ISNULL(OdometerOut, 0) THEN ISNULL(OdometerIn, 0) ELSE ISNULL(OdometerOut, 0) END"
 
             SQL = String.Format(SQL, CInt(Vehicle.VehicleID))
 
@@ -443,7 +443,7 @@ Partial Public Class ShopManagementMitchellSE
     ''' <param name="BlackOutDate">Date/Time value to be inserted</param>
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As DateTime)
         ' The time of day is dropped, so the date is stored at midnight.
-        Dim SQL As String = String.Format("INSERT INTO [SM].[BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        Dim SQL As String = String.Format("INSERT INTO [SM].[BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
         _DatabaseConnection.Execute(SQL)
     End Sub
 
