@@ -166,7 +166,7 @@ Partial Public Class ShopManagementMitchellSE
         SQL &= "   SELECT TOP 1 Odom = CASE WHEN ISNULL(OdometerIn, 0) > ISNULL(OdometerOut, 0) THEN ISNULL(OdometerIn, 0) ELSE ISNULL(OdometerOut, 0) END, DatePosted"
         SQL &= "   FROM SM.RepairOrder WHERE (ISNULL(OdometerIn, 0) <> 0 OR ISNULL(OdometerOut, 0) <> 0) AND DatePosted IS NOT NULL AND VehicleID = {0}"
         ' Ascending order, so TOP 1 picks the row with the smallest reading as the baseline.
-        SQL &= "   ORDER BY CASE WHEN OdometerIn > OdometerOut THEN OdometerIn ELSE OdometerOut END"
+        SQL &= "   ORDER BY CASE WHEN ISNULL(OdometerIn, 0) > ISNULL(OdometerOut, 0) THEN ISNULL(OdometerIn, 0) ELSE ISNULL(OdometerOut, 0) END"
 
 
         SQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, SQL, Convert.ToInt32(Vehicle.VehicleID))
@@ -373,9 +373,9 @@ Partial Public Class ShopManagementMitchellSE
     End Sub
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        ' Only the date part is stored. Sending it as yyyy-MM-dd keeps it independent of the
-        ' client's date format.
-        Dim SQL As String = String.Format("INSERT INTO [SM].[BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        ' Only the date part is stored. Sending it as yyyyMMdd keeps it independent of the
+        ' client's date format and the server login's date order.
+        Dim SQL As String = String.Format("INSERT INTO [SM].[BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
 
         _DatabaseConnection.Execute(SQL)
     End Sub
@@ -518,9 +518,9 @@ Partial Public Class ShopManagementMitchellSE
                 ElseIf IsNumeric(ODO2) = False Then
                     Return CInt(ODO1)
                 Else
-                    If Val(ODO1) >= Val(ODO2) Then
+                    If CDbl(ODO1) >= CDbl(ODO2) Then
                         Return CInt(ODO1)
-                    ElseIf Val(ODO1) < Val(ODO2) Then
+                    ElseIf CDbl(ODO1) < CDbl(ODO2) Then
                         Return CInt(ODO2)
                     End If
                 End If
