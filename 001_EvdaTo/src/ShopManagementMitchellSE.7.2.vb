@@ -69,7 +69,7 @@ Partial Public Class ShopManagementMitchellSE
 		' ISNULL on the point's IsDeleted is needed because an outer-joined row with no point
 		' has NULL there, and a plain "= 0" test would drop the empty group.
 		SQL &= "                  WHERE        (SM.BOT_MPI_Header.MPIHeaderID = {0}) AND (SM.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(SM.BOT_MPI_Point.IsDeleted, 0) = 0)"
-		SQL &= "                  ORDER BY SM.BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+		SQL &= "                  ORDER BY SM.BOT_MPI_Group.SequenceNo, SM.BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 		' The first row never matches this starting item, so a group is always created for it.
 		Dim CurrentGroup As New InspectionGroupItem
 		Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, ToSqlId(MPIHeaderID)))
