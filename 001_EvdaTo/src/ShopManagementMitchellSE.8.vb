@@ -71,26 +71,26 @@ Partial Public Class ShopManagementMitchellSE
             With Table.Rows(0)
                 Result.isPassedRuleCheckRequired = .Item("IsPassedRuleCheckRequired")
 
-                Result.totalRed = .Item("TotalRed")
-                Result.totalRedWithRecs = .Item("TotalRedWithRecs")
-                Result.totalRedWithNotes = .Item("TotalRedWithNote")
-                Result.totalRedPictures = .Item("TotalRedPictures")
+                Result.totalRed = CheckDbNull(.Item("TotalRed"), 0)
+                Result.totalRedWithRecs = CheckDbNull(.Item("TotalRedWithRecs"), 0)
+                Result.totalRedWithNotes = CheckDbNull(.Item("TotalRedWithNote"), 0)
+                Result.totalRedPictures = CheckDbNull(.Item("TotalRedPictures"), 0)
 
-                Result.totalYellow = .Item("TotalYellow")
-                Result.totalYellowWithRecs = .Item("TotalYellowWithRecs")
-                Result.totalYellowWithNotes = .Item("TotalYellowWithNote")
-                Result.totalYellowPictures = .Item("TotalYellowPictures")
+                Result.totalYellow = CheckDbNull(.Item("TotalYellow"), 0)
+                Result.totalYellowWithRecs = CheckDbNull(.Item("TotalYellowWithRecs"), 0)
+                Result.totalYellowWithNotes = CheckDbNull(.Item("TotalYellowWithNote"), 0)
+                Result.totalYellowPictures = CheckDbNull(.Item("TotalYellowPictures"), 0)
 
-                Result.totalGreen = .Item("TotalGreen")
-                Result.totalGreenPictures = .Item("TotalGreenPictures")
+                Result.totalGreen = CheckDbNull(.Item("TotalGreen"), 0)
+                Result.totalGreenPictures = CheckDbNull(.Item("TotalGreenPictures"), 0)
 
                 Result.ruleRedNote = .Item("IsRedNoteRequired")
                 Result.ruleRedRec = .Item("IsRedRecRequired")
                 Result.ruleYellowNote = .Item("IsYellowNoteRequired")
                 Result.ruleYellowRec = .Item("IsYellowRecRequired")
-                Result.ruleRedPicturesRequired = .Item("RedPicturesRequired")
-                Result.ruleYellowPicturesRequired = .Item("YellowPicturesRequired")
-                Result.ruleGreenPicturesRequired = .Item("GreenPicturesRequired")
+                Result.ruleRedPicturesRequired = CheckDbNull(.Item("RedPicturesRequired"), 0)
+                Result.ruleYellowPicturesRequired = CheckDbNull(.Item("YellowPicturesRequired"), 0)
+                Result.ruleGreenPicturesRequired = CheckDbNull(.Item("GreenPicturesRequired"), 0)
 
                 Result.isVehicleImageRequired = .Item("IsVehicleImageRequired")
                 Result.isVehicleImage = .Item("IsVehicleImage")
@@ -317,9 +317,10 @@ Partial Public Class ShopManagementMitchellSE
         Else
             Result.IsConfigOnDatabaseHostRequired = True
             Try
-                Dim sqlexpress As RegistryKey = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Microsoft SQL Server").OpenSubKey("SHOPSTREAM").OpenSubKey("MSSQLServer").OpenSubKey("SuperSocketNetLib").OpenSubKey("Tcp")
-                Result.Port = sqlexpress.GetValue("TcpPort")
-                sqlexpress.Close()
+                Using sqlexpress As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Microsoft SQL Server\SHOPSTREAM\MSSQLServer\SuperSocketNetLib\Tcp")
+                    Result.Port = sqlexpress.GetValue("TcpPort")
+                    sqlexpress.Close()
+                End Using
                 Result.IPAddress = NetworkComputerHelper.GetLocalIPAddress
             Catch ex As Exception
             End Try
@@ -335,12 +336,13 @@ Partial Public Class ShopManagementMitchellSE
     ''' <remarks></remarks>
     Public Overrides Function CreateDatabaseConnection() As String
         Dim result As String = String.Empty
-        Dim dialog = New SQLServerConnectionDialog(GetDatabaseConnectionSettings(), "", "ShopMgt")
-        dialog.ShowDialog()
-        If Not dialog.IsCancelled Then
-            result = "BOT_M1SK"
-            OdbcHelper.CreateSQLServerODBC(result, dialog.ServerName, dialog.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
-        End If
+        Using dialog As New SQLServerConnectionDialog(GetDatabaseConnectionSettings(), "", "ShopMgt")
+            dialog.ShowDialog()
+            If Not dialog.IsCancelled Then
+                result = "BOT_M1SK"
+                OdbcHelper.CreateSQLServerODBC(result, dialog.ServerName, dialog.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
+            End If
+        End Using
         Return result
     End Function
 
@@ -403,11 +405,15 @@ Partial Public Class ShopManagementMitchellSE
 
         If Table.Rows.Count = 1 Then
             Row = Table.Rows(0)
-            Parameters = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", GetShop.Phone, Row.Item("TotalBeforeInspection"), Row.Item("TotalAfterInspection"),
-                                                    Row.Item("TotalDifference"), Row.Item("AverageBeforeInspection"), Row.Item("AverageAfterInspection"), Row.Item("AverageDifference"), Row.Item("TotalCount"), Row.Item("StartDate"), Row.Item("AverageBeforeStart"), Row.Item("AverageAfterStart"))
+            Parameters = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", UrlValue(GetShop.Phone), UrlValue(Row.Item("TotalBeforeInspection")), UrlValue(Row.Item("TotalAfterInspection")),
+                                                    UrlValue(Row.Item("TotalDifference")), UrlValue(Row.Item("AverageBeforeInspection")), UrlValue(Row.Item("AverageAfterInspection")), UrlValue(Row.Item("AverageDifference")), UrlValue(Row.Item("TotalCount")), UrlValue(Row.Item("StartDate")), UrlValue(Row.Item("AverageBeforeStart")), UrlValue(Row.Item("AverageAfterStart")))
             HttpHelper.ExecuteUrlAsync("https://vehhist.example/bot/web/inbound/reportmpistats.asp" & Parameters)
         End If
     End Sub
+
+    Private Shared Function UrlValue(Value As Object) As String
+        Return Uri.EscapeDataString(Convert.ToString(Value))
+    End Function
 
     ''' <summary>
     ''' Get list of print jobs that need to be performed
