@@ -22,10 +22,10 @@ Partial Public Class ShopManagementROWriter
 		sql = String.Format(sql,
 						MaxCount)
 
-		' Both dates must be set, or no date filter is applied. Both bounds are exclusive: a
-		' call stamped exactly 0:00 on StartDate or from 23:59 on EndDate is left out.
+		' Both dates must be set, or no date filter is applied. The range covers every
+		' moment from 0:00 on StartDate through the end of EndDate.
 		If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-			sql &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+			sql &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture), EndDate.AddDays(1).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
 		End If
 
 		If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
@@ -175,8 +175,8 @@ Partial Public Class ShopManagementROWriter
 
 			sql &= " 	UNION ALL"
 			sql &= " 	SELECT   1, SUM(AR_AMOUNT) AS BalanceDue, NULL, NULL, NULL, NULL, NULL, NULL"
-			sql &= " 	FROM (Customer INNER JOIN HRO ON Customer.CUST_NO = HRO.CUST_NO) INNER JOIN AR ON HRO.BILLTO = AR.ARCUSTNO"
-			sql &= " 	WHERE        Customer.CUST_NO = '{0}' AND ar_paid IS NULL"
+			sql &= " 	FROM AR"
+			sql &= " 	WHERE        AR.ARCUSTNO IN (SELECT HRO.BILLTO FROM HRO WHERE HRO.CUST_NO = '{0}') AND ar_paid IS NULL"
 
 			sql &= " )"
 			sql &= " WHERE ID = 1"
@@ -227,7 +227,7 @@ Partial Public Class ShopManagementROWriter
 			sql &= "                   Vehicle.YEAR AS VehicleYear, Vehicle.MAKE AS VehicleMake, Vehicle.MODEL AS VehicleModel "
 			sql &= " 			 FROM BOT_Mobile_MPI_Header LEFT OUTER JOIN"
 			sql &= "                            Vehicle ON BOT_Mobile_MPI_Header.VehicleID = Vehicle.VEH_NO"
-			sql &= " 			 WHERE CustID = '{0}' AND StartDateTime IS NOT NULL"
+			sql &= " 			 WHERE CustID = '{0}'"
 			sql &= " 			 UNION ALL "
 			sql &= "              SELECT 1, 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection, NULL"
 			sql &= " 			 , Vehicle.YEAR + ' ' +  Vehicle.MAKE + ' ' +  Vehicle.MODEL  AS YMM, "
