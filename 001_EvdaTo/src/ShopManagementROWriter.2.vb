@@ -20,7 +20,7 @@ Partial Public Class ShopManagementROWriter
         AppointsSql &= " ORDER BY Appoints.DATE ASC"
         ' The hyphens in this format are literal and not culture separators, so the #yyyy-MM-dd#
         ' literal is the same on every machine locale.
-        AppointsSql = String.Format(AppointsSql, StartDate.ToString("yyyy-MM-dd"))
+        AppointsSql = String.Format(AppointsSql, StartDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
         Dim AppointsTable As DataTable = _DatabaseConnection.FillDataTable(AppointsSql)
         For Each Row As DataRow In AppointsTable.Rows
             ' Only dates that have at least one appointment appear. Missing dates mean zero
@@ -215,7 +215,7 @@ Partial Public Class ShopManagementROWriter
         ' Treating a null IsDeleted as 0 keeps groups that have no points, which the loop below
         ' depends on.
         SQL &= " WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (IIF(BOT_MPI_Point.IsDeleted IS NULL, 0, BOT_MPI_Point.IsDeleted) = 0)"
-        SQL &= " ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL &= " ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Group As New InspectionGroupItem
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, CInt(MPIHeaderID)))
@@ -412,16 +412,16 @@ Partial Public Class ShopManagementROWriter
 
     Public Overrides Sub UpdateInspectionPoint(Point As InspectionPointItem)
 
-        Dim SQL As String = "UPDATE BOT_MPI_POINT SET [Description] = '{1}', [MileInterval] = {2}, [MonthInterval] = {3}, CategoryID = '{4}'   WHERE MPIPointID = {0}"
+        Dim SQL As String = "UPDATE BOT_MPI_POINT SET [Description] = '{1}', [MileInterval] = {2}, [MonthInterval] = {3}, CategoryID = {4}   WHERE MPIPointID = {0}"
 
-        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, Parameter(ReplaceIf(Point.CategoryID, String.Empty, "NULL")))
+        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, If(Point.CategoryID = String.Empty, "NULL", "'" & Parameter(Point.CategoryID) & "'"))
 
         _DatabaseConnection.Execute(SQL)
     End Sub
 
     Public Overrides Function InsertInspectionPoint(Point As InspectionPointItem) As Integer
-        Dim SQL As String = "INSERT INTO BOT_MPI_POINT  ([Description], [MileInterval], [MonthInterval], CategoryID ) VALUES ('{1}',{2}, {3}, '{4}' ) "
-        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, Parameter(ReplaceIf(Point.CategoryID, String.Empty, "NULL")))
+        Dim SQL As String = "INSERT INTO BOT_MPI_POINT  ([Description], [MileInterval], [MonthInterval], CategoryID ) VALUES ('{1}',{2}, {3}, {4} ) "
+        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, If(Point.CategoryID = String.Empty, "NULL", "'" & Parameter(Point.CategoryID) & "'"))
         _DatabaseConnection.Execute(SQL)
         ' The new point's ID is read as the highest MPIPointID after the insert.
         Return _DatabaseConnection.Scalar("SELECT MAX(MPIPointID) FROM BOT_MPI_POINT")
