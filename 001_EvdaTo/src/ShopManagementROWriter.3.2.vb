@@ -18,14 +18,14 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Sub UpdateInspectionPoint(Point As InspectionPointItem)
-        Dim SQL As String = "UPDATE BOT_MPI_POINT SET [Description] = '{1}', [MileInterval] = {2}, [MonthInterval] = {3}, CategoryID = '{4}'   WHERE MPIPointID = {0}"
-        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, Parameter(ReplaceIf(Point.CategoryID, String.Empty, "NULL")))
+        Dim SQL As String = "UPDATE BOT_MPI_POINT SET [Description] = '{1}', [MileInterval] = {2}, [MonthInterval] = {3}, CategoryID = {4}   WHERE MPIPointID = {0}"
+        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, If(Point.CategoryID = String.Empty, "NULL", "'" & Parameter(Point.CategoryID) & "'"))
         _DatabaseConnection.Execute(SQL)
     End Sub
 
     Public Overrides Function InsertInspectionPoint(Point As InspectionPointItem) As Integer
-        Dim SQL As String = "INSERT INTO BOT_MPI_POINT  ([Description], [MileInterval], [MonthInterval], CategoryID ) VALUES ('{1}',{2}, {3}, '{4}' ) "
-        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, Parameter(ReplaceIf(Point.CategoryID, String.Empty, "NULL")))
+        Dim SQL As String = "INSERT INTO BOT_MPI_POINT  ([Description], [MileInterval], [MonthInterval], CategoryID ) VALUES ('{1}',{2}, {3}, {4} ) "
+        SQL = String.Format(SQL, Point.MPIPointID, Parameter(Point.Description), Point.MileInterval, Point.MonthInterval, If(Point.CategoryID = String.Empty, "NULL", "'" & Parameter(Point.CategoryID) & "'"))
         _DatabaseConnection.Execute(SQL)
         Return _DatabaseConnection.Scalar("SELECT MAX(MPIPointID) FROM BOT_MPI_POINT")
     End Function
@@ -136,7 +136,9 @@ Partial Public Class ShopManagementROWriter
         If Table.Rows.Count = 1 Then
             Dim Row As DataRow = Table.Rows(0)
             Result.MPIID = MPIID
-            Result.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            If Not IsDBNull(Row("RepairOrderID")) Then
+                Result.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            End If
             Result.Customer = GetCustomer(New CustomerItem(Row("CustID")))
             Result.Vehicle = GetVehicle(New VehicleItem(Row("VehicleID")))
             If (Not IsDBNull(Row("TechnicianID"))) Then
@@ -146,8 +148,8 @@ Partial Public Class ShopManagementROWriter
             Result.Odometer = Row("Odometer")
             Result.DateTimeStamp = Row("DateTimeStamp")
             Result.OrderTotalBeforeInspection = CheckDbNull(Row("OrderTotalBeforeInspection"), 0)
-            Result.Title = Row("ReportTitle")
-            Result.Status = Row("InspectionStatus")
+            Result.Title = CheckDbNull(Row("ReportTitle"), String.Empty)
+            Result.Status = CheckDbNull(Row("InspectionStatus"), String.Empty)
             Result.StartDateTime = CheckDbNull(Row("StartDateTime"), Nothing)
             Result.EndDateTime = CheckDbNull(Row("EndDateTime"), Nothing)
             Result.OrderRevisionID = CheckDbNull(Row("OrderRevisionID"), String.Empty)
@@ -273,7 +275,7 @@ Partial Public Class ShopManagementROWriter
     Public Overrides Function InsertInspectionToWorkOrder(MPIID As Integer, URL As String) As Boolean
         Dim SQL As String = String.Empty
         SQL &= "         UPDATE [{2}] INNER JOIN BOT_Mobile_MPI_Header ON [{2}].RO_NO = BOT_Mobile_MPI_Header.RepairOrderId"
-        SQL &= "             SET [{2}].COMMENTS = IIF([{2}].COMMENTS IS NULL OR [{2}].COMMENTS = '', '', [{2}].COMMENTS + CHR(10) + CHR(13)) + '{1}'"
+        SQL &= "             SET [{2}].COMMENTS = IIF([{2}].COMMENTS IS NULL OR [{2}].COMMENTS = '', '', [{2}].COMMENTS + CHR(13) + CHR(10)) + '{1}'"
         SQL &= "         WHERE BOT_Mobile_MPI_Header.MPIID = {0}"
         _DatabaseConnection.Execute(String.Format(SQL, MPIID, Parameter(URL), "RO"))
         _DatabaseConnection.Execute(String.Format(SQL, MPIID, Parameter(URL), "ERO"))
