@@ -114,7 +114,9 @@ Public Partial Class ShopManagementROWriter
         If dt.Rows.Count = 1 Then
             Dim dr As DataRow = dt.Rows(0)
             Inspection.MPIID = MPIID
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(CStr(dr("RepairOrderID"))))
+            If Not IsDBNull(dr("RepairOrderID")) Then
+                Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(CStr(dr("RepairOrderID"))))
+            End If
             Inspection.Customer = GetCustomer(New CustomerItem(CStr(dr("CustID"))))
             Inspection.Vehicle = GetVehicle(New VehicleItem(CStr(dr("VehicleID"))))
             If Not IsDBNull(dr("TechnicianID")) Then
@@ -125,8 +127,8 @@ Public Partial Class ShopManagementROWriter
             Inspection.Odometer = dr("Odometer")
             Inspection.DateTimeStamp = dr("DateTimeStamp")
             Inspection.OrderTotalBeforeInspection = CheckDbNull(dr("OrderTotalBeforeInspection"), 0)
-            Inspection.Title = dr("ReportTitle")
-            Inspection.Status = dr("InspectionStatus")
+            Inspection.Title = CheckDbNull(dr("ReportTitle"), String.Empty)
+            Inspection.Status = CheckDbNull(dr("InspectionStatus"), String.Empty)
             Inspection.StartDateTime = CheckDbNull(dr("StartDateTime"), Nothing)
             Inspection.EndDateTime = CheckDbNull(dr("EndDateTime"), Nothing)
             Inspection.OrderRevisionID = CheckDbNull(dr("OrderRevisionID"), String.Empty)
@@ -250,7 +252,7 @@ Public Partial Class ShopManagementROWriter
     Public Overrides Function InsertInspectionToWorkOrder(MPIID As Integer, URL As String) As Boolean
         Dim strSQL As String = String.Empty
         strSQL &= "         UPDATE [{2}] INNER JOIN BOT_Mobile_MPI_Header ON [{2}].RO_NO = BOT_Mobile_MPI_Header.RepairOrderId"
-        strSQL &= "             SET [{2}].COMMENTS = IIF([{2}].COMMENTS IS NULL OR [{2}].COMMENTS = '', '', [{2}].COMMENTS + CHR(10) + CHR(13)) + '{1}'"
+        strSQL &= "             SET [{2}].COMMENTS = IIF([{2}].COMMENTS IS NULL OR [{2}].COMMENTS = '', '', [{2}].COMMENTS + CHR(13) + CHR(10)) + '{1}'"
         strSQL &= "         WHERE BOT_Mobile_MPI_Header.MPIID = {0}"
 
         _DatabaseConnection.Execute(String.Format(strSQL, MPIID, Parameter(URL), "RO"))
