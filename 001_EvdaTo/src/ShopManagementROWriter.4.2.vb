@@ -77,24 +77,24 @@ Partial Public Class ShopManagementROWriter
 			Dim dr As DataRow = dt.Rows(0)
 
 			sReturn.isPassedRuleCheckRequired = CBool(dr("IsPassedRuleCheckRequired"))
-			sReturn.totalRed = CInt(dr("TotalRed"))
-			sReturn.totalRedWithRecs = CInt(dr("TotalRedWithRecs"))
-			sReturn.totalRedWithNotes = CInt(dr("TotalRedWithNote"))
-			sReturn.totalRedPictures = CInt(dr("TotalRedPictures"))
-			sReturn.totalYellow = CInt(dr("TotalYellow"))
-			sReturn.totalYellowWithRecs = CInt(dr("TotalYellowWithRecs"))
-			sReturn.totalYellowWithNotes = CInt(dr("TotalYellowWithNote"))
-			sReturn.totalYellowPictures = CInt(dr("TotalYellowPictures"))
-			sReturn.totalGreen = CInt(dr("TotalGreen"))
-			sReturn.totalGreenPictures = CInt(dr("TotalGreenPictures"))
+			sReturn.totalRed = CInt(Utilities.CheckDbNull(dr("TotalRed"), 0))
+			sReturn.totalRedWithRecs = CInt(Utilities.CheckDbNull(dr("TotalRedWithRecs"), 0))
+			sReturn.totalRedWithNotes = CInt(Utilities.CheckDbNull(dr("TotalRedWithNote"), 0))
+			sReturn.totalRedPictures = CInt(Utilities.CheckDbNull(dr("TotalRedPictures"), 0))
+			sReturn.totalYellow = CInt(Utilities.CheckDbNull(dr("TotalYellow"), 0))
+			sReturn.totalYellowWithRecs = CInt(Utilities.CheckDbNull(dr("TotalYellowWithRecs"), 0))
+			sReturn.totalYellowWithNotes = CInt(Utilities.CheckDbNull(dr("TotalYellowWithNote"), 0))
+			sReturn.totalYellowPictures = CInt(Utilities.CheckDbNull(dr("TotalYellowPictures"), 0))
+			sReturn.totalGreen = CInt(Utilities.CheckDbNull(dr("TotalGreen"), 0))
+			sReturn.totalGreenPictures = CInt(Utilities.CheckDbNull(dr("TotalGreenPictures"), 0))
 
 			sReturn.ruleRedNote = CBool(dr("IsRedNoteRequired"))
 			sReturn.ruleRedRec = CBool(dr("IsRedRecRequired"))
 			sReturn.ruleYellowNote = CBool(dr("IsYellowNoteRequired"))
 			sReturn.ruleYellowRec = CBool(dr("IsYellowRecRequired"))
-			sReturn.ruleRedPicturesRequired = CInt(dr("RedPicturesRequired"))
-			sReturn.ruleYellowPicturesRequired = CInt(dr("YellowPicturesRequired"))
-			sReturn.ruleGreenPicturesRequired = CInt(dr("GreenPicturesRequired"))
+			sReturn.ruleRedPicturesRequired = CInt(Utilities.CheckDbNull(dr("RedPicturesRequired"), 0))
+			sReturn.ruleYellowPicturesRequired = CInt(Utilities.CheckDbNull(dr("YellowPicturesRequired"), 0))
+			sReturn.ruleGreenPicturesRequired = CInt(Utilities.CheckDbNull(dr("GreenPicturesRequired"), 0))
 			sReturn.isVehicleImageRequired = CBool(Utilities.CheckDbNull(dr("IsVehicleImageRequired"), True))
 			sReturn.isVehicleImage = CBool(Utilities.CheckDbNull(dr("IsVehicleImage"), False))
 			sReturn.Technician = CStr(Utilities.CheckDbNull(dr("Technician"), String.Empty))
@@ -265,14 +265,18 @@ Partial Public Class ShopManagementROWriter
 		Dim regKey As RegistryKey = Nothing
 
 		Try
-			' OpenSubKey returns Nothing for a missing key, so the chained call throws. The catch
+			' OpenSubKey returns Nothing for a missing key, so the next call throws. The catch
 			' then keeps the default path and file.
-			regKey = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer")
+			Using swKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software"), pasKey As RegistryKey = swKey.OpenSubKey("Progressive Automotive Systems")
+				regKey = pasKey.OpenSubKey("R.O. Writer")
+			End Using
 			If regKey IsNot Nothing Then
 				DataPath = Utilities.FormatPath(CStr(regKey.GetValue("DataPath")))
 				DataFile = CStr(regKey.GetValue("DataFile"))
 			End If
 		Catch ex As Exception
+		Finally
+			If regKey IsNot Nothing Then regKey.Close()
 		End Try
 
 		Dim ofdSelectFile As New OpenFileDialog()
@@ -325,20 +329,26 @@ Partial Public Class ShopManagementROWriter
 		Try
 			' The key is opened writable. Slot 1 is written unconditionally, which replaces any
 			' button that slot already held.
-			regKey = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer").OpenSubKey("Toolbar", True)
+			Using swKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software"), pasKey As RegistryKey = swKey.OpenSubKey("Progressive Automotive Systems"), rowKey As RegistryKey = pasKey.OpenSubKey("R.O. Writer")
+				regKey = rowKey.OpenSubKey("Toolbar", True)
+			End Using
 		Catch ex As Exception
 			'some reason the tool bar info is not there we ignore this
 		End Try
 		If regKey IsNot Nothing Then
 
-			' set the long values here
-			regKey.SetValue("AppWindowTitle1", "Pro Pack", RegistryValueKind.String)
-			regKey.SetValue("ButtonCaption1", "Pro Pack", RegistryValueKind.String)
-			regKey.SetValue("ButtonTooltip1", "Pro Pack", RegistryValueKind.String)
-			regKey.SetValue("ImageFile1", "", RegistryValueKind.String)
-			regKey.SetValue("ProgToRun1", Utilities.AppPath() & "bot_launcher.exe", RegistryValueKind.String)
-			' mark as visible
-			regKey.SetValue("ShowButton1", "1", RegistryValueKind.String)
+			Try
+				' set the long values here
+				regKey.SetValue("AppWindowTitle1", "Pro Pack", RegistryValueKind.String)
+				regKey.SetValue("ButtonCaption1", "Pro Pack", RegistryValueKind.String)
+				regKey.SetValue("ButtonTooltip1", "Pro Pack", RegistryValueKind.String)
+				regKey.SetValue("ImageFile1", "", RegistryValueKind.String)
+				regKey.SetValue("ProgToRun1", Utilities.AppPath() & "bot_launcher.exe", RegistryValueKind.String)
+				' mark as visible
+				regKey.SetValue("ShowButton1", "1", RegistryValueKind.String)
+			Finally
+				regKey.Close()
+			End Try
 
 		End If
 
@@ -497,7 +507,7 @@ Partial Public Class ShopManagementROWriter
 		' The date is written as an Access # literal in a fixed format, so the current culture
 		' cannot change how it is read. Both sides are uppercased, so computer names match
 		' regardless of case.
-		szSQL = String.Format(szSQL, LastDate.ToString("yyyy-MM-dd HH:mm:ss"), Utilities.Parameter(ComputerName.ToUpper()))
+		szSQL = String.Format(szSQL, LastDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), Utilities.Parameter(ComputerName.ToUpper()))
 
 		Dim dt As DataTable = _DatabaseConnection.FillDataTable(szSQL)
 		For Each dr As DataRow In dt.Rows
