@@ -64,16 +64,16 @@ Partial Public Class ShopManagementROWriter
             result = New ScoreCardItem()
             Dim dr As DataRow = dt.Rows(0)
             result.isPassedRuleCheckRequired = dr("IsPassedRuleCheckRequired")
-            result.totalRed = dr("TotalRed")
-            result.totalRedWithRecs = dr("TotalRedWithRecs")
-            result.totalRedWithNotes = dr("TotalRedWithNote")
-            result.totalRedPictures = dr("TotalRedPictures")
-            result.totalYellow = dr("TotalYellow")
-            result.totalYellowWithRecs = dr("TotalYellowWithRecs")
-            result.totalYellowWithNotes = dr("TotalYellowWithNote")
-            result.totalYellowPictures = dr("TotalYellowPictures")
-            result.totalGreen = dr("TotalGreen")
-            result.totalGreenPictures = dr("TotalGreenPictures")
+            result.totalRed = Utilities.CheckDbNull(dr("TotalRed"), 0)
+            result.totalRedWithRecs = Utilities.CheckDbNull(dr("TotalRedWithRecs"), 0)
+            result.totalRedWithNotes = Utilities.CheckDbNull(dr("TotalRedWithNote"), 0)
+            result.totalRedPictures = Utilities.CheckDbNull(dr("TotalRedPictures"), 0)
+            result.totalYellow = Utilities.CheckDbNull(dr("TotalYellow"), 0)
+            result.totalYellowWithRecs = Utilities.CheckDbNull(dr("TotalYellowWithRecs"), 0)
+            result.totalYellowWithNotes = Utilities.CheckDbNull(dr("TotalYellowWithNote"), 0)
+            result.totalYellowPictures = Utilities.CheckDbNull(dr("TotalYellowPictures"), 0)
+            result.totalGreen = Utilities.CheckDbNull(dr("TotalGreen"), 0)
+            result.totalGreenPictures = Utilities.CheckDbNull(dr("TotalGreenPictures"), 0)
 
             result.ruleRedNote = dr("IsRedNoteRequired")
             result.ruleRedRec = dr("IsRedRecRequired")
@@ -81,9 +81,9 @@ Partial Public Class ShopManagementROWriter
             result.ruleYellowNote = dr("IsYellowNoteRequired")
             result.ruleYellowRec = dr("IsYellowRecRequired")
 
-            result.ruleRedPicturesRequired = dr("RedPicturesRequired")
-            result.ruleYellowPicturesRequired = dr("YellowPicturesRequired")
-            result.ruleGreenPicturesRequired = dr("GreenPicturesRequired")
+            result.ruleRedPicturesRequired = Utilities.CheckDbNull(dr("RedPicturesRequired"), 0)
+            result.ruleYellowPicturesRequired = Utilities.CheckDbNull(dr("YellowPicturesRequired"), 0)
+            result.ruleGreenPicturesRequired = Utilities.CheckDbNull(dr("GreenPicturesRequired"), 0)
 
             ' IsVehicleImageRequired has no default in the SQL, so True is passed here as the
             ' fallback for a missing setting.
@@ -232,12 +232,16 @@ Partial Public Class ShopManagementROWriter
         Try
             ' OpenSubKey returns Nothing for a missing key, so a missing level throws at the next
             ' call. The catch then keeps the default path and file.
-            regkey = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer")
+            Using software As RegistryKey = Registry.CurrentUser.OpenSubKey("Software"), vendor As RegistryKey = software.OpenSubKey("Progressive Automotive Systems")
+                regkey = vendor.OpenSubKey("R.O. Writer")
+            End Using
             If (regkey IsNot Nothing) Then
                 initPath = Utilities.FormatPath(CStr(regkey.GetValue("DataPath")))
                 initFile = CStr(regkey.GetValue("DataFile"))
             End If
         Catch ex As Exception
+        Finally
+            If (regkey IsNot Nothing) Then regkey.Close()
         End Try
 
         Dim dialog = New OpenFileDialog
@@ -273,7 +277,9 @@ Partial Public Class ShopManagementROWriter
         Try
             ' The key is opened writable. If any level is missing, no toolbar values are written
             ' but the shop details are still updated below.
-            key = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer").OpenSubKey("Toolbar", True)
+            Using software As RegistryKey = Registry.CurrentUser.OpenSubKey("Software"), vendor As RegistryKey = software.OpenSubKey("Progressive Automotive Systems"), product As RegistryKey = vendor.OpenSubKey("R.O. Writer")
+                key = product.OpenSubKey("Toolbar", True)
+            End Using
         Catch ex As Exception
         End Try
         If (key IsNot Nothing) Then
@@ -284,6 +290,7 @@ Partial Public Class ShopManagementROWriter
             ' The button runs bot_launcher.exe from the application folder.
             key.SetValue("ProgToRun1", String.Concat(Utilities.AppPath(), "bot_launcher.exe"), RegistryValueKind.String)
             key.SetValue("ShowButton1", "1", RegistryValueKind.String)
+            key.Close()
         End If
 
         'Update Shop Info
@@ -423,7 +430,7 @@ Partial Public Class ShopManagementROWriter
         ' LastDate is not read again. Newest jobs come first.
         Dim query As String = "SELECT * FROM BOT_LSP_AutoPrint WHERE DateTimeStamp > #{0}# AND UCASE(ComputerName) = '{1}' ORDER BY DateTimeStamp DESC"
         ' Both sides are upper-cased, so the computer name matches regardless of case.
-        query = String.Format(query, LastDate.ToString("yyyy-MM-dd HH:mm:ss"), Utilities.Parameter(ComputerName.ToUpper()))
+        query = String.Format(query, LastDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), Utilities.Parameter(ComputerName.ToUpper()))
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(query)
         For Each dr As DataRow In dt.Rows
