@@ -118,7 +118,7 @@ Partial Public Class ShopManagementROWriter
         If LastQueueDate = DateTime.MinValue OrElse LastQueueDate < "1/1/2000" Then
             sSQL += " DATEADD('d', -7, now()) " ' Default is 7 days
         Else
-            sSQL += " CDate(#" & LastQueueDate.ToShortDateString & "#) "
+            sSQL += " CDate(#" & LastQueueDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
 
         End If
 
@@ -242,7 +242,7 @@ Partial Public Class ShopManagementROWriter
                             CATAGORY.CATAGORY AS CategoryID,
                             CATAGORY.DESCRIPT AS Category,
          		            ({1}.ITEM_NO * 1000)  AS Sequence
-                     FROM {1} INNER JOIN
+                     FROM {1} LEFT JOIN
                             CATAGORY ON {1}.CATAGORY = CATAGORY.CATAGORY
                      WHERE {1}.RO_NO = '{0}' AND ((({1}.[ITEM_NO])<>''))  AND DECLINED = 0
                     UNION ALL
@@ -411,9 +411,10 @@ Partial Public Class ShopManagementROWriter
 #Region "Payments"
     Public Overrides Function InsertWorkOrderPayment(Payment As PaymentItem) As PaymentItem
         If Not Payment.WorkOrder Is Nothing AndAlso Not Payment.WorkOrder.Customer Is Nothing Then
+            Dim PaymentPosition As String = _DatabaseConnection.Scalar("SELECT TOP 1 POSITION FROM CARDS WHERE PayType_Guid = '{" & Parameter(Payment.PaymentType.PaymentTypeID) & "}'")
             Dim sSQL As String = " INSERT INTO Advance ([DATE], BOXFER, RO_NO, REFERENCE, Authorization, Expiration, AMOUNT, TYPE, CUST_NO, AddPayment,  PAYTYPE_GUID, ROW_GUID)"
             sSQL += " SELECT DATE(), 0, '{0}', '{1}', '{2}', '', {3}, '{7}', '{4}', 0, '{5}', '{6}'"
-            sSQL = String.Format(sSQL, Parameter(Payment.WorkOrder.WorkOrderID), Parameter(Payment.TransactionId), Parameter(Payment.AuthorizationCode), Payment.Amount, Parameter(Payment.WorkOrder.Customer.CustomerID), Parameter(Payment.PaymentType.PaymentTypeID), Guid.NewGuid.ToString())
+            sSQL = String.Format(sSQL, Parameter(Payment.WorkOrder.WorkOrderID), Parameter(Payment.TransactionId), Parameter(Payment.AuthorizationCode), Payment.Amount, Parameter(Payment.WorkOrder.Customer.CustomerID), Parameter(Payment.PaymentType.PaymentTypeID), Guid.NewGuid.ToString(), Parameter(PaymentPosition))
             _DatabaseConnection.Execute(sSQL)
         End If
         Return Payment
@@ -444,7 +445,7 @@ Partial Public Class ShopManagementROWriter
         sSQL = String.Format(sSQL, MaxCount)
 
         If StartDate <> DateTime.MinValue AndAlso EndDate <> DateTime.MinValue Then
-            sSQL += String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            sSQL += String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture), EndDate.AddDays(1).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
         End If
         If Not Customer Is Nothing AndAlso Customer.CustomerID <> String.Empty Then
             sSQL += String.Format(" AND CustID = '{0}' ", Parameter(Customer.CustomerID))
