@@ -40,7 +40,7 @@ Partial Public Class ShopManagementROWriter
         SQL &= " 	VALUES ({0}, {1}, '{2}', '{3}', #{4}#, now())"
 
         SQL = String.Format(SQL, CType(ReviewDetail.Source, Integer), ReviewDetail.RatingValue, Utilities.Parameter(ReviewDetail.Person),
-                            Utilities.Parameter(ReviewDetail.ReviewText), ReviewDetail.ReviewDate)
+                            Utilities.Parameter(ReviewDetail.ReviewText), ReviewDetail.ReviewDate.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
 
         _DatabaseConnection.Execute(SQL)
     End Sub
@@ -60,11 +60,11 @@ Partial Public Class ShopManagementROWriter
             SQL &= " 				DateTimeStamp = now()"
             SQL &= " 		WHERE SourceID = {0}"
 
-            _DatabaseConnection.Execute(String.Format(SQL, CType(Review.Source, Integer), Review.AverageRating, Review.TotalRatings))
+            _DatabaseConnection.Execute(String.Format(SQL, CType(Review.Source, Integer), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings))
         Else
             SQL = " 		INSERT INTO  BOT_Text_ReviewSummary (SourceID, AverageRating, TotalRatings)"
             SQL &= " 		VALUES ({0}, {1}, {2})"
-            _DatabaseConnection.Execute(String.Format(SQL, CType(Review.Source, Integer), Review.AverageRating, Review.TotalRatings))
+            _DatabaseConnection.Execute(String.Format(SQL, CType(Review.Source, Integer), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings))
         End If
 
     End Sub
@@ -84,7 +84,7 @@ Partial Public Class ShopManagementROWriter
         If LastWorkOrderDate = Nothing OrElse LastWorkOrderDate < CType("1/1/2000", Date) Then
             SQL &= " DATEADD('d', -7, now()) "
         Else
-            SQL &= " CDate(#" & LastWorkOrderDate.ToShortDateString & "#) "
+            SQL &= " CDate(#" & LastWorkOrderDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
         End If
         SQL &= "     AND CDate(IIF(HRO.CLOSED IS NULL, #01/01/1900#, HRO.CLOSED)) < Format (now(), 'Short Date') AND BOT_Text_Queue.QueueID IS NULL"
 
@@ -197,7 +197,7 @@ Partial Public Class ShopManagementROWriter
                             CATAGORY.CATAGORY AS CategoryID,
                             CATAGORY.DESCRIPT AS Category,
          		            ({1}.ITEM_NO * 1000)  AS Sequence
-                     FROM {1} INNER JOIN
+                     FROM {1} LEFT OUTER JOIN
                             CATAGORY ON {1}.CATAGORY = CATAGORY.CATAGORY
                      WHERE {1}.RO_NO = '{0}' AND ((({1}.[ITEM_NO])<>''))  AND DECLINED = 0
                     UNION ALL
