@@ -112,8 +112,8 @@ Partial Public Class ShopManagementROWriter
             ' Only this branch fills BalanceDue, so the outer MIN returns this sum. If no AR
             ' row is unpaid, it is NULL and becomes 0 below.
             _SQL += " 	SELECT   1, SUM(AR_AMOUNT) AS BalanceDue, NULL, NULL, NULL, NULL, NULL, NULL"
-            _SQL += " 	FROM (Customer INNER JOIN HRO ON Customer.CUST_NO = HRO.CUST_NO) INNER JOIN AR ON HRO.BILLTO = AR.ARCUSTNO"
-            _SQL += " 	WHERE        Customer.CUST_NO = '{0}' AND ar_paid IS NULL"
+            _SQL += " 	FROM AR"
+            _SQL += " 	WHERE        AR.ARCUSTNO IN (SELECT HRO.BILLTO FROM Customer INNER JOIN HRO ON Customer.CUST_NO = HRO.CUST_NO WHERE Customer.CUST_NO = '{0}') AND ar_paid IS NULL"
             _SQL += " )"
             _SQL += " WHERE ID = 1"
 
@@ -160,7 +160,7 @@ Partial Public Class ShopManagementROWriter
             _SQL += "                   Vehicle.YEAR AS VehicleYear, Vehicle.MAKE AS VehicleMake, Vehicle.MODEL AS VehicleModel "
             _SQL += " 			 FROM BOT_Mobile_MPI_Header LEFT OUTER JOIN"
             _SQL += "                            Vehicle ON BOT_Mobile_MPI_Header.VehicleID = Vehicle.VEH_NO"
-            _SQL += " 			 WHERE CustID = '{0}' AND StartDateTime IS NOT NULL"
+            _SQL += " 			 WHERE CustID = '{0}'"
             _SQL += " 			 UNION ALL "
             _SQL += "              SELECT 1, 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection, NULL"
             _SQL += " 			 , Vehicle.YEAR + ' ' +  Vehicle.MAKE + ' ' +  Vehicle.MODEL  AS YMM, "
