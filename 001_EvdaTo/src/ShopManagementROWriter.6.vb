@@ -50,13 +50,13 @@ Partial Public Class ShopManagementROWriter
 
 
         If Parameters.StartDate <> Nothing Then
-            whereString = whereString & String.Format(" AND   wo.Closed >= DATEADD('d', 0, '{0} 0:0') ", Parameters.StartDate.ToString("yyyy-MM-dd"))
+            whereString = whereString & String.Format(" AND   wo.Closed >= DATEADD('d', 0, '{0} 0:0') ", Parameters.StartDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
             If orderString = String.Empty Then orderString = " ORDER BY RO_NO "
             SearchRepairs = True
         End If
 
         If Parameters.EndDate <> Nothing Then
-            whereString = whereString & String.Format(" AND  wo.Closed <= DATEADD('d', 0, '{0} 23:59')", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            whereString = whereString & String.Format(" AND  wo.Closed < DATEADD('d', 1, '{0} 0:0')", Parameters.EndDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
             If orderString = String.Empty Then orderString = " ORDER BY RO_NO "
             SearchRepairs = True
         End If
@@ -96,7 +96,7 @@ Partial Public Class ShopManagementROWriter
 
         If whereString <> String.Empty Then
 
-            GetRecordString = GetRecordString & whereString & orderString
+            GetRecordString = GetRecordString & whereString.Replace("{", "{{").Replace("}", "}}")
 
             Dim unionStrings As New List(Of String)
 
@@ -108,7 +108,7 @@ Partial Public Class ShopManagementROWriter
                 unionStrings.Add(String.Format(GetRecordString, "HRO"))
             End If
 
-            GetRecordString = Join(unionStrings.ToArray, vbCrLf & "UNION ALL" & vbCrLf)
+            GetRecordString = Join(unionStrings.ToArray, vbCrLf & "UNION ALL" & vbCrLf) & orderString
 
 
             Dim dt As DataTable = ShopManagement._DatabaseConnection.FillDataTable(GetRecordString)
