@@ -54,13 +54,13 @@ Partial Public Class ShopManagementROWriter
         Dim sqlSort As String = String.Empty
 
         If Parameters.StartDate <> Nothing Then
-            sqlFilter &= String.Format(" AND   wo.Closed >= DATEADD('d', 0, '{0} 0:0') ", Parameters.StartDate.ToString("yyyy-MM-dd"))
+            sqlFilter &= String.Format(" AND   wo.Closed >= DATEADD('d', 0, '{0} 0:0') ", Parameters.StartDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
             If sqlSort = String.Empty Then sqlSort = " ORDER BY RO_NO "
             incInvoice = True
         End If
 
         If Parameters.EndDate <> Nothing Then
-            sqlFilter &= String.Format(" AND  wo.Closed <= DATEADD('d', 0, '{0} 23:59')", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            sqlFilter &= String.Format(" AND  wo.Closed < DATEADD('d', 1, '{0} 0:0')", Parameters.EndDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
             If sqlSort = String.Empty Then sqlSort = " ORDER BY RO_NO "
             incInvoice = True
         End If
@@ -101,20 +101,18 @@ Partial Public Class ShopManagementROWriter
         End If
 
         If sqlFilter <> String.Empty Then
-            SQL &= sqlFilter
-            SQL &= sqlSort
-
             Dim sqlType As New List(Of String)
             If incRepairOrder Then
-                sqlType.Add(String.Format(SQL, "RO"))
-                sqlType.Add(String.Format(SQL, "ERO"))
+                sqlType.Add(String.Format(SQL, "RO") & sqlFilter)
+                sqlType.Add(String.Format(SQL, "ERO") & sqlFilter)
             End If
             If incInvoice Then
                 'use the history inovice because it has all the info we need.
-                sqlType.Add(String.Format(SQL, "HRO"))
+                sqlType.Add(String.Format(SQL, "HRO") & sqlFilter)
 
             End If
             SQL = Join(sqlType.ToArray, vbCrLf & "UNION ALL" & vbCrLf)
+            SQL &= sqlSort
             Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
             For Each dr As DataRow In dt.Rows
                 Dim woi As New WorkOrderItem
