@@ -381,7 +381,7 @@ Partial Public Class ShopManagementROWriter
         SQL &= " WHERE Due.DUE_DATE BETWEEN #{0} 00:00:00# AND #{1} 23:59:59# "
 
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(
-            String.Format(SQL, StartDate.ToString("MM/dd/yyyy"), EndDate.ToString("MM/dd/yyyy")))
+            String.Format(SQL, StartDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture), EndDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)))
 
         Return ParseRecommendationsDataTable(Results)
     End Function
