@@ -498,7 +498,7 @@ Partial Public Class ShopManagementROWriterSQL
         ' ISNULL on the point's IsDeleted lets the all-NULL rows of point-less groups pass this
         ' filter. Without it, empty groups would vanish from the result.
         SQL += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Group As New InspectionGroupItem
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(MPIHeaderID)))
@@ -506,9 +506,9 @@ Partial Public Class ShopManagementROWriterSQL
 
         For Each R As DataRow In Data.Rows
 
-            ' Rows arrive sorted by group sequence, then point sequence, so each group's rows sit
-            ' together. A new group item starts whenever MPIGroupID changes. If the ORDER BY
-            ' changes so one group's rows are split up, that group is added twice.
+            ' Rows arrive sorted by group sequence and group ID, then point sequence, so each
+            ' group's rows sit together. A new group item starts whenever MPIGroupID changes. If
+            ' the ORDER BY changes so one group's rows are split up, that group is added twice.
             If Group.MPIGroupID <> CDbl(R("MPIGroupID").ToString) Then
                 Group = New InspectionGroupItem(CInt(R("MPIGroupID")), CStr(R("GroupName")), CInt(R("GroupSequence")))
                 Returner.Add(Group)
@@ -544,15 +544,15 @@ Partial Public Class ShopManagementROWriterSQL
         Dim SQL As String = String.Empty
         SQL += " INSERT INTO BOT_MPI_Group (MPIHeaderID, GroupName, SequenceNo)"
         SQL += " VALUES (?, ?, ?)"
+        ' The insert and the select run as one batch, so scope_identity() returns the ID created
+        ' by this insert.
+        SQL += " SELECT scope_identity() as MPIGroupID "
 
         Dim Cmd As New OdbcCommand(SQL)
         Cmd.Parameters.AddWithValue("@MPIHeaderID", Group.MPIHeaderID)
         Cmd.Parameters.AddWithValue("@GroupName", Group.GroupName)
         Cmd.Parameters.AddWithValue("@SequenceNo", Group.Sequence)
-        _DatabaseConnection.Execute(Cmd)
-
-        ' The highest MPIGroupID in the whole table is returned as the new group's ID.
-        Return CStr(_DatabaseConnection.Scalar("SELECT MAX(MPIGroupID) FROM BOT_MPI_Group"))
+        Return CStr(_DatabaseConnection.Scalar(Cmd))
     End Function
 #End Region
 End Class
