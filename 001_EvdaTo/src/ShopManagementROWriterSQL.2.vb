@@ -382,7 +382,7 @@ Partial Public Class ShopManagementROWriterSQL
         SQL = SQL & "                                           BOT_MPI_Header INNER JOIN"
         SQL = SQL & "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         SQL = SQL & "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL = SQL & "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL = SQL & "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Group As New InspectionGroupItem
         For Each PointRow As DataRow In _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(MPIHeaderID))).Rows
@@ -417,16 +417,14 @@ Partial Public Class ShopManagementROWriterSQL
         Dim SQL As String = String.Empty
 
         SQL = SQL & " INSERT INTO BOT_MPI_Group (MPIHeaderID, GroupName, SequenceNo)"
-        SQL = SQL & " VALUES (?, ?, ?)"
+        SQL = SQL & " VALUES (?, ?, ?) SELECT scope_identity() as MPIGroupID "
 
         Dim SaveCommand As New Odbc.OdbcCommand(SQL)
         SaveCommand.Parameters.AddWithValue("@MPIHeaderID", Group.MPIHeaderID)
         SaveCommand.Parameters.AddWithValue("@GroupName", Group.GroupName)
         SaveCommand.Parameters.AddWithValue("@SequenceNo", Group.Sequence)
 
-        _DatabaseConnection.Execute(SaveCommand)
-
-        Return _DatabaseConnection.Scalar("SELECT MAX(MPIGroupID) FROM BOT_MPI_Group")
+        Return _DatabaseConnection.Scalar(SaveCommand)
 
     End Function
 
