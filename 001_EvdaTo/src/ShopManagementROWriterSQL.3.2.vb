@@ -148,10 +148,10 @@ Partial Public Class ShopManagementROWriterSQL
         ' CInt(True) is -1 in VB. A bit column stores any nonzero value as 1, so -1 is stored as
         ' 1.
         SQL = String.Format(SQL, CannedItem.MPIPointID, CInt(CannedItem.CannedItemtype), Parameter(CannedItem.Title), Parameter(CannedItem.Description), CInt(CannedItem.IsDefaultRed), CInt(CannedItem.IsDefaultYellow))
-        _DatabaseConnection.Execute(SQL)
 
-        ' The returned ID is the highest MPIPointCannedItemID in the table after the insert.
-        Return CInt(_DatabaseConnection.Scalar("SELECT MAX(MPIPointCannedItemID) FROM BOT_MPI_PointCannedItem"))
+        ' SCOPE_IDENTITY() runs in the same batch as the INSERT, so Scalar returns the new
+        ' MPIPointCannedItemID.
+        Return CInt(_DatabaseConnection.Scalar(SQL & " SELECT SCOPE_IDENTITY() "))
     End Function
 
     Public Overrides Sub InsertInspectionPointCannedJob(MPIPointID As Integer, CannedJob As CannedJobItem)
@@ -234,7 +234,7 @@ Partial Public Class ShopManagementROWriterSQL
     Public Overrides Function GetWelcomeStationPopularJobs() As List(Of CannedJobItem)
         Dim SQL As String = String.Empty
         SQL += "  SELECT  Labor_Op.row_GUID AS CannedJobID, Labor_Op.LABOR_OP As [Name], Labor_Op.DESC_LINES AS [Description], Catagory.CATAGORY AS CategoryID, Catagory.DESCRIPT AS Category"
-        SQL += "  FROM Catagory RIGHT JOIN (Labor_Op LEFT JOIN BOT_Kiosk_Joblist ON Labor_Op.row_GUID = BOT_Kiosk_Joblist.CannedJobId) ON Catagory.CATAGORY = Labor_Op.CATAGORY"
+        SQL += "  FROM Catagory RIGHT JOIN (Labor_Op INNER JOIN BOT_Kiosk_Joblist ON Labor_Op.row_GUID = BOT_Kiosk_Joblist.CannedJobId) ON Catagory.CATAGORY = Labor_Op.CATAGORY"
         SQL += "  WHERE   Labor_Op.DESC_LINES <> ''"
         SQL += "  ORDER BY Labor_Op.Labor_OP, Labor_OP.DESC_LINES"
 
@@ -275,7 +275,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub InsertWelcomeStationPopularJob(CannedJob As CannedJobItem)
-        _DatabaseConnection.Execute("INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ({" & GuidText(CStr(CannedJob.CannedJobID)) & "})")
+        _DatabaseConnection.Execute("INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ('{" & GuidText(CStr(CannedJob.CannedJobID)) & "}')")
     End Sub
 
     Public Overrides Sub InsertWelcomeStationUpsell(Upsell As UpsellItem)
@@ -326,7 +326,9 @@ Partial Public Class ShopManagementROWriterSQL
             With DT.Rows(0)
                 Header.MPIID = MPIID
                 ' Each of these lookups is a separate call made per header.
-                Header.WorkOrder = GetWorkOrder(New WorkOrderItem(CStr(.Item("RepairOrderID"))))
+                If Not IsDBNull(.Item("RepairOrderID")) Then
+                    Header.WorkOrder = GetWorkOrder(New WorkOrderItem(CStr(.Item("RepairOrderID"))))
+                End If
                 Header.Customer = GetCustomer(New CustomerItem(CStr(.Item("CustID"))))
                 Header.Vehicle = GetVehicle(New VehicleItem(CStr(.Item("VehicleID"))))
                 ' A NULL TechnicianID leaves Technician as Nothing.
