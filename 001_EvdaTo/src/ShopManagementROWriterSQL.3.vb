@@ -107,10 +107,9 @@ Partial Public Class ShopManagementROWriterSQL
     Public Overrides Function InsertInspectionPointCannedItem(CannedItem As InspectionCannedItem) As Integer
         Dim Sql As String = String.Empty
         Sql += " INSERT INTO BOT_MPI_PointCannedItem (MPIPointID, CannedItemType, Title, Description, IsDefaultRed, IsDefaultYellow, IsDeleted, DateTimeStamp)"
-        Sql += " VALUES ({0}, {1}, '{2}', '{3}', {4}, {5}, 0, getdate())  "
+        Sql += " VALUES ({0}, {1}, '{2}', '{3}', {4}, {5}, 0, getdate())  SELECT SCOPE_IDENTITY() "
         Sql = String.Format(Sql, CannedItem.MPIPointID, CInt(CannedItem.CannedItemtype), Parameter(CannedItem.Title), Parameter(CannedItem.Description), CInt(CannedItem.IsDefaultRed), CInt(CannedItem.IsDefaultYellow))
-        _DatabaseConnection.Execute(Sql)
-        Return CType(_DatabaseConnection.Scalar("SELECT MAX(MPIPointCannedItemID) FROM BOT_MPI_PointCannedItem"), Integer)
+        Return CType(_DatabaseConnection.Scalar(Sql), Integer)
     End Function
     Public Overrides Sub InsertInspectionPointCannedJob(MPIPointID As Integer, CannedJob As CannedJobItem)
         _DatabaseConnection.Execute(String.Format("INSERT INTO BOT_MPI_PointCannedJob(MPIPointID, CannedJobID) VALUES ({0}, '{1}')", MPIPointID, Parameter(CannedJob.CannedJobID)))
@@ -169,7 +168,7 @@ Partial Public Class ShopManagementROWriterSQL
         Sql += "  SELECT  Labor_Op.row_GUID AS CannedJobID, Labor_Op.LABOR_OP As [Name], Labor_Op.DESC_LINES AS [Description], Catagory.CATAGORY AS CategoryID, Catagory.DESCRIPT AS Category"
         ' The RIGHT JOIN to Catagory keeps jobs that have no category, with null CategoryID and
         ' Category.
-        Sql += "  FROM Catagory RIGHT JOIN (Labor_Op LEFT JOIN BOT_Kiosk_Joblist ON Labor_Op.row_GUID = BOT_Kiosk_Joblist.CannedJobId) ON Catagory.CATAGORY = Labor_Op.CATAGORY"
+        Sql += "  FROM Catagory RIGHT JOIN (Labor_Op INNER JOIN BOT_Kiosk_Joblist ON Labor_Op.row_GUID = BOT_Kiosk_Joblist.CannedJobId) ON Catagory.CATAGORY = Labor_Op.CATAGORY"
         Sql += "  WHERE   Labor_Op.DESC_LINES <> ''"
         Sql += "  ORDER BY Labor_Op.Labor_OP, Labor_OP.DESC_LINES"
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(Sql)
@@ -238,7 +237,9 @@ Partial Public Class ShopManagementROWriterSQL
         If Data.Rows.Count = 1 Then
             Dim Row As DataRow = Data.Rows(0)
             Inspection.MPIID = MPIID
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(CType(Row.Item("RepairOrderID"), String)))
+            If Not IsDBNull(Row.Item("RepairOrderID")) Then
+                Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(CType(Row.Item("RepairOrderID"), String)))
+            End If
             Inspection.Customer = GetCustomer(New CustomerItem(CType(Row.Item("CustID"), String)))
             Inspection.Vehicle = GetVehicle(New VehicleItem(CType(Row.Item("VehicleID"), String)))
             ' A header without a technician leaves Technician unset.
