@@ -166,23 +166,23 @@ Partial Public Class ShopManagementROWriterSQL
             Dim dr = dt.Rows(0)
 
             ScoreCard.isPassedRuleCheckRequired = dr("IsPassedRuleCheckRequired")
-            ScoreCard.totalRed = dr("TotalRed")
-            ScoreCard.totalRedWithRecs = dr("TotalRedWithRecs")
-            ScoreCard.totalRedWithNotes = dr("TotalRedWithNote")
-            ScoreCard.totalRedPictures = dr("TotalRedPictures")
-            ScoreCard.totalYellow = dr("TotalYellow")
-            ScoreCard.totalYellowWithRecs = dr("TotalYellowWithRecs")
-            ScoreCard.totalYellowWithNotes = dr("TotalYellowWithNote")
-            ScoreCard.totalYellowPictures = dr("TotalYellowPictures")
-            ScoreCard.totalGreen = dr("TotalGreen")
-            ScoreCard.totalGreenPictures = dr("TotalGreenPictures")
+            ScoreCard.totalRed = Utilities.CheckDbNull(dr("TotalRed"), 0)
+            ScoreCard.totalRedWithRecs = Utilities.CheckDbNull(dr("TotalRedWithRecs"), 0)
+            ScoreCard.totalRedWithNotes = Utilities.CheckDbNull(dr("TotalRedWithNote"), 0)
+            ScoreCard.totalRedPictures = Utilities.CheckDbNull(dr("TotalRedPictures"), 0)
+            ScoreCard.totalYellow = Utilities.CheckDbNull(dr("TotalYellow"), 0)
+            ScoreCard.totalYellowWithRecs = Utilities.CheckDbNull(dr("TotalYellowWithRecs"), 0)
+            ScoreCard.totalYellowWithNotes = Utilities.CheckDbNull(dr("TotalYellowWithNote"), 0)
+            ScoreCard.totalYellowPictures = Utilities.CheckDbNull(dr("TotalYellowPictures"), 0)
+            ScoreCard.totalGreen = Utilities.CheckDbNull(dr("TotalGreen"), 0)
+            ScoreCard.totalGreenPictures = Utilities.CheckDbNull(dr("TotalGreenPictures"), 0)
             ScoreCard.ruleRedNote = dr("IsRedNoteRequired")
             ScoreCard.ruleRedRec = dr("IsRedRecRequired")
             ScoreCard.ruleYellowNote = dr("IsYellowNoteRequired")
             ScoreCard.ruleYellowRec = dr("IsYellowRecRequired")
-            ScoreCard.ruleRedPicturesRequired = dr("RedPicturesRequired")
-            ScoreCard.ruleYellowPicturesRequired = dr("YellowPicturesRequired")
-            ScoreCard.ruleGreenPicturesRequired = dr("GreenPicturesRequired")
+            ScoreCard.ruleRedPicturesRequired = Utilities.CheckDbNull(dr("RedPicturesRequired"), 0)
+            ScoreCard.ruleYellowPicturesRequired = Utilities.CheckDbNull(dr("YellowPicturesRequired"), 0)
+            ScoreCard.ruleGreenPicturesRequired = Utilities.CheckDbNull(dr("GreenPicturesRequired"), 0)
             ScoreCard.isVehicleImageRequired = dr("IsVehicleImageRequired")
             ScoreCard.isVehicleImage = dr("IsVehicleImage")
             ScoreCard.Technician = dr("Technician")
@@ -345,11 +345,13 @@ Partial Public Class ShopManagementROWriterSQL
 
             ' Check for the InstanceName Override
             Try
-                Dim objSubKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer")
+                Dim objSubKey As RegistryKey = OpenRegistryPath(Registry.CurrentUser, False, "Software", "Progressive Automotive Systems", "R.O. Writer")
                 Try
                     MobileConfig.Instance = objSubKey.GetValue("ServerName")
                 Catch ex As Exception
                 End Try
+                If (objSubKey IsNot Nothing) Then objSubKey.Close()
+                If (MobileConfig.Instance Is Nothing) Then MobileConfig.Instance = String.Empty
 
                 ' ServerName holds "host\instance". For example, "SHOPPC\SQLEXPRESS" leaves
                 ' "SQLEXPRESS". With no backslash, the whole value is kept as the instance
@@ -361,9 +363,9 @@ Partial Public Class ShopManagementROWriterSQL
                     MobileConfig.Instance = "SQLEXPRESS"
                 End If
 
-                ' If any key along this chain is missing, OpenSubKey returns Nothing and the
+                ' If any key along this chain is missing, objSubKey is Nothing and the
                 ' next call throws. The catch then leaves Port unset.
-                objSubKey = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Microsoft SQL Server").OpenSubKey(MobileConfig.Instance).OpenSubKey("MSSQLServer").OpenSubKey("SuperSocketNetLib").OpenSubKey("Tcp")
+                objSubKey = OpenRegistryPath(Registry.LocalMachine, False, "Software", "Microsoft", "Microsoft SQL Server", MobileConfig.Instance, "MSSQLServer", "SuperSocketNetLib", "Tcp")
                 MobileConfig.Port = objSubKey.GetValue("TcpPort")
                 objSubKey.Close()
             Catch ex As Exception
@@ -405,7 +407,7 @@ Partial Public Class ShopManagementROWriterSQL
             ' The key is opened writable so SetValue can work. If any key in the path is
             ' missing, Key1 stays Nothing and the toolbar step is skipped, but the shop record
             ' is still updated.
-            Key1 = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Progressive Automotive Systems").OpenSubKey("R.O. Writer").OpenSubKey("Toolbar", True)
+            Key1 = OpenRegistryPath(Registry.CurrentUser, True, "Software", "Progressive Automotive Systems", "R.O. Writer", "Toolbar")
         Catch ex1 As Exception
         End Try
 
@@ -418,10 +420,26 @@ Partial Public Class ShopManagementROWriterSQL
             ' AppPath() is concatenated directly, so it must end with a path separator.
             Key1.SetValue("ProgToRun1", AppPath() + "bot_launcher.exe", RegistryValueKind.String)
             Key1.SetValue("ShowButton1", "1", RegistryValueKind.String)
+            Key1.Close()
         End If
 
         UpdateShop(InstallationInfo.Shop)
     End Sub
+
+    Private Shared Function OpenRegistryPath(Root As RegistryKey, Writable As Boolean, ParamArray Names As String()) As RegistryKey
+        Dim Key As RegistryKey = Root
+        For i As Integer = 0 To Names.Length - 1
+            Dim NextKey As RegistryKey = Nothing
+            Try
+                NextKey = Key.OpenSubKey(Names(i), Writable AndAlso i = Names.Length - 1)
+            Finally
+                If (Key IsNot Root) Then Key.Close()
+            End Try
+            If (NextKey Is Nothing) Then Return Nothing
+            Key = NextKey
+        Next
+        Return Key
+    End Function
 
     Private Sub UpdateShop(Shop As ShopItem)
         ' Only a phone that yields exactly 10 digits is written. For example, digits
