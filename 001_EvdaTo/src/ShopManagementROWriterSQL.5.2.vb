@@ -278,7 +278,7 @@ Partial Public Class ShopManagementROWriterSQL
                             CATAGORY.CATAGORY AS CategoryID,
                             CATAGORY.DESCRIPT AS Category,
          		            ({1}.ITEM_NO * 1000)  AS Sequence
-                     FROM {1} INNER JOIN
+                     FROM {1} LEFT OUTER JOIN
                             CATAGORY ON {1}.CATAGORY = CATAGORY.CATAGORY
                      WHERE {1}.RO_NO = '{0}' AND {1}.[ITEM_NO] <> '' AND DECLINED = 0 AND {1}.REC_Status = {3}
                     UNION ALL
