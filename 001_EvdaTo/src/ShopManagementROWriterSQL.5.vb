@@ -304,7 +304,7 @@ Partial Public Class ShopManagementROWriterSQL
                             CATAGORY.CATAGORY AS CategoryID,
                             CATAGORY.DESCRIPT AS Category,
          		            ({1}.ITEM_NO * 1000)  AS Sequence
-                     FROM {1} INNER JOIN
+                     FROM {1} LEFT OUTER JOIN
                             CATAGORY ON {1}.CATAGORY = CATAGORY.CATAGORY
                      WHERE {1}.RO_NO = '{0}' AND {1}.[ITEM_NO] <> '' AND DECLINED = 0 AND {1}.REC_Status = {3}
                     UNION ALL
@@ -326,7 +326,7 @@ Partial Public Class ShopManagementROWriterSQL
          		            ({2}.ITEM_NO * 1000) + 1  AS Sequence
 			            FROM {2}  LEFT OUTER JOIN
 					            Supplier ON {2}.SUPPLIER = Supplier.SUPPLIER
-                        WHERE {2}.RO_NO = '{0}' AND {2}.[ITEM_NO] <>'' AND {2}.DECLINED = 0 AND {1}.DECLINED = 0 AND {2}.REC_Status = {3}
+                        WHERE {2}.RO_NO = '{0}' AND {2}.[ITEM_NO] <>'' AND {2}.DECLINED = 0 AND {2}.REC_Status = {3}
 
                      ORDER BY Sequence
             "
