@@ -7,15 +7,19 @@ Partial Public Class ShopManagementROWriterSQL
         If Payment.WorkOrder IsNot Nothing AndAlso Payment.WorkOrder.Customer IsNot Nothing Then
             Dim Qry As String = " INSERT INTO Advance ([DATE], BOXFER, RO_NO, REFERENCE, Authorization, Expiration, AMOUNT, TYPE, CUST_NO, AddPayment,  PAYTYPE_GUID, ROW_GUID)"
             Qry &= " SELECT getdate(), 0, '{0}', '{1}', '{2}', '', {3}, '{7}', '{4}', 0, '{5}', '{6}'"
-            Qry = String.Format(Qry, Payment.WorkOrder.WorkOrderID, Payment.TransactionId,
-                              Payment.AuthorizationCode, Payment.Amount,
-                              Payment.WorkOrder.Customer.CustomerID,
-                              Payment.PaymentType.PaymentTypeID,
+            Qry = String.Format(Qry, SqlText(Payment.WorkOrder.WorkOrderID), SqlText(Payment.TransactionId),
+                              SqlText(Payment.AuthorizationCode), Payment.Amount,
+                              SqlText(Payment.WorkOrder.Customer.CustomerID),
+                              SqlText(Payment.PaymentType.PaymentTypeID),
                               Guid.NewGuid.ToString())
             _DatabaseConnection.Execute(Qry)
         End If
 
         Return Payment
+    End Function
+
+    Private Function SqlText(Value As Object) As String
+        Return If(Value, String.Empty).ToString().Replace("'", "''")
     End Function
 
     Public Overrides Sub InsertWorkOrderSignature(WorkOrder As WorkOrderItem, Signature As SignatureItem)
@@ -37,8 +41,8 @@ Partial Public Class ShopManagementROWriterSQL
         Qry &= " WHERE 1 = 1 "
         Qry = String.Format(Qry, MaxCount)
         If StartDate <> Date.MinValue AndAlso EndDate <> Date.MinValue Then
-            Qry &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'",
-                                 StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            Qry &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'",
+                                 StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
             Qry &= String.Format(" AND CustID = '{0}' ", Customer.CustomerID.Replace("'", "''"))
@@ -118,10 +122,8 @@ Partial Public Class ShopManagementROWriterSQL
             Query &= " FROM"
             Query &= " 	(			 "
             Query &= " 	SELECT        SUM(AR_AMOUNT) AS BalanceDue"
-            Query &= " 	FROM            Customer INNER JOIN"
-            Query &= " 								HRO ON Customer.CUST_NO = HRO.CUST_NO INNER JOIN"
-            Query &= " 								AR ON HRO.BILLTO = AR.ARCUSTNO"
-            Query &= " 	WHERE        Customer.CUST_NO = @CustID AND ar_paid IS NULL"
+            Query &= " 	FROM            AR"
+            Query &= " 	WHERE        AR.ARCUSTNO IN (SELECT HRO.BILLTO FROM HRO WHERE HRO.CUST_NO = @CustID) AND ar_paid IS NULL"
             Query &= " 	) t1,"
             Query &= " 	("
             Query &= " 		SELECT MIN(RODATE) AS FirstVisited, "
@@ -175,7 +177,7 @@ Partial Public Class ShopManagementROWriterSQL
             Query &= " INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             Query &= " SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             Query &= " FROM dbo.BOT_Mobile_MPI_Header"
-            Query &= " WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            Query &= " WHERE CustID = @CustomerID"
             Query &= " INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             Query &= " SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection"
             Query &= " FROM dbo.BOT_Mobile_MPI_Header"
