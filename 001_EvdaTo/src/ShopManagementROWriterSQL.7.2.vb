@@ -200,7 +200,7 @@ Partial Public Class ShopManagementROWriterSQL
         End If
 
         If Parameters.EndDate <> Nothing Then
-            WhereSQL = WhereSQL & String.Format(" AND  wo.Closed <= '{0} 23:59'  ", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            WhereSQL = WhereSQL & String.Format(" AND  wo.Closed < '{0} 0:0'  ", Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd"))
             If sqlOrder = String.Empty Then
                 sqlOrder = " ORDER BY RO_NO "
             End If
@@ -257,15 +257,15 @@ Partial Public Class ShopManagementROWriterSQL
 
             Dim SqlList As New List(Of String)
             If CustomerSearch = True And RecentSearch = True Then
-                SqlList.Add(String.Format(sql & WhereSQL, "RO"))
-                SqlList.Add(String.Format(sql & WhereSQL, "ERO"))
+                SqlList.Add(String.Format(sql, "RO") & WhereSQL)
+                SqlList.Add(String.Format(sql, "ERO") & WhereSQL)
             ElseIf CustomerSearch = True Then
                 WhereSQL = WhereSQL & " AND REC_Status = 1 "
-                SqlList.Add(String.Format(sql & WhereSQL, "RO"))
-                SqlList.Add(String.Format(sql & WhereSQL, "ERO"))
+                SqlList.Add(String.Format(sql, "RO") & WhereSQL)
+                SqlList.Add(String.Format(sql, "ERO") & WhereSQL)
             ElseIf RecentSearch = True Then
                 WhereSQL = WhereSQL & " AND REC_Status = 0 "
-                SqlList.Add(String.Format(sql & WhereSQL, "RO"))
+                SqlList.Add(String.Format(sql, "RO") & WhereSQL)
             End If
 
             sql = Join(SqlList.ToArray, vbNewLine & "UNION ALL" & vbNewLine)
