@@ -57,7 +57,7 @@ Partial Public Class ShopManagementROWriterSQL
         End If
 
         If Not Parameters.EndDate = Nothing Then
-            WhereBase += String.Format(" AND  wo.Closed <= '{0} 23:59'  ", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            WhereBase += String.Format(" AND  wo.Closed < '{0} 0:0'  ", Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd"))
             If OrderByBase = String.Empty Then OrderByBase = " ORDER BY RO_NO "
             UseWOTables = True
         End If
@@ -115,17 +115,17 @@ Partial Public Class ShopManagementROWriterSQL
 
             If UseROTables Then
                 If UseWOTables Then
-                    selects.Add(String.Format(commandText & WhereBase, "RO")) 'Use ALL Tables
-                    selects.Add(String.Format(commandText & WhereBase, "ERO"))
+                    selects.Add(String.Format(commandText, "RO") & WhereBase) 'Use ALL Tables
+                    selects.Add(String.Format(commandText, "ERO") & WhereBase)
                 Else
                     WhereBase += " AND REC_Status = 1 "
-                    selects.Add(String.Format(commandText & WhereBase, "RO"))  'Use ONLY RO Tables
-                    selects.Add(String.Format(commandText & WhereBase, "ERO"))  'Use ONLY RO Tables
+                    selects.Add(String.Format(commandText, "RO") & WhereBase)  'Use ONLY RO Tables
+                    selects.Add(String.Format(commandText, "ERO") & WhereBase)  'Use ONLY RO Tables
                 End If
             Else
                 If UseWOTables Then
                     WhereBase += " AND REC_Status = 0 "
-                    selects.Add(String.Format(commandText & WhereBase, "RO"))  'Use Posted WO Tables
+                    selects.Add(String.Format(commandText, "RO") & WhereBase)  'Use Posted WO Tables
                 End If
             End If
             commandText = Join(selects.ToArray, vbNewLine & "UNION ALL" & vbNewLine)
