@@ -47,19 +47,21 @@ Partial Public Class ShopManagementROWriterSQL
             'first set the row id. if there are any problems with the data, we'll be able to locate the row with the error
             temp.AppointmentID = CurrentRow("AppointmentID").ToString
 
-            ' Only the date part of this value survives, because the assignment after the time
-            ' parsing overwrites it.
+            ' When a time is present, only the date part of this value survives, because the
+            ' assignment after the time parsing overwrites it.
             temp.AppointmentDate = CurrentRow("AppointmentDate")
 
             ' Time is expected to start with the meridiem letter. For example, "P9:30" becomes
-            ' "9:30 PM". A DBNull or empty Time fails here.
-            Dim TimeVal As String = CurrentRow("Time")
-            Dim lChar As String = TimeVal.Substring(0, 1)
-            ' Replace removes every occurrence of that letter in the string, not only the
-            ' leading one.
-            TimeVal = TimeVal.Replace(lChar, String.Empty)
-            TimeVal &= String.Format(" {0}M", lChar)
-            temp.AppointmentDate = DateTime.Parse(temp.AppointmentDate.ToShortDateString & " " & TimeVal)
+            ' "9:30 PM". A DBNull or empty Time leaves the date as read.
+            Dim TimeVal As String = Utilities.CheckDbNull(CurrentRow("Time"), String.Empty).ToString
+            If String.IsNullOrWhiteSpace(TimeVal) = False Then
+                Dim lChar As String = TimeVal.Substring(0, 1)
+                ' Replace removes every occurrence of that letter in the string, not only the
+                ' leading one.
+                TimeVal = TimeVal.Replace(lChar, String.Empty)
+                TimeVal &= String.Format(" {0}M", lChar)
+                temp.AppointmentDate = DateTime.Parse(temp.AppointmentDate.ToShortDateString & " " & TimeVal)
+            End If
 
             temp.Hours = Utilities.CheckDbNull(CurrentRow("ScheduledHours"), 0)
             temp.Note = Utilities.CheckDbNull(CurrentRow("Note"), String.Empty)
@@ -141,8 +143,8 @@ Partial Public Class ShopManagementROWriterSQL
         Sql &= "          FROM Appoints LEFT OUTER JOIN"
         Sql &= " 				Customer ON Appoints.CUST_NO = Customer.CUST_NO LEFT OUTER JOIN"
         Sql &= " 				Vehicle ON Appoints.VEH_NO = Vehicle.VEH_NO"
-        ' The range covers the whole of StartDate through 23:59:00 on EndDate, inclusive.
-        Sql &= "          WHERE [Appoints].[Date] IS NOT NULL AND [Appoints].[Date] BETWEEN '{0} 00:00:00' AND '{1} 23:59:0'"
+        ' The range covers the whole of StartDate through 23:59:59 on EndDate, inclusive.
+        Sql &= "          WHERE [Appoints].[Date] IS NOT NULL AND [Appoints].[Date] BETWEEN '{0} 00:00:00' AND '{1} 23:59:59'"
         Sql &= "          ORDER BY Appoints.Date "
 
         Return ParseAppointmentsDataTable(_DatabaseConnection.FillDataTable(String.Format(Sql, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))))
