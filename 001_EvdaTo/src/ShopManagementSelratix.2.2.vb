@@ -81,9 +81,9 @@ Partial Public Class ShopManagementSelratix
         SQL &= "                          CustomerVehicle ON CustomerVehicle.CompanyId = SrHeader.CompanyId AND CustomerVehicle.CustomerId = SrHeader.CustomerId AND "
         SQL &= "                          CustomerVehicle.CustomerVehicleId = SrHeader.CustomerVehicleId"
         SQL &= " WHERE        (SrHeader.CompanyId = 1) AND (SrHeader.LocationId = {2}) AND (SrHeader.SrOrderStateId = 7) "
-        ' The comparison is strictly after midnight at the start of StartDate, since only the date
+        ' The range runs from midnight at the start of StartDate, since only the date
         ' part is passed.
-        SQL &= " 					AND CustomerMember.UniqueId = '{0}' AND SrHeader.AppointmentDate > '{1}'"
+        SQL &= " 					AND CustomerMember.UniqueId = '{0}' AND SrHeader.AppointmentDate >= '{1}'"
         ' The placeholders are {0} for the customer ID, {1} for the date and {2} for the location.
         ' A null ID becomes '' so Replace does not throw. Doubling single quotes keeps the ID
         ' inside the quoted literal.
@@ -310,9 +310,9 @@ Partial Public Class ShopManagementSelratix
             Dim SQL As String
 
             SQL = String.Empty
-            ' TOP 1 caps the result at one customer whatever LimitToFirstFound is. ContactData
-            ' must be stored as the same bare digits to match.
-            SQL &= " SELECT        TOP 1 CAST(CustomerMember.UniqueId AS nvarchar(50)) AS CustID"
+            ' LimitToFirstFound decides whether one or all matching customers are returned.
+            ' ContactData must be stored as the same bare digits to match.
+            SQL &= " SELECT        CAST(CustomerMember.UniqueId AS nvarchar(50)) AS CustID"
             SQL &= " FROM            Contact INNER JOIN"
             SQL &= "                          ContactCustomerMemberXref ON Contact.ContactId = ContactCustomerMemberXref.ContactId INNER JOIN"
             SQL &= "                          CustomerMember ON ContactCustomerMemberXref.CompanyId = CustomerMember.CompanyId AND ContactCustomerMemberXref.CustomerId = CustomerMember.CustomerId AND "
@@ -361,9 +361,9 @@ Partial Public Class ShopManagementSelratix
         Dim PhoneNumbers As New List(Of PhoneNumberItem)
         Dim SQL As String = String.Empty
         SQL &= " SELECT  Contact.ContactId AS PhoneID, PhoneType AS PhoneType,  ISNULL(ContactData, '') AS PhoneNumber, ISNULL(PhoneExtension, '') AS Extension"
-        ' The cross-reference is joined on CustomerId only, so the phones of every member under
-        ' the same customer are returned, not only this member's phones.
-        SQL &= " 		FROM CustomerMember INNER JOIN ContactCustomerMemberXref ON CustomerMember.CustomerId = ContactCustomerMemberXref.CustomerId INNER JOIN Contact ON ContactCustomerMemberXref.ContactId = Contact.ContactId"
+        ' The cross-reference is joined on CustomerId and CustomerMemberId, so only this member's
+        ' phones are returned.
+        SQL &= " 		FROM CustomerMember INNER JOIN ContactCustomerMemberXref ON CustomerMember.CustomerId = ContactCustomerMemberXref.CustomerId AND CustomerMember.CustomerMemberId = ContactCustomerMemberXref.CustomerMemberId INNER JOIN Contact ON ContactCustomerMemberXref.ContactId = Contact.ContactId"
         SQL &= " 		WHERE CustomerMember.UniqueId = '{0}' AND Contact.ContactTypeId = 'Phone'"
         ' A null CustomerID becomes '' so Replace does not throw.
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, If(Customer.CustomerID, String.Empty).Replace("'", "''")))
