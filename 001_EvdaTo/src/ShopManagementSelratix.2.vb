@@ -63,7 +63,7 @@ Partial Public Class ShopManagementSelratix
         SQL &= "                          CustomerVehicle ON CustomerVehicle.CompanyId = SrHeader.CompanyId AND CustomerVehicle.CustomerId = SrHeader.CustomerId AND "
         SQL &= "                          CustomerVehicle.CustomerVehicleId = SrHeader.CustomerVehicleId"
         SQL &= " WHERE        (SrHeader.CompanyId = 1) AND (SrHeader.LocationId = {2}) AND (SrHeader.SrOrderStateId = 7) "
-        SQL &= " 					AND CustomerMember.UniqueId = '{0}' AND SrHeader.AppointmentDate > '{1}'"
+        SQL &= " 					AND CustomerMember.UniqueId = '{0}' AND SrHeader.AppointmentDate >= '{1}'"
         SQL = String.Format(SQL, Customer.CustomerID.toParam(), StartDate.ToString("yyyy-MM-dd"), GetLocationID())
 
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(SQL)
@@ -257,7 +257,7 @@ Partial Public Class ShopManagementSelratix
         PhoneNumber.PhoneNumber = RemoveNonNumeric(PhoneNumber.PhoneNumber)
         If PhoneNumber.PhoneNumber.Length = 10 Then
             Dim SQL As String = String.Empty
-            SQL &= " SELECT        TOP 1 CAST(CustomerMember.UniqueId AS nvarchar(50)) AS CustID"
+            SQL &= " SELECT        CAST(CustomerMember.UniqueId AS nvarchar(50)) AS CustID"
             SQL &= " FROM            Contact INNER JOIN"
             SQL &= "                          ContactCustomerMemberXref ON Contact.ContactId = ContactCustomerMemberXref.ContactId INNER JOIN"
             SQL &= "                          CustomerMember ON ContactCustomerMemberXref.CompanyId = CustomerMember.CompanyId AND ContactCustomerMemberXref.CustomerId = CustomerMember.CustomerId AND "
@@ -299,7 +299,7 @@ Partial Public Class ShopManagementSelratix
 
         Dim SQL As String = String.Empty
         SQL &= " SELECT  Contact.ContactId AS PhoneID, PhoneType AS PhoneType,  ISNULL(ContactData, '') AS PhoneNumber, ISNULL(PhoneExtension, '') AS Extension"
-        SQL &= " 		FROM CustomerMember INNER JOIN ContactCustomerMemberXref ON CustomerMember.CustomerId = ContactCustomerMemberXref.CustomerId INNER JOIN Contact ON ContactCustomerMemberXref.ContactId = Contact.ContactId"
+        SQL &= " 		FROM CustomerMember INNER JOIN ContactCustomerMemberXref ON CustomerMember.CustomerId = ContactCustomerMemberXref.CustomerId AND CustomerMember.CustomerMemberId = ContactCustomerMemberXref.CustomerMemberId INNER JOIN Contact ON ContactCustomerMemberXref.ContactId = Contact.ContactId"
         SQL &= " 		WHERE CustomerMember.UniqueId = '{0}' AND Contact.ContactTypeId = 'Phone'"
         SQL = String.Format(SQL, Customer.CustomerID.toParam())
 
