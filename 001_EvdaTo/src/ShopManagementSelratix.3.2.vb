@@ -332,9 +332,9 @@ Partial Public Class ShopManagementSelratix
         Dim dt As DataTable = _DatabaseConnection.fillDataTable(sql)
 
         If dt.Rows.Count > 0 Then
-            ' TemplateMessage is passed as both the second and third arguments here.
-            ' GetTextMessageTemplates passes TemplateName second.
-            g = New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateMessage"), dt.Rows(0)("TemplateMessage"))
+            ' TemplateName is passed second and TemplateMessage third, as in
+            ' GetTextMessageTemplates.
+            g = New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateName"), dt.Rows(0)("TemplateMessage"))
         End If
 
         Return g
@@ -419,9 +419,9 @@ Partial Public Class ShopManagementSelratix
         sql &= " FROM            SrHeader INNER JOIN"
         sql &= "                          CustomerVehicle ON SrHeader.CompanyId = CustomerVehicle.CompanyId AND SrHeader.CustomerId = CustomerVehicle.CustomerId AND SrHeader.CustomerVehicleId = CustomerVehicle.CustomerVehicleId"
         sql &= " WHERE (ISNULL(MileageIn, 0) <> 0 OR ISNULL(MileageOut, 0) <> 0) AND DateCompleted IS NOT NULL AND CustomerVehicle.UniqueId = '{0}'"
-        ' The sort is ascending on the raw columns, so TOP 1 is the first row in odometer order,
-        ' not the latest visit.
-        sql &= " ORDER BY CASE WHEN MileageIn > MileageOut THEN MileageIn ELSE MileageOut END"
+        ' The sort is ascending on the same NULL-safe odometer, so TOP 1 is the first row in
+        ' odometer order, not the latest visit.
+        sql &= " ORDER BY CASE WHEN ISNULL(MileageIn, 0) > ISNULL(MileageOut, 0) THEN ISNULL(MileageIn, 0) ELSE ISNULL(MileageOut, 0) END"
         sql = String.Format(sql, Replace(Vehicle.VehicleID, "'", "''"))
         Dim dt As DataTable = _DatabaseConnection.fillDataTable(sql)
         If dt.Rows.Count > 0 Then
