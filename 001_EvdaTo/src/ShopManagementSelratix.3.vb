@@ -356,8 +356,8 @@ Partial Public Class ShopManagementSelratix
         Dim sql As String = "select * from BOT_Text_Template where templateid = '" & Replace(TemplateID, "'", "''") & "'"
         Dim results As DataTable = _DatabaseConnection.FillDataTable(sql)
         If results.Rows.Count > 0 Then
-            ' The third argument repeats TemplateMessage, not TemplateName.
-            toReturn = New TitleDescriptionItem(results.Rows(0).Item("TemplateID"), results.Rows(0).Item("TemplateMessage"), results.Rows(0).Item("TemplateMessage"))
+            ' The arguments follow the same order as in the list version.
+            toReturn = New TitleDescriptionItem(results.Rows(0).Item("TemplateID"), results.Rows(0).Item("TemplateName"), results.Rows(0).Item("TemplateMessage"))
         End If
         Return toReturn
     End Function
@@ -421,8 +421,8 @@ Partial Public Class ShopManagementSelratix
     End Function
 
     ''' <summary>
-    ''' Estimates miles per day from the last completed repair order to today. For example, a last
-    ''' odometer of 40,000 ten days ago and a current reading of 40,355 gives 355 / 10 = 35.5.
+    ''' Estimates miles per day from the completed repair order with the lowest reading to today.
+    ''' For example, an odometer of 40,000 ten days ago and a current reading of 40,355 gives 355 / 10 = 35.5.
     ''' Assigning that to an Integer rounds half to even, so the result is 36.
     ''' </summary>
     Public Overrides Function GetVehicleOdometerPerDay(Vehicle As VehicleItem, CurrentOdometer As Integer) As Integer
@@ -437,7 +437,7 @@ Partial Public Class ShopManagementSelratix
         ' Skips orders with no mileage recorded and orders not yet completed. This keeps
         ' DatePosted from ever being NULL.
         sql &= " WHERE (ISNULL(MileageIn, 0) <> 0 OR ISNULL(MileageOut, 0) <> 0) AND DateCompleted IS NOT NULL AND CustomerVehicle.UniqueId = '{0}'"
-        sql &= " ORDER BY CASE WHEN MileageIn > MileageOut THEN MileageIn ELSE MileageOut END"
+        sql &= " ORDER BY CASE WHEN ISNULL(MileageIn, 0) > ISNULL(MileageOut, 0) THEN ISNULL(MileageIn, 0) ELSE ISNULL(MileageOut, 0) END"
 
         sql = String.Format(sql, Replace(Vehicle.VehicleID, "'", "''"))
 
