@@ -164,7 +164,7 @@ Partial Public Class ShopManagementSelratix
         L_SQL += "                                           BOT_MPI_Header INNER JOIN"
         L_SQL += "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         L_SQL += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        L_SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        L_SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Temp As New InspectionGroupItem
         Dim Dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(L_SQL, Utilities.Parameter(MPIHeaderID)))
@@ -370,7 +370,7 @@ Partial Public Class ShopManagementSelratix
     Public Overrides Function GetWelcomeStationPopularJobs() As List(Of CannedJobItem)
         Dim L_SQL As String = String.Empty
 
-        L_SQL += "           SELECT PackageID AS CannedJobID, ISNULL(Title, '') AS Name, ISNULL(Description, '') AS Description,	"
+        L_SQL += "           SELECT QwPackage.UniqueId AS CannedJobID, ISNULL(Title, '') AS Name, ISNULL(Description, '') AS Description,	"
         L_SQL += "          				QwPackageType.QwPackageTypeId AS CategoryID, QwPackageType.TypeName AS Category"
         L_SQL += "           FROM   BOT_Kiosk_Joblist INNER JOIN "
         L_SQL += "          		 QwPackage ON BOT_Kiosk_Joblist.CannedJobID = QwPackage.UniqueId  INNER JOIN"
