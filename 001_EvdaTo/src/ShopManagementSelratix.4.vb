@@ -169,7 +169,7 @@ Partial Public Class ShopManagementSelratix
         SQL += "                                           BOT_MPI_Header INNER JOIN"
         SQL += "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         SQL += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Group As New InspectionGroupItem
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, Utilities.Parameter(MPIHeaderID)))
@@ -416,7 +416,7 @@ Partial Public Class ShopManagementSelratix
 
     Public Overrides Function GetWelcomeStationPopularJobs() As List(Of CannedJobItem)
         Dim SQL As String = String.Empty
-        SQL += "           SELECT PackageID AS CannedJobID, ISNULL(Title, '') AS Name, ISNULL(Description, '') AS Description,	"
+        SQL += "           SELECT QwPackage.UniqueId AS CannedJobID, ISNULL(Title, '') AS Name, ISNULL(Description, '') AS Description,	"
         SQL += "          				QwPackageType.QwPackageTypeId AS CategoryID, QwPackageType.TypeName AS Category"
         SQL += "           FROM   BOT_Kiosk_Joblist INNER JOIN "
         SQL += "          		 QwPackage ON BOT_Kiosk_Joblist.CannedJobID = QwPackage.UniqueId  INNER JOIN"
