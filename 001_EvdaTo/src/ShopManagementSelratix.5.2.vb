@@ -71,7 +71,7 @@ Partial Public Class ShopManagementSelratix
             result.WorkOrder = GetWorkOrder(New WorkOrderItem((row("RepairOrderID").ToString)))
             result.Customer = GetCustomer(New CustomerItem(row.Item("CustID").ToString))
             result.Vehicle = GetVehicle(New VehicleItem(row.Item("VehicleID").ToString))
-            If Not IsDBNull(row.Item("TechnicianID").ToString) Then
+            If Not IsDBNull(row.Item("TechnicianID")) Then
                 result.Technician = GetEmployee(New EmployeeItem(row.Item("TechnicianID").ToString))
             End If
             result.MPIHeaderID = row.Item("MPITypeID")
@@ -79,8 +79,8 @@ Partial Public Class ShopManagementSelratix
             result.DateTimeStamp = row.Item("DateTimeStamp")
             ' A NULL order total reads as 0.
             result.OrderTotalBeforeInspection = Utilities.CheckDbNull(row("OrderTotalBeforeInspection"), 0)
-            result.Title = CStr(row.Item("ReportTitle"))
-            result.Status = CStr(row.Item("InspectionStatus"))
+            result.Title = CStr(Utilities.CheckDbNull(row.Item("ReportTitle"), ""))
+            result.Status = CStr(Utilities.CheckDbNull(row.Item("InspectionStatus"), ""))
             ' CDate(Nothing) yields the default Date value (Date.MinValue), so a NULL start or end
             ' time reads back as that value rather than failing.
             result.StartDateTime = CDate(Utilities.CheckDbNull(row.Item("StartDateTime"), Nothing))
@@ -314,29 +314,29 @@ Partial Public Class ShopManagementSelratix
         SelStatement += "                              @IsPassedRuleCheckRequired AS IsPassedRuleCheckRequired,"
         ' Decision codes are counted as 3 = red, 2 = yellow, 1 = green. The integer values saved
         ' by UpdateInspectionDetail must keep this meaning or every total here goes wrong.
-        SelStatement += "                              SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END) AS TotalRed,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 3 AND LEN(RecommendText) > 0 THEN 1 ELSE 0 END) AS TotalRedWithRecs,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 3 AND LEN(Note) > 0  THEN 1 ELSE 0 END) AS TotalRedWithNote,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 3 THEN ImageCount ELSE 0 END) AS TotalRedPictures,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END), 0) AS TotalRed,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 3 AND LEN(RecommendText) > 0 THEN 1 ELSE 0 END), 0) AS TotalRedWithRecs,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 3 AND LEN(Note) > 0  THEN 1 ELSE 0 END), 0) AS TotalRedWithNote,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 3 THEN ImageCount ELSE 0 END), 0) AS TotalRedPictures,"
         SelStatement += "                              @IsRedNoteRequired AS IsRedNoteRequired,"
         SelStatement += "                              @IsRedRecRequired AS IsRedRecRequired,"
         ' Required pictures scale with the number of red points and round up. With the default 1.5
         ' and 3 red points, CEILING(4.5) gives 5.
-        SelStatement += "                              CAST(CEILING(@RedPicturesRequired *  SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END)) AS int)  AS RedPicturesRequired,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END) AS TotalYellow,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 2 AND LEN(RecommendText) > 0  THEN 1 ELSE 0 END) AS TotalYellowWithRecs,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 2 AND LEN(Note) > 0 THEN 1 ELSE 0 END) AS TotalYellowWithNote,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 2 THEN ImageCount ELSE 0 END) AS TotalYellowPictures,"
+        SelStatement += "                              CAST(CEILING(@RedPicturesRequired *  ISNULL(SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END), 0)) AS int)  AS RedPicturesRequired,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END), 0) AS TotalYellow,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 2 AND LEN(RecommendText) > 0  THEN 1 ELSE 0 END), 0) AS TotalYellowWithRecs,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 2 AND LEN(Note) > 0 THEN 1 ELSE 0 END), 0) AS TotalYellowWithNote,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 2 THEN ImageCount ELSE 0 END), 0) AS TotalYellowPictures,"
         SelStatement += "                              @IsYellowNoteRequired AS IsYellowNoteRequired,"
         SelStatement += "                              @IsYellowRecRequired AS IsYellowRecRequired,"
         ' Yellow uses the same rounding. The default 0.5 with 3 yellow points gives CEILING(1.5) =
         ' 2, so a single yellow point still needs one picture.
-        SelStatement += "                              CAST(CEILING(@YellowPicturesRequired * SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END)) AS int) AS YellowPicturesRequired,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END) AS TotalGreen,"
-        SelStatement += "                              SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END) AS TotalGreenPictures,"
+        SelStatement += "                              CAST(CEILING(@YellowPicturesRequired * ISNULL(SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END), 0)) AS int) AS YellowPicturesRequired,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END), 0) AS TotalGreen,"
+        SelStatement += "                              ISNULL(SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END), 0) AS TotalGreenPictures,"
         ' With the default 0.1, 12 green points need CEILING(1.2) = 2 pictures, and any 1 to 10
         ' green points need exactly 1.
-        SelStatement += "                              CAST(CEILING(@GreenPicturesRequired * SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END)) AS int) AS GreenPicturesRequired,"
+        SelStatement += "                              CAST(CEILING(@GreenPicturesRequired * ISNULL(SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END), 0)) AS int) AS GreenPicturesRequired,"
         SelStatement += "                              @IsVehicleImage AS IsVehicleImage,"
         SelStatement += "                     @IsVehicleImageRequired AS IsVehicleImageRequired,"
         SelStatement += " 					@Technician As Technician"
