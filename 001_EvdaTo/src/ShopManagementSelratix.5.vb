@@ -56,17 +56,17 @@ Partial Public Class ShopManagementSelratix
             Item.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID").ToString))
             Item.Customer = GetCustomer(New CustomerItem(Row("CustID").ToString))
             Item.Vehicle = GetVehicle(New VehicleItem(Row("VehicleID").ToString))
-            If Not IsDBNull(Row("TechnicianID").ToString) Then
+            If Not IsDBNull(Row("TechnicianID")) Then
                 Item.Technician = GetEmployee(New EmployeeItem(Row("TechnicianID").ToString))
             End If
             Item.MPIHeaderID = Row("MPITypeID")
             Item.Odometer = Row("Odometer")
             Item.DateTimeStamp = Row("DateTimeStamp")
-            ' NULL columns take these defaults: a total of 0, no start or end time, and an empty
-            ' revision ID.
+            ' NULL columns take these defaults: a total of 0, an empty title and status, no start or
+            ' end time, and an empty revision ID.
             Item.OrderTotalBeforeInspection = CheckDbNull(Row("OrderTotalBeforeInspection"), 0)
-            Item.Title = Row("ReportTitle")
-            Item.Status = Row("InspectionStatus")
+            Item.Title = CheckDbNull(Row("ReportTitle"), String.Empty)
+            Item.Status = CheckDbNull(Row("InspectionStatus"), String.Empty)
             Item.StartDateTime = CheckDbNull(Row("StartDateTime"), Nothing)
             Item.EndDateTime = CheckDbNull(Row("EndDateTime"), Nothing)
             Item.OrderRevisionID = CheckDbNull(Row("OrderRevisionID"), String.Empty)
@@ -270,26 +270,26 @@ Partial Public Class ShopManagementSelratix
         Command += "                              @IsPassedRuleCheckRequired AS IsPassedRuleCheckRequired,"
         ' Decision codes are 3 for red, 2 for yellow and 1 for green. Any other value, such as an
         ' undecided point, is left out of every total.
-        Command += "                              SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END) AS TotalRed,"
-        Command += "                              SUM(CASE WHEN Decision = 3 AND LEN(RecommendText) > 0 THEN 1 ELSE 0 END) AS TotalRedWithRecs,"
-        Command += "                              SUM(CASE WHEN Decision = 3 AND LEN(Note) > 0  THEN 1 ELSE 0 END) AS TotalRedWithNote,"
-        Command += "                              SUM(CASE WHEN Decision = 3 THEN ImageCount ELSE 0 END) AS TotalRedPictures,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END), 0) AS TotalRed,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 3 AND LEN(RecommendText) > 0 THEN 1 ELSE 0 END), 0) AS TotalRedWithRecs,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 3 AND LEN(Note) > 0  THEN 1 ELSE 0 END), 0) AS TotalRedWithNote,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 3 THEN ImageCount ELSE 0 END), 0) AS TotalRedPictures,"
         Command += "                              @IsRedNoteRequired AS IsRedNoteRequired,"
         Command += "                              @IsRedRecRequired AS IsRedRecRequired,"
         ' Each color's picture requirement is its per-point rate times the number of points of
         ' that color, rounded up. With the default rates: 3 red points need CEILING(1.5 * 3) = 5
         ' pictures, 3 yellow need CEILING(0.5 * 3) = 2, and 12 green need CEILING(0.1 * 12) = 2.
-        Command += "                              CAST(CEILING(@RedPicturesRequired *  SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END)) AS int)  AS RedPicturesRequired,"
-        Command += "                              SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END) AS TotalYellow,"
-        Command += "                              SUM(CASE WHEN Decision = 2 AND LEN(RecommendText) > 0  THEN 1 ELSE 0 END) AS TotalYellowWithRecs,"
-        Command += "                              SUM(CASE WHEN Decision = 2 AND LEN(Note) > 0 THEN 1 ELSE 0 END) AS TotalYellowWithNote,"
-        Command += "                              SUM(CASE WHEN Decision = 2 THEN ImageCount ELSE 0 END) AS TotalYellowPictures,"
+        Command += "                              CAST(CEILING(@RedPicturesRequired *  ISNULL(SUM(CASE WHEN Decision = 3 THEN 1 ELSE 0 END), 0)) AS int)  AS RedPicturesRequired,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END), 0) AS TotalYellow,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 2 AND LEN(RecommendText) > 0  THEN 1 ELSE 0 END), 0) AS TotalYellowWithRecs,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 2 AND LEN(Note) > 0 THEN 1 ELSE 0 END), 0) AS TotalYellowWithNote,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 2 THEN ImageCount ELSE 0 END), 0) AS TotalYellowPictures,"
         Command += "                              @IsYellowNoteRequired AS IsYellowNoteRequired,"
         Command += "                              @IsYellowRecRequired AS IsYellowRecRequired,"
-        Command += "                              CAST(CEILING(@YellowPicturesRequired * SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END)) AS int) AS YellowPicturesRequired,"
-        Command += "                              SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END) AS TotalGreen,"
-        Command += "                              SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END) AS TotalGreenPictures,"
-        Command += "                              CAST(CEILING(@GreenPicturesRequired * SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END)) AS int) AS GreenPicturesRequired,"
+        Command += "                              CAST(CEILING(@YellowPicturesRequired * ISNULL(SUM(CASE WHEN Decision = 2 THEN 1 ELSE 0 END), 0)) AS int) AS YellowPicturesRequired,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END), 0) AS TotalGreen,"
+        Command += "                              ISNULL(SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END), 0) AS TotalGreenPictures,"
+        Command += "                              CAST(CEILING(@GreenPicturesRequired * ISNULL(SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END), 0)) AS int) AS GreenPicturesRequired,"
         Command += "                              @IsVehicleImage AS IsVehicleImage,"
         Command += "                     @IsVehicleImageRequired AS IsVehicleImageRequired,"
         Command += " 					@Technician As Technician"
