@@ -31,10 +31,14 @@ Partial Public Class ShopManagementSelratix
         ' matches, with a zero count and empty sums and averages.
         If tbl.Rows.Count = 1 Then
             Dim r As DataRow = tbl.Rows(0)
-            Dim URL As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", GetShop.Phone, r("TotalBeforeInspection"), r("TotalAfterInspection"), r("TotalDifference"), r("AverageBeforeInspection"), r("AverageAfterInspection"), r("AverageDifference"), r("TotalCount"), r("StartDate"), r("AverageBeforeStart"), r("AverageAfterStart"))
+            Dim URL As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", EncodeQueryValue(GetShop.Phone), EncodeQueryValue(r("TotalBeforeInspection")), EncodeQueryValue(r("TotalAfterInspection")), EncodeQueryValue(r("TotalDifference")), EncodeQueryValue(r("AverageBeforeInspection")), EncodeQueryValue(r("AverageAfterInspection")), EncodeQueryValue(r("AverageDifference")), EncodeQueryValue(r("TotalCount")), EncodeQueryValue(r("StartDate")), EncodeQueryValue(r("AverageBeforeStart")), EncodeQueryValue(r("AverageAfterStart")))
             HttpHelper.ExecuteUrlAsync("https://stats.example/bot/web/inbound/reportmpistats.asp" & URL)
         End If
     End Sub
+
+    Private Shared Function EncodeQueryValue(Value As Object) As String
+        Return Uri.EscapeDataString(Convert.ToString(Value))
+    End Function
 
 
     ''' <summary>
@@ -147,12 +151,12 @@ Partial Public Class ShopManagementSelratix
         SQL &= "          " & vbTab & vbTab & "VALUES ({0}, {1}, {2}, {3})"
         SQL &= "           END     "
 
-        SQL = String.Format(SQL, GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(SQL, GetLocationID(), CInt(Review.Source), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
 
         SQL = " " & vbTab & vbTab & "INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL &= " " & vbTab & vbTab & "VALUES ({0}, {1}, {2}, {3})"
-        SQL = String.Format(SQL, GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(SQL, GetLocationID(), CInt(Review.Source), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
 
     End Sub
@@ -178,8 +182,8 @@ Partial Public Class ShopManagementSelratix
         SQL &= " WHERE        (SrHeader.CompanyId = 1) AND (SrHeader.LocationId = @LocationID) AND (SrHeader.SrOrderStateId = 90) AND"
         ' DATEDIFF(dd, 0, getdate()) is a whole day count that converts back to midnight today, so
         ' at 15:00 the window still ends at 00:00 and orders completed today wait for a later run.
-        ' With no live queue rows, the window starts seven days back.
-        SQL &= "          " & vbTab & "   dbo.BOT_Text_Queue.QueueID IS NULL AND SrHeader.DateCompleted  BETWEEN  COALESCE(@MaxDate, DATEADD(day, -7, getdate())) AND DATEDIFF(dd, 0, getdate())"
+        ' The window starts seven days before the newest live queue row, or seven days back with none.
+        SQL &= "          " & vbTab & "   dbo.BOT_Text_Queue.QueueID IS NULL AND SrHeader.DateCompleted  BETWEEN  DATEADD(day, -7, COALESCE(@MaxDate, getdate())) AND DATEDIFF(dd, 0, getdate())"
 
         Dim tbl As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID))
         If tbl.Rows.Count > 0 Then
@@ -345,7 +349,7 @@ Partial Public Class ShopManagementSelratix
                 .Quantity = CheckDbNull(r("Quantity"), 0)
                 .Cost = CheckDbNull(r("Cost"), 0)
                 .PartNumber = CheckDbNull(r("ItemNumber"), String.Empty)
-                .TotalSale = CheckDbNull(r("Price"), 0)
+                .TotalSale = CheckDbNull(r("Total"), 0)
                 .UnitSale = CheckDbNull(r("UnitSale"), 0)
                 .Hours = CheckDbNull(r("HoursCharged"), 0)
                 .IsTire = CheckDbNull(r("IsTire"), False)
