@@ -33,7 +33,7 @@ Partial Public Class ShopManagementSelratix
         ' case its sums and averages are DBNull and format as empty strings in the query string.
         If dt.Rows.Count = 1 Then
             Dim dr As DataRow = dt.Rows(0)
-            Dim QueryString As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", GetShop.Phone, dr("TotalBeforeInspection"), dr("TotalAfterInspection"), dr("TotalDifference"), dr("AverageBeforeInspection"), dr("AverageAfterInspection"), dr("AverageDifference"), dr("TotalCount"), dr("StartDate"), dr("AverageBeforeStart"), dr("AverageAfterStart"))
+            Dim QueryString As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", Uri.EscapeDataString(GetShop.Phone & String.Empty), dr("TotalBeforeInspection"), dr("TotalAfterInspection"), dr("TotalDifference"), dr("AverageBeforeInspection"), dr("AverageAfterInspection"), dr("AverageDifference"), dr("TotalCount"), Uri.EscapeDataString(dr("StartDate").ToString), dr("AverageBeforeStart"), dr("AverageAfterStart"))
             HttpHelper.ExecuteUrlAsync("https://mpi-stats.example/inbound/reportmpistats.asp" & QueryString)
         End If
     End Sub
@@ -122,12 +122,12 @@ Partial Public Class ShopManagementSelratix
         SQL &= "          		INSERT INTO  BOT_Text_ReviewSummary (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL &= "          		VALUES ({0}, {1}, {2}, {3})"
         SQL &= "           END     "
-        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
         ' A log row is appended on every call, whether the summary above was inserted or updated.
         SQL = " 		INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL &= " 		VALUES ({0}, {1}, {2}, {3})"
-        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating.ToString(System.Globalization.CultureInfo.InvariantCulture), Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
     End Sub
     Public Overrides Sub InsertTextMessageQueueReviewRequests()
@@ -149,10 +149,10 @@ Partial Public Class ShopManagementSelratix
         ' even if deleted, keeps them out through the QueueID IS NULL test.
         SQL &= "                   	BOT_Text_Queue ON CustomerMember.UniqueId  =  BOT_Text_Queue.CustID"
         SQL &= " WHERE        (SrHeader.CompanyId = 1) AND (SrHeader.LocationId = @LocationID) AND (SrHeader.SrOrderStateId = 90) AND"
-        ' The window starts at the newest non-deleted queue entry, or 7 days back if there is
+        ' The window starts 7 days before the newest non-deleted queue entry, or 7 days back if there is
         ' none. DATEDIFF(dd, 0, getdate()) is a whole day count that converts to midnight today,
         ' so orders completed today wait for a later run.
-        SQL &= "          	   dbo.BOT_Text_Queue.QueueID IS NULL AND SrHeader.DateCompleted  BETWEEN  COALESCE(@MaxDate, DATEADD(day, -7, getdate())) AND DATEDIFF(dd, 0, getdate())"
+        SQL &= "          	   dbo.BOT_Text_Queue.QueueID IS NULL AND SrHeader.DateCompleted  BETWEEN  DATEADD(day, -7, COALESCE(@MaxDate, getdate())) AND DATEDIFF(dd, 0, getdate())"
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID()))
         If dt.Rows.Count > 0 Then
             Dim Queues As New List(Of Queue)
@@ -296,7 +296,7 @@ Partial Public Class ShopManagementSelratix
                 .Quantity = CType(CheckDbNull(dr("Quantity"), 0), Decimal)
                 .Cost = CType(CheckDbNull(dr("Cost"), 0), Decimal)
                 .PartNumber = CType(CheckDbNull(dr("ItemNumber"), String.Empty), String)
-                .TotalSale = CType(CheckDbNull(dr("Price"), 0), Decimal)
+                .TotalSale = CType(CheckDbNull(dr("Total"), 0), Decimal)
                 .UnitSale = CType(CheckDbNull(dr("UnitSale"), 0), Decimal)
                 .Hours = CType(CheckDbNull(dr("HoursCharged"), 0), Decimal)
                 .IsTire = CType(CheckDbNull(dr("IsTire"), False), Boolean)
