@@ -109,16 +109,20 @@ Partial Public Class ShopManagementSelratix
             ' The next SrPaymentID is counted per company 1, location and order: the first payment
             ' on an order gets 1, and with 1 and 2 already stored the new one gets 3.
             QueryString = "DECLARE @NextPayID int"
+            ' UPDLOCK with SERIALIZABLE holds the range until commit, so two concurrent callers
+            ' cannot both read the same MAX and take the same next ID.
+            QueryString &= " begin tran"
             ' ODBC binds "?" markers by position and ignores parameter names, so the AddWithValue
             ' calls must follow the order of the markers. Location and order each appear twice,
             ' once in this lookup and once in the insert, so each is added twice.
-            QueryString &= " SET @NextPayID = (SELECT ISNULL(MAX(SrPaymentID), 0) + 1 from SrPayment WHERE CompanyID = 1 AND LocationID = ? AND srOrderID = ?)"
+            QueryString &= " SET @NextPayID = (SELECT ISNULL(MAX(SrPaymentID), 0) + 1 from SrPayment with (updlock,serializable) WHERE CompanyID = 1 AND LocationID = ? AND srOrderID = ?)"
 
             QueryString &= "INSERT INTO SrPayment (CompanyID, LocationID, SrOrderID, SrPaymentID, PaymentTypeID, PaymentAmount, CheckNumber, CreditCardName, IsGenerated, IsForPos, IsForReport, DateCreated, ModTs, PaymentStatus, AuthorizationNumber)"
 
             ' PaymentTypeID is always written as 3. The chosen payment type ID goes into
             ' CreditCardName.
             QueryString &= " SELECT 1,?,?,@NextPayID,3,?,?,?,0,0,0,GETDATE(),GETDATE(), '',?"
+            QueryString &= " commit tran"
 
             Dim Command As New Data.Odbc.OdbcCommand(QueryString)
             Command.Parameters.AddWithValue("@LocationID", GetLocationID)
@@ -205,10 +209,9 @@ Partial Public Class ShopManagementSelratix
         QueryString = String.Format(QueryString, MaxCount, GetLocationID)
 
         ' A Date that was never set equals Nothing, so the date filter applies only when both
-        ' dates are given. Both bounds are exclusive, so a call at exactly 0:00 on the start day
-        ' or within the last minute of the end day is left out.
+        ' dates are given. The range covers whole days, up to midnight after the end day.
         If StartDate <> Nothing And EndDate <> Nothing Then
-            QueryString &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            QueryString &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
