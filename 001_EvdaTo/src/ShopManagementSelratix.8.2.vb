@@ -27,7 +27,7 @@ Partial Public Class ShopManagementSelratix
             SqlQuery += "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             SqlQuery += "              SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             SqlQuery += "              FROM BOT_Mobile_MPI_Header"
-            SqlQuery += "              WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            SqlQuery += "              WHERE CustID = @CustomerID"
 
             SqlQuery += "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             SqlQuery += "              SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection"
@@ -133,7 +133,7 @@ Partial Public Class ShopManagementSelratix
 
                     Items.Add(Item)
                 Catch ex As Exception
-
+                    DebugHelper.WriteLog("GetCustomerTimeLine row skipped: " & ex.Message)
                 End Try
             Next
 
@@ -200,7 +200,7 @@ Partial Public Class ShopManagementSelratix
         End If
 
         If Parameters.EndDate <> Date.MinValue Then
-            SqlParameters += String.Format(" AND  wo.DateCompleted <= '{0} 23:59' AND wo.LocationID = {1} ", Parameters.EndDate.ToString("yyyy-MM-dd"), GetLocationID)
+            SqlParameters += String.Format(" AND  wo.DateCompleted < '{0} 0:0' AND wo.LocationID = {1} ", Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd"), GetLocationID)
             If SqlSort = String.Empty Then
                 SqlSort = " ORDER BY wo.DateCompleted "
             End If
