@@ -36,7 +36,7 @@ Partial Public Class ShopManagementSelratix
             sSQL = sSQL & "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             sSQL = sSQL & "              SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             sSQL = sSQL & "              FROM BOT_Mobile_MPI_Header"
-            sSQL = sSQL & "              WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            sSQL = sSQL & "              WHERE CustID = @CustomerID"
 
             sSQL = sSQL & "              INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             sSQL = sSQL & "              SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection"
@@ -130,7 +130,7 @@ Partial Public Class ShopManagementSelratix
 
                     oReturn.Add(oItem)
                 Catch ex As Exception
-
+                    DebugHelper.WriteLog("GetCustomerTimeLine row skipped: " & ex.Message)
                 End Try
             Next
 
@@ -199,7 +199,7 @@ Partial Public Class ShopManagementSelratix
         End If
 
         If Parameters.EndDate <> Nothing Then
-            sWhere = sWhere & String.Format(" AND  wo.DateCompleted <= '{0} 23:59' AND wo.LocationID = {1} ", Parameters.EndDate.ToString("yyyy-MM-dd"), GetLocationID)
+            sWhere = sWhere & String.Format(" AND  wo.DateCompleted < '{0} 0:0' AND wo.LocationID = {1} ", Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd"), GetLocationID)
             If sOrder = String.Empty Then sOrder = " ORDER BY wo.DateCompleted "
         End If
 
