@@ -235,7 +235,7 @@ Partial Public Class ShopManagementSelratix
             Case ImageItem.ImageType.Vehicle
                 updateSQL = "
                     UPDATE  BOT_Mobile_VehicleImage
-                    SET  VehicleID = {1},
+                    SET  VehicleID = '{1}',
 		                    ImageUnique = '{2}'
                     WHERE VehicleImageID = {0}
                 "
