@@ -183,7 +183,7 @@ Partial Public Class ShopManagementSoldemexFirebird
             Dim row As DataRow = QueryResults.Rows(0)
 
             ' we only add numbers if not blank
-            If Not String.IsNullOrEmpty(row.Item("ContactPhone").ToString) Then Results.Add(BuildOnePhoneNumber("Contact", row.Item("ContactPhone")))
+            If Not String.IsNullOrEmpty(row.Item("ContactPhone").ToString) Then Results.Add(BuildOnePhoneNumber("Business", row.Item("ContactPhone")))
             If Not String.IsNullOrEmpty(row.Item("DayNumber").ToString) Then Results.Add(BuildOnePhoneNumber("Day", row.Item("DayNumber")))
             If Not String.IsNullOrEmpty(row.Item("EveningNumber").ToString) Then Results.Add(BuildOnePhoneNumber("Evening", row.Item("EveningNumber")))
             If Not String.IsNullOrEmpty(row.Item("Cell").ToString) Then Results.Add(BuildOnePhoneNumber("Cell", row.Item("Cell")))
@@ -199,7 +199,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         _phone.PhoneType = inType
         _phone.PhoneNumber = RemoveNonNumeric(inPhoneNum)
         ' The flags are set only when a setting exactly equals the label passed in.
-        ' GetCustomerPhones passes only Contact, Day, Evening or Cell.
+        ' GetCustomerPhones passes only Business, Day, Evening or Cell.
         If _phone.PhoneType = Settings("BOT.MessageManager.sMobileTitle1") Then _phone.IsPrimarySMS = True
         If _phone.PhoneType = Settings("BOT.MessageManager.sMobileTitle2") Then _phone.IsSecondarySMS = True
         Return _phone
@@ -612,8 +612,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim results As DataTable = ShopManagement._DatabaseConnection.FillDataTable(SQLQuery)
 
         If results.Rows.Count > 0 Then
-            ' TemplateMessage is passed for both text arguments.
-            GetTextMessageTempate = New TitleDescriptionItem(results.Rows(0).Item("TemplateID"), results.Rows(0).Item("TemplateMessage"), results.Rows(0).Item("TemplateMessage"))
+            GetTextMessageTempate = New TitleDescriptionItem(results.Rows(0).Item("TemplateID"), results.Rows(0).Item("TemplateName"), results.Rows(0).Item("TemplateMessage"))
         Else
             Return Nothing
         End If
