@@ -174,7 +174,7 @@ Partial Public Class ShopManagementSoldemexFirebird
                 Dim index As Integer = sTemp.IndexOf("#") + 1
                 sTemp = sTemp.Substring(index)
                 index = sTemp.IndexOf(" -")
-                sTemp = sTemp.Substring(0, index)
+                If index >= 0 Then sTemp = sTemp.Substring(0, index)
                 WorkOrderID = sTemp
             End If
         End If
