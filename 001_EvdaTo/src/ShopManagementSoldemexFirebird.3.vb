@@ -192,9 +192,11 @@ Partial Public Class ShopManagementSoldemexFirebird
                 s = s.Substring(startIndex)
 
                 Dim endIndex As Integer = s.IndexOf(" -")
-                s = s.Substring(0, endIndex)
+                If endIndex >= 0 Then
+                    s = s.Substring(0, endIndex)
 
-                WorkOrderID = s
+                    WorkOrderID = s
+                End If
 
             End If
         End If
