@@ -20,7 +20,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' and text are blanked, so the point itself still appears.
         SQL += "                  CASE WHEN BOT_MPI_PointCannedItem.IsDeleted = 1 THEN '' ELSE COALESCE(BOT_MPI_PointCannedItem.Title, '') END AS Title,"
         SQL += "                  CASE WHEN BOT_MPI_PointCannedItem.IsDeleted = 1 THEN '' ELSE COALESCE(BOT_MPI_PointCannedItem.Description, '') END AS CannedItemDescription,"
-        SQL += "                  coalesce(BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, coalesce(BOT_MPI_PointCannedItem.IsDefaultRed, '') As IsDefaultRed  "
+        SQL += "                  coalesce(BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, coalesce(BOT_MPI_PointCannedItem.IsDefaultRed, 0) As IsDefaultRed  "
         SQL += "           FROM BOT_MPI_Header INNER JOIN  "
         SQL += "                BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID INNER JOIN  "
         SQL += "                BOT_MPI_GroupPoint ON BOT_MPI_Group.MPIGroupID = BOT_MPI_GroupPoint.MPIGroupID INNER JOIN  "
@@ -67,14 +67,14 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' COALESCE is needed because point-less group rows carry a NULL IsDeleted. A plain
         ' IsDeleted = 0 test would drop those groups.
         SQL += "                           WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL += "                           ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL += "                           ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim ilg As New InspectionGroupItem
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(MPIHeaderID)))
         For Each dr As DataRow In dt.Rows
             ' Rows are folded into groups by comparing against the previous group's ID, so all
             ' rows of one group must arrive next to each other. The ORDER BY on the group sequence
-            ' is what keeps them together.
+            ' and then the group ID is what keeps them together.
             If ilg.MPIGroupID <> dr("MPIGroupID").ToString Then
                 ilg = New InspectionGroupItem(CInt(dr("MPIGroupID")), CStr(dr("GroupName")), CInt(dr("GroupSequence")))
                 ReturnList.Add(ilg)
