@@ -32,7 +32,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' Soft-deleted canned items still produce a row, but with blank title and description.
         sql &= "                  CASE WHEN BOT_MPI_PointCannedItem.IsDeleted = 1 THEN '' ELSE COALESCE(BOT_MPI_PointCannedItem.Title, '') END AS Title,"
         sql &= "                  CASE WHEN BOT_MPI_PointCannedItem.IsDeleted = 1 THEN '' ELSE COALESCE(BOT_MPI_PointCannedItem.Description, '') END AS CannedItemDescription,"
-        sql &= "                  coalesce(BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, coalesce(BOT_MPI_PointCannedItem.IsDefaultRed, '') As IsDefaultRed  "
+        sql &= "                  coalesce(BOT_MPI_PointCannedItem.IsDefaultYellow, 0) As IsDefaultYellow, coalesce(BOT_MPI_PointCannedItem.IsDefaultRed, 0) As IsDefaultRed  "
         sql &= "           FROM BOT_MPI_Header INNER JOIN  "
         sql &= "                BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID INNER JOIN  "
         sql &= "                BOT_MPI_GroupPoint ON BOT_MPI_Group.MPIGroupID = BOT_MPI_GroupPoint.MPIGroupID INNER JOIN  "
@@ -75,7 +75,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' The COALESCE on Point.IsDeleted stops this filter from dropping the null rows of empty
         ' groups.
         sql &= "                           WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        sql &= "                           ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        sql &= "                           ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         ' This placeholder is never added to the list. The loop only adds groups it creates when
         ' the group ID changes.
@@ -84,8 +84,8 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(sql, SqlIdLiteral(MPIHeaderID)))
 
         For Each dr As DataRow In dt.Rows
-            ' This grouping assumes all rows of one group are adjacent. The ORDER BY only
-            ' guarantees that when group sequence numbers within a template are distinct.
+            ' This grouping assumes all rows of one group are adjacent. The ORDER BY
+            ' guarantees that by sorting on the group ID after the group sequence number.
             If group.MPIGroupID <> dr("MPIGroupID").ToString Then
                 group = New InspectionGroupItem(dr("MPIGroupID"), dr("GroupName"), dr("GroupSequence"))
                 list.Add(group)
@@ -287,12 +287,12 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
 
     Public Overrides Sub UpdateInspectionPoint(ByVal Point As InspectionPointItem)
-        Dim sql As String = "UPDATE BOT_MPI_POINT SET Description = '{1}', MileInterval = {2}, MonthInterval = {3}, CategoryID = '{4}'   WHERE MPIPointID = {0}"
+        Dim sql As String = "UPDATE BOT_MPI_POINT SET Description = '{1}', MileInterval = {2}, MonthInterval = {3}, CategoryID = {4}   WHERE MPIPointID = {0}"
         sql = String.Format(sql, SqlIdLiteral(Point.MPIPointID),
                             Parameter(Point.Description),
                             Point.MileInterval,
                             Point.MonthInterval,
-                            Parameter(Utilities.ReplaceIf(Point.CategoryID, String.Empty, "NULL")))
+                            If(String.IsNullOrEmpty(Point.CategoryID), "NULL", "'" & Parameter(Point.CategoryID) & "'"))
 
         _DatabaseConnection.Execute(sql)
     End Sub
