@@ -211,13 +211,13 @@ Partial Public Class ShopManagementSoldemexFirebird
 
         SQL &= "      SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END) AS TotalGreen,"
         SQL &= "      SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END) AS TotalGreenPictures,"
-        SQL &= "      COALESCE((SELECT FIRST 1 MyValue FROM SharedSettings WHERE MyKey = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1) AS IsVehicleImage,"
+        SQL &= "      COALESCE((SELECT FIRST 1 MyValue FROM SharedSettings WHERE MyKey = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1) AS IsVehicleImageRequired,"
         ' This column is 1 when any vehicle image exists for the inspection's vehicle and 0
-        ' otherwise. The VehiclePicture setting is returned separately as IsVehicleImage.
+        ' otherwise.
         SQL &= "      COALESCE((SELECT     FIRST 1   1"
         SQL &= "                                          FROM            BOT_Mobile_MPI_Header INNER JOIN"
         SQL &= "                                                                   BOT_Mobile_VehicleImage ON BOT_Mobile_MPI_Header.VehicleID = BOT_Mobile_VehicleImage.VehicleID"
-        SQL &= "                                          WHERE MPIID = {0}), 0) AS IsVehicleImageRequired,"
+        SQL &= "                                          WHERE MPIID = {0}), 0) AS IsVehicleImage,"
         SQL &= "      COALESCE((SELECT     FIRST 1   Technician"
         SQL &= "                                          FROM            BOT_Mobile_MPI_Header "
         SQL &= "                                          WHERE MPIID = {0}), '') AS Technician"
@@ -241,24 +241,24 @@ Partial Public Class ShopManagementSoldemexFirebird
             oScoreCard = New ScoreCardItem
             With DT.Rows(0)
                 oScoreCard.isPassedRuleCheckRequired = .Item("IsPassedRuleCheckRequired")
-                oScoreCard.totalRed = .Item("TotalRed")
-                oScoreCard.totalRedWithRecs = .Item("TotalRedWithRecs")
-                oScoreCard.totalRedWithNotes = .Item("TotalRedWithNote")
-                oScoreCard.totalRedPictures = .Item("TotalRedPictures")
-                oScoreCard.totalYellow = .Item("TotalYellow")
-                oScoreCard.totalYellowWithRecs = .Item("TotalYellowWithRecs")
-                oScoreCard.totalYellowWithNotes = .Item("TotalYellowWithNote")
-                oScoreCard.totalYellowPictures = .Item("TotalYellowPictures")
-                oScoreCard.totalGreen = .Item("TotalGreen")
-                oScoreCard.totalGreenPictures = .Item("TotalGreenPictures")
+                oScoreCard.totalRed = CheckDbNull(.Item("TotalRed"), 0)
+                oScoreCard.totalRedWithRecs = CheckDbNull(.Item("TotalRedWithRecs"), 0)
+                oScoreCard.totalRedWithNotes = CheckDbNull(.Item("TotalRedWithNote"), 0)
+                oScoreCard.totalRedPictures = CheckDbNull(.Item("TotalRedPictures"), 0)
+                oScoreCard.totalYellow = CheckDbNull(.Item("TotalYellow"), 0)
+                oScoreCard.totalYellowWithRecs = CheckDbNull(.Item("TotalYellowWithRecs"), 0)
+                oScoreCard.totalYellowWithNotes = CheckDbNull(.Item("TotalYellowWithNote"), 0)
+                oScoreCard.totalYellowPictures = CheckDbNull(.Item("TotalYellowPictures"), 0)
+                oScoreCard.totalGreen = CheckDbNull(.Item("TotalGreen"), 0)
+                oScoreCard.totalGreenPictures = CheckDbNull(.Item("TotalGreenPictures"), 0)
                 oScoreCard.ruleRedNote = .Item("IsRedNoteRequired")
                 oScoreCard.ruleRedRec = .Item("IsRedRecRequired")
                 oScoreCard.ruleYellowNote = .Item("IsYellowNoteRequired")
                 oScoreCard.ruleYellowRec = .Item("IsYellowRecRequired")
 
-                oScoreCard.ruleRedPicturesRequired = .Item("RedPicturesRequired")
-                oScoreCard.ruleYellowPicturesRequired = .Item("YellowPicturesRequired")
-                oScoreCard.ruleGreenPicturesRequired = .Item("GreenPicturesRequired")
+                oScoreCard.ruleRedPicturesRequired = CheckDbNull(.Item("RedPicturesRequired"), 0)
+                oScoreCard.ruleYellowPicturesRequired = CheckDbNull(.Item("YellowPicturesRequired"), 0)
+                oScoreCard.ruleGreenPicturesRequired = CheckDbNull(.Item("GreenPicturesRequired"), 0)
 
                 oScoreCard.isVehicleImageRequired = .Item("IsVehicleImageRequired")
                 oScoreCard.isVehicleImage = .Item("IsVehicleImage")
@@ -283,8 +283,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' yellow and 3 as red.
         SQL = String.Format(SQL, Point.MPIDetailID, CInt(Point.Decision), Utilities.Parameter(Point.RecommendText), Utilities.Parameter(Point.Note))
 
-        ' The value returned by ExecuteAsync is discarded here.
-        _DatabaseConnection.ExecuteAsync(SQL)
+        _DatabaseConnection.Execute(SQL)
     End Sub
 
     Public Overrides Sub DeleteInspectionDetailRecommendation(Point As InspectionPointItem)
