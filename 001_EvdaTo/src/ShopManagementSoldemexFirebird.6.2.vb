@@ -201,13 +201,13 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= "      SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END) AS TotalGreen,"
         sql &= "      SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END) AS TotalGreenPictures,"
 
-        sql &= "      COALESCE((SELECT FIRST 1 MyValue FROM SharedSettings WHERE MyKey = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1) AS IsVehicleImage,"
+        sql &= "      COALESCE((SELECT FIRST 1 MyValue FROM SharedSettings WHERE MyKey = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1) AS IsVehicleImageRequired,"
         ' This is 1 when at least one vehicle image row exists for the inspection's vehicle, and 0
         ' otherwise.
         sql &= "      COALESCE((SELECT     FIRST 1   1"
         sql &= "                                          FROM            BOT_Mobile_MPI_Header INNER JOIN"
         sql &= "                                                                   BOT_Mobile_VehicleImage ON BOT_Mobile_MPI_Header.VehicleID = BOT_Mobile_VehicleImage.VehicleID"
-        sql &= "                                          WHERE MPIID = {0}), 0) AS IsVehicleImageRequired,"
+        sql &= "                                          WHERE MPIID = {0}), 0) AS IsVehicleImage,"
         sql &= "      COALESCE((SELECT     FIRST 1   Technician"
         sql &= "                                          FROM            BOT_Mobile_MPI_Header "
         sql &= "                                          WHERE MPIID = {0}), '') AS Technician"
@@ -230,28 +230,28 @@ Partial Public Class ShopManagementSoldemexFirebird
             Dim row As DataRow = data.Rows(0)
             retVal.isPassedRuleCheckRequired = CBool(row.Item("IsPassedRuleCheckRequired"))
 
-            retVal.totalRed = CInt(row.Item("TotalRed"))
-            retVal.totalRedWithRecs = CInt(row.Item("TotalRedWithRecs"))
-            retVal.totalRedWithNotes = CInt(row.Item("TotalRedWithNote"))
-            retVal.totalRedPictures = CInt(row.Item("TotalRedPictures"))
+            retVal.totalRed = CInt(CheckDbNull(row.Item("TotalRed"), 0))
+            retVal.totalRedWithRecs = CInt(CheckDbNull(row.Item("TotalRedWithRecs"), 0))
+            retVal.totalRedWithNotes = CInt(CheckDbNull(row.Item("TotalRedWithNote"), 0))
+            retVal.totalRedPictures = CInt(CheckDbNull(row.Item("TotalRedPictures"), 0))
 
-            retVal.totalYellow = CInt(row.Item("TotalYellow"))
-            retVal.totalYellowWithRecs = CInt(row.Item("TotalYellowWithRecs"))
-            retVal.totalYellowWithNotes = CInt(row.Item("TotalYellowWithNote"))
-            retVal.totalYellowPictures = CInt(row.Item("TotalYellowPictures"))
+            retVal.totalYellow = CInt(CheckDbNull(row.Item("TotalYellow"), 0))
+            retVal.totalYellowWithRecs = CInt(CheckDbNull(row.Item("TotalYellowWithRecs"), 0))
+            retVal.totalYellowWithNotes = CInt(CheckDbNull(row.Item("TotalYellowWithNote"), 0))
+            retVal.totalYellowPictures = CInt(CheckDbNull(row.Item("TotalYellowPictures"), 0))
 
 
-            retVal.totalGreen = CInt(row.Item("TotalGreen"))
-            retVal.totalGreenPictures = CInt(row.Item("TotalGreenPictures"))
+            retVal.totalGreen = CInt(CheckDbNull(row.Item("TotalGreen"), 0))
+            retVal.totalGreenPictures = CInt(CheckDbNull(row.Item("TotalGreenPictures"), 0))
 
             retVal.ruleRedNote = CBool(row.Item("IsRedNoteRequired"))
             retVal.ruleRedRec = CBool(row.Item("IsRedRecRequired"))
             retVal.ruleYellowNote = CBool(row.Item("IsYellowNoteRequired"))
             retVal.ruleYellowRec = CBool(row.Item("IsYellowRecRequired"))
 
-            retVal.ruleRedPicturesRequired = CInt(row.Item("RedPicturesRequired"))
-            retVal.ruleYellowPicturesRequired = CInt(row.Item("YellowPicturesRequired"))
-            retVal.ruleGreenPicturesRequired = CInt(row.Item("GreenPicturesRequired"))
+            retVal.ruleRedPicturesRequired = CInt(CheckDbNull(row.Item("RedPicturesRequired"), 0))
+            retVal.ruleYellowPicturesRequired = CInt(CheckDbNull(row.Item("YellowPicturesRequired"), 0))
+            retVal.ruleGreenPicturesRequired = CInt(CheckDbNull(row.Item("GreenPicturesRequired"), 0))
 
             retVal.isVehicleImageRequired = CBool(row.Item("IsVehicleImageRequired"))
             retVal.isVehicleImage = CBool(row.Item("IsVehicleImage"))
@@ -272,7 +272,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= " 							Note = '{3}'"
         sql &= " 			WHERE MPIDetailID = {0}"
         sql = String.Format(sql, Point.MPIDetailID, CInt(Point.Decision), Parameter(Point.RecommendText), Parameter(Point.Note))
-        _DatabaseConnection.ExecuteAsync(sql)
+        _DatabaseConnection.Execute(sql)
 
         'Post-Conditions and Return
     End Sub
