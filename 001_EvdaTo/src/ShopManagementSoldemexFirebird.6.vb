@@ -1,5 +1,6 @@
 Imports System.Data.Common
 Imports System.Data.Odbc
+Imports System.Globalization
 
 Partial Public Class ShopManagementSoldemexFirebird
     Inherits ShopManagement
@@ -54,11 +55,11 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= " 		UPDATE OR INSERT INTO BOT_Text_ReviewSummary (ReviewSummaryID, SourceID, AverageRating, TotalRatings)"
         sql &= " 		VALUES (NEXT VALUE FOR BOT_Text_ReviewSummary_GEN, {0}, {1}, {2})"
         sql &= "        MATCHING (SourceID)"
-        sql = String.Format(sql, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        sql = String.Format(CultureInfo.InvariantCulture, sql, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(sql)
         sql = " 		INSERT INTO  BOT_Text_ReviewSummaryLog (ReviewSummaryLogID, SourceID, AverageRating, TotalRatings)"
         sql &= " 		VALUES (NEXT VALUE FOR BOT_Text_ReviewSummaryLog_GEN, {0}, {1}, {2})"
-        sql = String.Format(sql, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        sql = String.Format(CultureInfo.InvariantCulture, sql, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(sql)
     End Sub
     Public Overrides Sub InsertTextMessageQueueReviewRequests()
@@ -70,7 +71,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= "                 CUSTOMER ON ROH.CUSTID = CUSTOMER.CUSTID  LEFT OUTER JOIN"
         sql &= "                 BOT_Text_Queue ON ROH.CUSTID = BOT_Text_Queue.CustID"
         sql &= "            WHERE ROH.CANCELEDDATE IS null AND ROH.INVOICEDATE IS NOT null AND ROH.ROSTATUS = 'Invoice'  AND ROH.CUSTID > 0 AND"
-        sql &= "                     ROH.INVOICEDATE BETWEEN COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AND "
+        sql &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
         sql &= "                     extract(year from CURRENT_TIMESTAMP) || '-' || extract(month from CURRENT_TIMESTAMP) || '-' || extract(day from CURRENT_TIMESTAMP) || ' 0:0:0' AND BOT_Text_Queue.CustID IS NULL"
 
         Dim CustList As DataTable = _DatabaseConnection.FillDataTable(sql)
@@ -255,7 +256,7 @@ Partial Public Class ShopManagementSoldemexFirebird
 
         For Each dr As DataRow In dt.Rows
             Dim LineItem As New LineItemItem
-            Select Case dr("part_labor")
+            Select Case CheckDbNull(dr("part_labor"), -1)
                 Case 0
                     LineItem.LineType = LineItemItem.LineItemType.Part
                 Case 1
