@@ -64,11 +64,11 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' once.
         SQL &= "                 BOT_Text_Queue ON ROH.CUSTID = BOT_Text_Queue.CustID"
         SQL &= "            WHERE ROH.CANCELEDDATE IS null AND ROH.INVOICEDATE IS NOT null AND ROH.ROSTATUS = 'Invoice'  AND ROH.CUSTID > 0 AND"
-        ' The window starts at the newest non-deleted queue row's timestamp, or seven days
-        ' back when there is none. It ends at midnight at the start of today, so invoices
+        ' The window starts at midnight on the day of the newest non-deleted queue row's
+        ' timestamp, or seven days back when there is none. It ends at midnight at the start of today, so invoices
         ' dated today wait for a later run. Each insert below stamps the current time, which
         ' moves the start of the next run's window forward.
-        SQL &= "                     ROH.INVOICEDATE BETWEEN COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AND "
+        SQL &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
         SQL &= "                     extract(year from CURRENT_TIMESTAMP) || '-' || extract(month from CURRENT_TIMESTAMP) || '-' || extract(day from CURRENT_TIMESTAMP) || ' 0:0:0' AND BOT_Text_Queue.CustID IS NULL"
 
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
@@ -266,7 +266,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
         For Each Row As DataRow In Data.Rows
             Dim Item As New LineItemItem()
-            Select Case Row("part_labor")
+            Select Case CheckDbNull(Row("part_labor"), -1)
                 Case 0
                     Item.LineType = LineItemItem.LineItemType.Part
                 Case 1
@@ -462,10 +462,10 @@ Partial Public Class ShopManagementSoldemexFirebird
 
 
         ' A Date left as Nothing holds its minimum value, so the range applies only when both
-        ' ends are set. The bounds are exclusive: a call exactly at midnight on the start day,
-        ' or at 23:59 or later on the end day, is left out.
+        ' ends are set. The range runs from midnight at the start of the start day up to,
+        ' but not including, midnight after the end day.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
