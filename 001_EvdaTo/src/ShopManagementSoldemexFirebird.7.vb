@@ -23,7 +23,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' The date filter applies only when both dates are set; a Date left at its default counts
         ' as unset.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
             ' A non-numeric id cannot match the numeric CustID column and would be placed into the
@@ -229,9 +229,9 @@ Partial Public Class ShopManagementSoldemexFirebird
             SQL &= " 				VEH.MODELYEAR AS VehicleYear, CASE VEH.VEHID WHEN 0 THEN coalesce(VEH.VEHICLE,'') ELSE coalesce(VEH.MAKE,'') END as VehicleMake, coalesce(VEH.MODEL,'') AS VehicleModel"
             SQL &= "              FROM BOT_Mobile_MPI_Header LEFT OUTER JOIN"
             SQL &= " 					VEH ON BOT_Mobile_MPI_Header.VehicleID = VEH.VEHID				"
-            ' Type 1 reports DateTimeStamp but is filtered on StartDateTime, the same as type 2. A
-            ' created entry therefore only appears once the inspection has started.
-            SQL &= "              WHERE CustID = {0} AND StartDateTime IS NOT NULL"
+            ' Type 1 reports and is filtered on DateTimeStamp, unlike type 2. A created entry
+            ' therefore appears even before the inspection has started.
+            SQL &= "              WHERE CustID = {0} AND BOT_Mobile_MPI_Header.DateTimeStamp IS NOT NULL"
             SQL &= "              UNION ALL"
             SQL &= "              SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection, NULL"
             SQL &= " 			 , COALESCE(VEH.MODELYEAR, '') || ' ' || CASE VEH.VEHID WHEN 0 THEN coalesce(VEH.VEHICLE,'') ELSE coalesce(VEH.MAKE,'') END || ' ' ||  coalesce(VEH.MODEL,'')  AS YMM,"
