@@ -220,7 +220,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         SQL += " 				VEH.MODELYEAR AS VehicleYear, CASE VEH.VEHID WHEN 0 THEN coalesce(VEH.VEHICLE,'') ELSE coalesce(VEH.MAKE,'') END as VehicleMake, coalesce(VEH.MODEL,'') AS VehicleModel"
         SQL += "              FROM BOT_Mobile_MPI_Header LEFT OUTER JOIN"
         SQL += " 					VEH ON BOT_Mobile_MPI_Header.VehicleID = VEH.VEHID				"
-        SQL += "              WHERE CustID = {0} AND StartDateTime IS NOT NULL"
+        SQL += "              WHERE CustID = {0}"
         SQL += "              UNION ALL"
         SQL += "              SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection, NULL"
         SQL += " 			 , COALESCE(VEH.MODELYEAR, '') || ' ' || CASE VEH.VEHID WHEN 0 THEN coalesce(VEH.VEHICLE,'') ELSE coalesce(VEH.MAKE,'') END || ' ' ||  coalesce(VEH.MODEL,'')  AS YMM,"
