@@ -44,7 +44,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         End If
         'EndDate
         If parameters.EndDate <> Nothing Then
-            Where &= $" AND  roh.COMPLETEDATE <= '{parameters.EndDate.ToString("yyyy-MM-dd")} 23:59' "
+            Where &= $" AND  roh.COMPLETEDATE < '{parameters.EndDate.Date.AddDays(1).ToString("yyyy-MM-dd")} 0:0' "
             If Order = String.Empty Then Order = " ORDER BY ROH.COMPLETEDATE "
         End If
         'Customer
@@ -87,27 +87,27 @@ Partial Public Class ShopManagementSoldemexFirebird
                     .WorkOrderNumber = DR("OrderNumber")
                     .OdometerIn = DR("OdometerIn")
                     .OdometerOut = DR("OdometerOut")
-                    .HatNumber = DR("HatNumber")
+                    If DT.Columns.Contains("HatNumber") Then .HatNumber = DR("HatNumber")
                     .OrderDate = DR("OrderDate")
-                    .HoursTotal = DR("HoursTotal")
-                    .Profit = DR("Profit")
-                    .Status = DR("Status")
-                    .IsPosted = DR("IsPosted")
+                    If DT.Columns.Contains("HoursTotal") Then .HoursTotal = DR("HoursTotal")
+                    If DT.Columns.Contains("Profit") Then .Profit = DR("Profit")
+                    If DT.Columns.Contains("Status") Then .Status = DR("Status")
+                    If DT.Columns.Contains("IsPosted") Then .IsPosted = DR("IsPosted")
                     .OrderTotal = DR("OrderTotal")
                     .TaxTotal = DR("TaxTotal")
-                    .LaborTotal = DR("LaborTotal")
-                    .PartsTotal = DR("PartsTotal")
-                    .SubletTotal = DR("SubletTotal")
+                    If DT.Columns.Contains("LaborTotal") Then .LaborTotal = DR("LaborTotal")
+                    If DT.Columns.Contains("PartsTotal") Then .PartsTotal = DR("PartsTotal")
+                    If DT.Columns.Contains("SubletTotal") Then .SubletTotal = DR("SubletTotal")
 
-                    .DiscountTotal = DR("DiscountTotal")
+                    If DT.Columns.Contains("DiscountTotal") Then .DiscountTotal = DR("DiscountTotal")
 
-                    .CollectedTotal = DR("CollectedTotal")
+                    If DT.Columns.Contains("CollectedTotal") Then .CollectedTotal = DR("CollectedTotal")
 
-                    .MiscTotal = DR("MiscTotal")
+                    If DT.Columns.Contains("MiscTotal") Then .MiscTotal = DR("MiscTotal")
                     .BalanceDue = .OrderTotal - .CollectedTotal
 
-                    If Not IsDBNull(DR("PromiseDateTime")) Then .PromisedDateTime = DR("PromiseDateTime")
-                    .WorkflowSequence = DR("WorkflowSequence")
+                    If DT.Columns.Contains("PromiseDateTime") AndAlso Not IsDBNull(DR("PromiseDateTime")) Then .PromisedDateTime = DR("PromiseDateTime")
+                    If DT.Columns.Contains("WorkflowSequence") Then .WorkflowSequence = DR("WorkflowSequence")
 
                     Select Case DR("OrderType")
                         Case "Estimate" : .WorkOrderType = WorkOrderItem.OrderType.Estimate
@@ -131,14 +131,14 @@ Partial Public Class ShopManagementSoldemexFirebird
                         .Vehicle.Model = DR("VehicleModel")
                     End If
 
-                    If DR("ServiceWriterID") > 0 Then
+                    If DT.Columns.Contains("ServiceWriterID") AndAlso DR("ServiceWriterID") > 0 Then
                         .ServiceWriterEmployee = New EmployeeItem
                         .ServiceWriterEmployee.EmployeeID = DR("ServiceWriterID")
                         .ServiceWriterEmployee.FirstName = DR("ServiceWriterFirstName")
                         .ServiceWriterEmployee.LastName = DR("ServiceWriterLastName")
                     End If
 
-                    If DR("TechnicianID") > 0 Then
+                    If DT.Columns.Contains("TechnicianID") AndAlso DR("TechnicianID") > 0 Then
                         .TechnicianEmployee = New EmployeeItem
                         .TechnicianEmployee.EmployeeID = DR("TechnicianID")
                         .TechnicianEmployee.FirstName = DR("TechnicianFirstName")
@@ -151,7 +151,7 @@ Partial Public Class ShopManagementSoldemexFirebird
             Next
 
             If parameters.IsStatusTracker Then
-                If Results.Count > 0 Then
+                If Results.Count > 0 AndAlso DT.Columns.Contains("PhaseChangeDate") Then
                     Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate", CDate(DT.Rows(0).Item("PhaseChangeDate")))
                 End If
             End If
