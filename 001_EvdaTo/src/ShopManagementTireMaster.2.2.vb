@@ -51,7 +51,7 @@ Partial Public Class ShopManagementTireMaster
 
         If data.Rows.Count > 0 Then
             ' Returns Nothing when no template has this ID. Only the first row is used.
-            template = New TitleDescriptionItem(data.Rows(0)("TemplateID"), data.Rows(0)("TemplateMessage"), data.Rows(0)("TemplateMessage"))
+            template = New TitleDescriptionItem(data.Rows(0)("TemplateID"), data.Rows(0)("TemplateName"), data.Rows(0)("TemplateMessage"))
         End If
 
         Return template
@@ -139,7 +139,7 @@ Partial Public Class ShopManagementTireMaster
         SQL &= "            SELECT TOP 1 Odom = CASE WHEN ISNULL(InMiles, 0) > ISNULL(OUTMiles, 0) THEN ISNULL(InMiles, 0) ELSE ISNULL(OUTMiles, 0) END, InvDate"
         SQL &= "            FROM HINVOICE WHERE (ISNULL(InMiles, 0) <> 0 OR ISNULL(OUTMiles, 0) <> 0) AND InvDate IS NOT NULL "
         SQL &= "            		AND VHNO = {0} AND VHNO_S = {1}"
-        SQL &= "            ORDER BY CASE WHEN InMiles > OUTMiles THEN InMiles ELSE OUTMiles END"
+        SQL &= "            ORDER BY CASE WHEN ISNULL(InMiles, 0) > ISNULL(OUTMiles, 0) THEN ISNULL(InMiles, 0) ELSE ISNULL(OUTMiles, 0) END"
         SQL = String.Format(SQL, Vehicle.VehicleID, Vehicle.LocationID)
         Dim data As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If data.Rows.Count > 0 Then
@@ -446,7 +446,7 @@ Partial Public Class ShopManagementTireMaster
             Dim AppointmentEndDate As Date = Appointment.AppointmentEndDate
             ' {0} appears twice in the batch, and String.Format fills both with the location.
             ' Start and end times are rounded to the nearest half hour before formatting.
-            sSQL = String.Format(sSQL, GetLocationID, Appointment.Customer.CustomerID, Appointment.Customer.LocationID, Appointment.Vehicle.VehicleID, Appointment.Vehicle.LocationID, DateTimeHelper.RoundTimeToNearestHalfHour(Appointment.AppointmentDate).ToString("yyyy-MM-dd hh:mm:ss"), DateTimeHelper.RoundTimeToNearestHalfHour(AppointmentEndDate).ToString("yyyy-MM-dd hh:mm:ss"), Appointment.Note.toParam)
+            sSQL = String.Format(sSQL, GetLocationID, Appointment.Customer.CustomerID, Appointment.Customer.LocationID, Appointment.Vehicle.VehicleID, Appointment.Vehicle.LocationID, DateTimeHelper.RoundTimeToNearestHalfHour(Appointment.AppointmentDate).ToString("yyyy-MM-dd HH:mm:ss"), DateTimeHelper.RoundTimeToNearestHalfHour(AppointmentEndDate).ToString("yyyy-MM-dd HH:mm:ss"), Appointment.Note.toParam)
             Appointment.AppointmentID = _DatabaseConnection.Scalar(sSQL)
         End If
 
