@@ -41,7 +41,7 @@ Partial Public Class ShopManagementTireMaster
         If Not IsNumeric(TemplateID) Then Return Template
         Dim SQL = "select * from BOT_Text_Template where templateid = " & TemplateID
         Dim Results = _DatabaseConnection.FillDataTable(SQL)
-        If Results.Rows.Count > 0 Then Template = New TitleDescriptionItem(Results.Rows(0)("TemplateID"), Results.Rows(0)("TemplateMessage"), Results.Rows(0)("TemplateMessage"))
+        If Results.Rows.Count > 0 Then Template = New TitleDescriptionItem(Results.Rows(0)("TemplateID"), Results.Rows(0)("TemplateName"), Results.Rows(0)("TemplateMessage"))
         Return Template
     End Function
 
@@ -119,7 +119,7 @@ Partial Public Class ShopManagementTireMaster
         ' Ascending order with TOP 1 selects the visit with the lowest recorded reading, so the
         ' rate covers the span since that visit. Odom is the larger of the in and out miles for
         ' that visit.
-        SQL += "            ORDER BY CASE WHEN InMiles > OUTMiles THEN InMiles ELSE OUTMiles END"
+        SQL += "            ORDER BY CASE WHEN ISNULL(InMiles, 0) > ISNULL(OUTMiles, 0) THEN ISNULL(InMiles, 0) ELSE ISNULL(OUTMiles, 0) END"
         SQL = String.Format(SQL, Vehicle.VehicleID, Vehicle.LocationID)
         Dim Results = _DatabaseConnection.FillDataTable(SQL)
 
