@@ -264,10 +264,8 @@ Partial Public Class ShopManagementTireMaster
         SQL &= "                               SET @IsYellowNoteRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowNote'), 1)"
         SQL &= "                               SET @IsYellowRecRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowRecommendation'), 1)"
         SQL &= "                               SET @YellowPicturesRequired = ISNULL((SELECT TOP 1 [Value] FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowPictures'), 0.5)"
-        ' Unlike the red and yellow rates, this setting is read as a True/False flag, so a stored
-        ' value gives a rate of 1 or 0. The 0.1 rate applies only when the key is missing; then 7
-        ' green points need CEILING(0.7) = 1 picture.
-        SQL &= "                               SET @GreenPicturesRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.GreenPictures'), 0.1)"
+        ' A missing key gives 0.1; then 7 green points need CEILING(0.7) = 1 picture.
+        SQL &= "                               SET @GreenPicturesRequired = ISNULL((SELECT TOP 1 [Value] FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.GreenPictures'), 0.1)"
         SQL &= "                               SET @IsVehicleImageRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1)"
         ' This is 1 when any image exists for the header's vehicle and vehicle location. It is not
         ' limited to images taken during this inspection.
@@ -335,25 +333,25 @@ Partial Public Class ShopManagementTireMaster
             Dim rw As DataRow = _DataTable.Rows(0)
             ScoreCard.isPassedRuleCheckRequired = rw("IsPassedRuleCheckRequired")
 
-            ScoreCard.totalRed = rw("TotalRed")
-            ScoreCard.totalRedWithRecs = rw("TotalRedWithRecs")
-            ScoreCard.totalRedWithNotes = rw("TotalRedWithNote")
-            ScoreCard.totalRedPictures = rw("TotalRedPictures")
-            ScoreCard.totalYellow = rw("TotalYellow")
-            ScoreCard.totalYellowWithRecs = rw("TotalYellowWithRecs")
-            ScoreCard.totalYellowWithNotes = rw("TotalYellowWithNote")
-            ScoreCard.totalYellowPictures = rw("TotalYellowPictures")
-            ScoreCard.totalGreen = rw("TotalGreen")
-            ScoreCard.totalGreenPictures = rw("TotalGreenPictures")
+            ScoreCard.totalRed = CheckDbNull(rw("TotalRed"), 0)
+            ScoreCard.totalRedWithRecs = CheckDbNull(rw("TotalRedWithRecs"), 0)
+            ScoreCard.totalRedWithNotes = CheckDbNull(rw("TotalRedWithNote"), 0)
+            ScoreCard.totalRedPictures = CheckDbNull(rw("TotalRedPictures"), 0)
+            ScoreCard.totalYellow = CheckDbNull(rw("TotalYellow"), 0)
+            ScoreCard.totalYellowWithRecs = CheckDbNull(rw("TotalYellowWithRecs"), 0)
+            ScoreCard.totalYellowWithNotes = CheckDbNull(rw("TotalYellowWithNote"), 0)
+            ScoreCard.totalYellowPictures = CheckDbNull(rw("TotalYellowPictures"), 0)
+            ScoreCard.totalGreen = CheckDbNull(rw("TotalGreen"), 0)
+            ScoreCard.totalGreenPictures = CheckDbNull(rw("TotalGreenPictures"), 0)
 
             ScoreCard.ruleRedNote = rw("IsRedNoteRequired")
             ScoreCard.ruleRedRec = rw("IsRedRecRequired")
             ScoreCard.ruleYellowNote = rw("IsYellowNoteRequired")
             ScoreCard.ruleYellowRec = rw("IsYellowRecRequired")
 
-            ScoreCard.ruleRedPicturesRequired = rw("RedPicturesRequired")
-            ScoreCard.ruleYellowPicturesRequired = rw("YellowPicturesRequired")
-            ScoreCard.ruleGreenPicturesRequired = rw("GreenPicturesRequired")
+            ScoreCard.ruleRedPicturesRequired = CheckDbNull(rw("RedPicturesRequired"), 0)
+            ScoreCard.ruleYellowPicturesRequired = CheckDbNull(rw("YellowPicturesRequired"), 0)
+            ScoreCard.ruleGreenPicturesRequired = CheckDbNull(rw("GreenPicturesRequired"), 0)
 
             ScoreCard.isVehicleImageRequired = rw("IsVehicleImageRequired")
             ScoreCard.isVehicleImage = rw("IsVehicleImage")
@@ -383,7 +381,7 @@ Partial Public Class ShopManagementTireMaster
         ' The point filter uses COALESCE, so a NULL IsDeleted counts as not deleted here. The
         ' single-point queries, which compare IsDeleted directly, exclude NULL rows instead.
         SQL &= " WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL &= " ORDER BY GroupSequence, PointSequence"
+        SQL &= " ORDER BY GroupSequence, BOT_MPI_Group.MPIGroupID, PointSequence"
 
         Dim CurrentGroup As New InspectionGroupItem
 
@@ -393,8 +391,7 @@ Partial Public Class ShopManagementTireMaster
         For Each rw As DataRow In _DataTable.Rows
 
             ' Grouping depends on the ORDER BY keeping each group's rows adjacent. Two groups with
-            ' the same SequenceNo can interleave by point sequence and be added to the list more
-            ' than once.
+            ' the same SequenceNo are kept apart by their MPIGroupID.
             If CurrentGroup.MPIGroupID <> rw("MPIGroupID").ToString Then
 
                 CurrentGroup = New InspectionGroupItem(rw("MPIGroupID"), rw("GroupName"), rw("GroupSequence"))
@@ -430,11 +427,11 @@ Partial Public Class ShopManagementTireMaster
         SQL &= "                          BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID INNER JOIN"
         SQL &= "                          BOT_MPI_GroupPoint ON BOT_MPI_Group.MPIGroupID = BOT_MPI_GroupPoint.MPIGroupID INNER JOIN"
         SQL &= "                          BOT_MPI_Point ON BOT_MPI_GroupPoint.MPIPointID = BOT_MPI_Point.MPIPointID LEFT OUTER JOIN"
-        ' Produces one row per canned item of each point. A point with no canned items still
-        ' yields one row, with CannedItemType -1 and an empty title and description.
-        SQL &= "                          BOT_MPI_PointCannedItem ON BOT_MPI_Point.MPIPointID = BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN"
+        ' Produces one row per canned item of each point that is not deleted. A point with no such
+        ' canned items still yields one row, with CannedItemType -1 and an empty title and description.
+        SQL &= "                          BOT_MPI_PointCannedItem ON BOT_MPI_Point.MPIPointID = BOT_MPI_PointCannedItem.MPIPointID AND COALESCE(BOT_MPI_PointCannedItem.IsDeleted, 0) = 0 LEFT OUTER JOIN"
         SQL &= "                          INVCAT ON BOT_MPI_Point.CategoryID = INVCAT.CAT"
-        SQL &= " WHERE        (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND BOT_MPI_Header.MPIHeaderID = '{1}'"
+        SQL &= " WHERE        (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0) AND BOT_MPI_Header.MPIHeaderID = '{1}'"
         SQL &= " ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
 
         SQL = String.Format(SQL, Replace(GetShop.Phone, "'", "''"), Replace(MPIHeaderID, "'", "''"))
