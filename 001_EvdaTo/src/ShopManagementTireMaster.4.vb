@@ -225,10 +225,9 @@ Partial Public Class ShopManagementTireMaster
         sql &= "                               SET @IsYellowNoteRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowNote'), 1)"
         sql &= "                               SET @IsYellowRecRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowRecommendation'), 1)"
         sql &= "                               SET @YellowPicturesRequired = ISNULL((SELECT TOP 1 [Value] FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.YellowPictures'), 0.5)"
-        ' This setting goes through the 'True' test, so a key that exists yields a rate of 1 or 0.
-        ' Only a missing key gives 0.1, and with 12 green points that asks for CEILING(1.2) = 2
+        ' A missing key gives 0.1, and with 12 green points that asks for CEILING(1.2) = 2
         ' pictures.
-        sql &= "                               SET @GreenPicturesRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.GreenPictures'), 0.1)"
+        sql &= "                               SET @GreenPicturesRequired = ISNULL((SELECT TOP 1 [Value] FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.GreenPictures'), 0.1)"
         sql &= "                               SET @IsVehicleImageRequired = ISNULL((SELECT TOP 1 CASE WHEN [Value] = 'True' THEN 1 ELSE 0 END FROM SharedSettings WHERE [Key] = 'BOT.Mobile.MPI.Rule.VehiclePicture'), 1)"
         ' 1 when any vehicle image exists for the inspection's vehicle at the same vehicle
         ' location, else 0.
@@ -289,23 +288,23 @@ Partial Public Class ShopManagementTireMaster
             scoreCard = New ScoreCardItem
             Dim rw = tbl.Rows(0)
             scoreCard.isPassedRuleCheckRequired = rw("IsPassedRuleCheckRequired")
-            scoreCard.totalRed = rw("TotalRed")
-            scoreCard.totalRedWithRecs = rw("TotalRedWithRecs")
-            scoreCard.totalRedWithNotes = rw("TotalRedWithNote")
-            scoreCard.totalRedPictures = rw("TotalRedPictures")
-            scoreCard.totalYellow = rw("TotalYellow")
-            scoreCard.totalYellowWithRecs = rw("TotalYellowWithRecs")
-            scoreCard.totalYellowWithNotes = rw("TotalYellowWithNote")
-            scoreCard.totalYellowPictures = rw("TotalYellowPictures")
-            scoreCard.totalGreen = rw("TotalGreen")
-            scoreCard.totalGreenPictures = rw("TotalGreenPictures")
+            scoreCard.totalRed = CheckDbNull(rw("TotalRed"), 0)
+            scoreCard.totalRedWithRecs = CheckDbNull(rw("TotalRedWithRecs"), 0)
+            scoreCard.totalRedWithNotes = CheckDbNull(rw("TotalRedWithNote"), 0)
+            scoreCard.totalRedPictures = CheckDbNull(rw("TotalRedPictures"), 0)
+            scoreCard.totalYellow = CheckDbNull(rw("TotalYellow"), 0)
+            scoreCard.totalYellowWithRecs = CheckDbNull(rw("TotalYellowWithRecs"), 0)
+            scoreCard.totalYellowWithNotes = CheckDbNull(rw("TotalYellowWithNote"), 0)
+            scoreCard.totalYellowPictures = CheckDbNull(rw("TotalYellowPictures"), 0)
+            scoreCard.totalGreen = CheckDbNull(rw("TotalGreen"), 0)
+            scoreCard.totalGreenPictures = CheckDbNull(rw("TotalGreenPictures"), 0)
             scoreCard.ruleRedNote = rw("IsRedNoteRequired")
             scoreCard.ruleRedRec = rw("IsRedRecRequired")
             scoreCard.ruleYellowNote = rw("IsYellowNoteRequired")
             scoreCard.ruleYellowRec = rw("IsYellowRecRequired")
-            scoreCard.ruleRedPicturesRequired = rw("RedPicturesRequired")
-            scoreCard.ruleYellowPicturesRequired = rw("YellowPicturesRequired")
-            scoreCard.ruleGreenPicturesRequired = rw("GreenPicturesRequired")
+            scoreCard.ruleRedPicturesRequired = CheckDbNull(rw("RedPicturesRequired"), 0)
+            scoreCard.ruleYellowPicturesRequired = CheckDbNull(rw("YellowPicturesRequired"), 0)
+            scoreCard.ruleGreenPicturesRequired = CheckDbNull(rw("GreenPicturesRequired"), 0)
             scoreCard.isVehicleImageRequired = rw("IsVehicleImageRequired")
             scoreCard.isVehicleImage = rw("IsVehicleImage")
             scoreCard.Technician = rw("Technician")
@@ -328,15 +327,13 @@ Partial Public Class ShopManagementTireMaster
         sql &= "                          BOT_MPI_Point ON BOT_MPI_GroupPoint.MPIPointID = BOT_MPI_Point.MPIPointID"
         ' A point with NULL IsDeleted counts as not deleted here.
         sql &= " WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        ' Two groups sharing a SequenceNo can interleave here. Each switch between them then opens
-        ' another group entry.
-        sql &= " ORDER BY GroupSequence, PointSequence"
+        sql &= " ORDER BY GroupSequence, BOT_MPI_Group.MPIGroupID, PointSequence"
 
         ' Placeholder for the first comparison only. It is never added to the list.
         Dim currentSection As New InspectionGroupItem
         ' CLng throws for a header ID that is not numeric, before any query runs.
         Dim tbl As DataTable = _DatabaseConnection.FillDataTable(String.Format(sql, CLng(MPIHeaderID)))
-        ' Rows arrive sorted by group sequence, then point sequence. A new group starts whenever
+        ' Rows arrive sorted by group sequence, group ID, then point sequence. A new group starts whenever
         ' the group ID differs from the previous row, so one group's rows must stay together.
         For Each rw As DataRow In tbl.Rows
 
@@ -375,9 +372,9 @@ Partial Public Class ShopManagementTireMaster
         sql &= "                          BOT_MPI_Point ON BOT_MPI_GroupPoint.MPIPointID = BOT_MPI_Point.MPIPointID LEFT OUTER JOIN"
         ' One row per canned item. A point without canned items still gives one row, with
         ' CannedItemType -1 and empty texts.
-        sql &= "                          BOT_MPI_PointCannedItem ON BOT_MPI_Point.MPIPointID = BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN"
+        sql &= "                          BOT_MPI_PointCannedItem ON BOT_MPI_Point.MPIPointID = BOT_MPI_PointCannedItem.MPIPointID AND (COALESCE(BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) LEFT OUTER JOIN"
         sql &= "                          INVCAT ON BOT_MPI_Point.CategoryID = INVCAT.CAT"
-        sql &= " WHERE        (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND BOT_MPI_Header.MPIHeaderID = {1}"
+        sql &= " WHERE        (BOT_MPI_Group.IsDeleted = 0) AND (COALESCE(BOT_MPI_Point.IsDeleted, 0) = 0) AND BOT_MPI_Header.MPIHeaderID = {1}"
         sql &= " ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
         ' Single quotes in the phone are doubled because the value is placed inside a quoted SQL
         ' literal.
