@@ -139,8 +139,8 @@ Partial Public Class ShopManagementTireMaster
         SearchQuery &= "       FROM HINVOICE LEFT OUTER JOIN"
         SearchQuery &= "         CUSTOMER ON HINVOICE.CUCD = CUSTOMER.CUCD AND HINVOICE.CUCD_S = CUSTOMER.SITENO LEFT OUTER JOIN"
         SearchQuery &= "         VEHICLE ON HINVOICE.VHNO = VEHICLE.VHNO AND HINVOICE.VHNO_S = VEHICLE.SITENO"
-        SearchQuery &= "       WHERE   TRIM(KEYMOD) IN ('', 'NA') AND HINVOICE.SITENO = {0}  AND ( HINVOICE.INVDate >= '{1} 0:0' AND HINVOICE.INVDate <= '{2} 23:59'   )"
-        SearchQuery = String.Format(SearchQuery, GetLocationID(), StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        SearchQuery &= "       WHERE   TRIM(KEYMOD) IN ('', 'NA') AND HINVOICE.SITENO = {0}  AND ( HINVOICE.INVDate >= '{1} 0:0' AND HINVOICE.INVDate < '{2} 0:0'   )"
+        SearchQuery = String.Format(SearchQuery, GetLocationID(), StartDate.ToString("yyyy-MM-dd"), EndDate.Date.AddDays(1).ToString("yyyy-MM-dd"))
 
         Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(SearchQuery))
 
