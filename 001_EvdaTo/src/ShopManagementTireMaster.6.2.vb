@@ -116,7 +116,7 @@ Partial Public Class ShopManagementTireMaster
         Sql &= "          		VALUES ({0}, {1}, {2}, {3})"
         Sql &= "          END IF"
 
-        Sql = String.Format(Sql, Me.GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        Sql = String.Format(Globalization.CultureInfo.InvariantCulture, Sql, Me.GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
 
         _DatabaseConnection.Execute(Sql)
 
@@ -125,7 +125,7 @@ Partial Public Class ShopManagementTireMaster
         Sql = " 		INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
         Sql &= " 		VALUES ({0}, {1}, {2}, {3})"
 
-        Sql = String.Format(Sql, Me.GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        Sql = String.Format(Globalization.CultureInfo.InvariantCulture, Sql, Me.GetLocationID(), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
 
         _DatabaseConnection.Execute(Sql)
     End Sub
@@ -155,7 +155,9 @@ Partial Public Class ShopManagementTireMaster
             ' When the message setting is empty, nothing is queued. Those invoices qualify again
             ' on later calls while they are within 7 days.
             If ReviewMessage <> String.Empty Then
+                Dim QueuedCustomers As New HashSet(Of String)
                 For Each row As DataRow In NewQueues.Rows
+                    If Not QueuedCustomers.Add(row("CustID").ToString() & "|" & row("CustLocationID").ToString()) Then Continue For
                     Dim Queue As New TextMessageQueueItem
                     Queue.QueueTypeID = 1 'Review Request
                     Queue.Customer = New CustomerItem(row("CustID"), row("CustLocationID"))
@@ -433,9 +435,7 @@ Partial Public Class ShopManagementTireMaster
 
         ' The date filter applies only when both dates are set. An unset Date equals Nothing.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            ' The bounds are strict. A call at exactly midnight on StartDate, or after 23:59 on
-            ' EndDate, is excluded.
-            Sql &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            Sql &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
 
         ' The customer filter applies only when a non-empty CustomerID is given.
