@@ -84,11 +84,11 @@ Partial Public Class ShopManagementTireMaster
         SQL = SQL & "          " & "		INSERT INTO  BOT_Text_ReviewSummary (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL = SQL & "          " & "		VALUES ({0}, {1}, {2}, {3})"
         SQL = SQL & "          END IF"
-        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(Globalization.CultureInfo.InvariantCulture, SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
         SQL = " 		INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL = SQL & " 		VALUES ({0}, {1}, {2}, {3})"
-        SQL = String.Format(SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(Globalization.CultureInfo.InvariantCulture, SQL, GetLocationID, CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
     End Sub
 
@@ -102,7 +102,8 @@ Partial Public Class ShopManagementTireMaster
         SQL = SQL & " WHERE  TRIM(KEYMOD) IN ('', 'NA') AND BOT_Text_Queue.QueueID IS NULL AND "
         SQL = SQL & " 			HINVOICE.INVDATE > DATEADD(day, -7, getdate()) AND"
         SQL = SQL & " 			HINVOICE.SITENO = {0} "
-        SQL = SQL & " ORDER BY INVDATE DESC"
+        SQL = SQL & " GROUP BY HINVOICE.CUCD, HINVOICE.CUCD_S, CUSTOMER.NAME"
+        SQL = SQL & " ORDER BY MAX(HINVOICE.INVDATE) DESC"
         Dim tblCustomers As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID))
         If tblCustomers.Rows.Count > 0 Then
             Dim Queue As New List(Of Queue)
@@ -318,7 +319,7 @@ Partial Public Class ShopManagementTireMaster
         SQL &= " WHERE LocationID = {1}  "
         SQL = String.Format(SQL, MaxCount, GetLocationID)
         If Not StartDate = Nothing AndAlso Not EndDate = Nothing Then _
-            SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         If Not Customer Is Nothing AndAlso Not Customer.CustomerID = String.Empty Then _
             SQL &= String.Format(" AND CustID = '{0}' AND CustLocationID = '{1}'  ", Parameter(Customer.CustomerID), Parameter(Customer.LocationID))
         SQL &= " ORDER BY CallDate DESC"
