@@ -102,6 +102,44 @@ Public Class SqlServerStandInTests
         Assert.Equal(1.5D, Assert.Single(Shop.GetAppointments(Date.Today, Date.Today).Where(Function(a) a.Note = "BRAKES " & Id)).Hours)
     End Sub
 
+    ''' <summary>
+    ''' Runs Check on CymeRio's open orders (ERC) and posted ones (ERCHistory), with the columns the order queries read,
+    ''' holding one order of each for the customer Id; removes them after, as other tests count the orders of a date range.
+    ''' </summary>
+    Private Sub WithCymeRioOrders(OpenOrder As String, PostedOrder As String, Check As Action(Of ShopManagement))
+        Dim Shop As ShopManagement = StartCymeRio()
+        Tables(Shop, "BOT_CYMERIO", "ERC (ERCID int, CustomerID int, CreateDate datetime, Total decimal(9,2))",
+               "ERCHistory (ERCID int, EstimateNumber nvarchar(10), RONumber nvarchar(10), CustomerID int, VehicleID int, MileageIn int, MileageOut int, ERCType nvarchar(10), CreateDate datetime, PostedDate datetime, Total decimal(9,2))")
+        Try
+            Vendor(Shop, "BOT_CYMERIO", "INSERT INTO ERC (ERCID, EstimateNumber, CustomerID, ERCType, CreateDate, Total) VALUES (" & Id & ", 'E" & Id & "', " & Id & ", 85, " & OpenOrder & ")",
+                   "INSERT INTO ERCHistory (ERCID, RONumber, CustomerID, ERCType, CreateDate, PostedDate, Total) VALUES (" & Id + 1 & ", 'R" & Id & "', " & Id & ", 'ROI', " & PostedOrder & ")")
+            Check(Shop)
+        Finally
+            Vendor(Shop, "BOT_CYMERIO", "DELETE FROM ERC WHERE CustomerID = " & Id, "DELETE FROM ERCHistory WHERE CustomerID = " & Id)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CymeRioGetWorkOrdersFindsTheDaysOpenOrderAndItsLastMinuteInvoice()
+        Dim Today As String = Date.Today.ToString("yyyy-MM-dd")
+        WithCymeRioOrders("'" & Today & " 10:00', NULL", "NULL, '" & Today & " 23:59:30', NULL",
+                          Sub(Shop)
+                              Dim Numbers = Shop.GetWorkOrders(Date.Today, Date.Today).Where(Function(o) o.Customer IsNot Nothing AndAlso o.Customer.CustomerID = Id.ToString).Select(Function(o) o.WorkOrderNumber)
+                              Assert.Equal({"E" & Id, "R" & Id}, Numbers.OrderBy(Function(n) n).ToArray())
+                          End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CymeRioExtendedStatsCountOpenAndPostedOrdersOnce()
+        Dim Today As String = Date.Today.ToString("yyyy-MM-dd")
+        WithCymeRioOrders("'" & Today & " 09:00', 100", "'" & Today & " 08:00', '" & Today & " 08:30', 50",
+                          Sub(Shop)
+                              Dim Stats As CustomerExtendedStatsItem = Shop.GetCustomerExtendedStats(New CustomerItem(Id.ToString))
+                              Assert.Equal(150D, Stats.TotalSpent)
+                              Assert.Equal(2, Stats.TotalVisits)
+                          End Sub)
+    End Sub
+
     <Fact>
     Public Sub CustomerSearchIgnoresCase()
         Dim Shop As ShopManagement = StartCymeRio()
