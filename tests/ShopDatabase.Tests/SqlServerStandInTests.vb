@@ -206,4 +206,11 @@ Public Class SqlServerStandInTests
         Assert.Contains("ADA BRAKE: </b></font><font face='Calibri'  color='#000000'>BAY " & Id & " IS FREE", Shop.GetTeamChat(New EmployeeItem(Id.ToString), Nothing))
     End Sub
 
+    <Fact>
+    Public Sub MaxxTraxxTeamChatShowsAMessageFromASenderWithoutAnEmployeeRow()
+        Dim Shop As ShopManagement = StartMaxxTraxx()
+        Shop.InsertTeamChat(New TeamChatItem(New EmployeeItem((Id + 1).ToString), Nothing, "LIFT " & Id & " IS FREE"))
+        Assert.Contains("LIFT " & Id & " IS FREE", Shop.GetTeamChat(New EmployeeItem(Id.ToString), Nothing))
+    End Sub
+
 End Class
