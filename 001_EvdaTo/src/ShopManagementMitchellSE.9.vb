@@ -217,10 +217,10 @@ Partial Public Class ShopManagementMitchellSE
 
         Dim SqlCmd As String = String.Empty
         SqlCmd &= " Declare @LastDate datetime"
-        ' The saved stamp is text to whole seconds, and one second is added so the row it came
-        ' from is not returned again. Only rows at least one full second later are read. The
-        ' second condition also limits results to the last 2 days, whatever the saved date is.
-        SqlCmd &= " Set @LastDate = DATEADD(second, 1, '{0}')"
+        ' The saved stamp is text to milliseconds, and one millisecond is added so the row it
+        ' came from is not returned again, while later rows in the same second are still read.
+        ' The second condition also limits results to the last 2 days, whatever the saved date is.
+        SqlCmd &= " Set @LastDate = DATEADD(millisecond, 1, '{0}')"
         SqlCmd &= " SELECT  SM.RepairOrder.RepairOrderID, COALESCE(SM.RecordNUmber.RecordNumberID, SM.RepairOrder.RepairOrderID) AS WorkOrderNumber, BOT_RepairOrderStatus.StatusDescription, "
         SqlCmd &= " 			BOT_RepairOrderStatus.DateTimeStamp"
         SqlCmd &= " FROM  SM.BOT_RepairOrderStatus INNER JOIN"
@@ -230,7 +230,7 @@ Partial Public Class ShopManagementMitchellSE
         SqlCmd &= " 			SM.BOT_RepairOrderStatus.DateTimeStamp > DATEADD(day, -2, getdate())"
         SqlCmd &= " ORDER BY DateTimeStamp DESC"
 
-        SqlCmd = String.Format(SqlCmd, D.ToString("yyyy-MM-dd HH:mm:ss"))
+        SqlCmd = String.Format(SqlCmd, D.ToString("yyyy-MM-dd HH:mm:ss.fff"))
 
         Dim dtStatusItems As DataTable = ShopManagement._DatabaseConnection.FillDataTable(SqlCmd)
         If dtStatusItems.Rows.Count > 0 Then
@@ -251,7 +251,7 @@ Partial Public Class ShopManagementMitchellSE
                 ' stamp returned. It is saved while building the list, so these rows are not read
                 ' again even if the caller never sends them.
                 If index = 0 Then
-                    Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", newStatus.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss"))
+                    Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", newStatus.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss.fff"))
                 End If
             Next
         End If
