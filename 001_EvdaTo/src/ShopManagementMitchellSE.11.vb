@@ -79,7 +79,7 @@ Partial Public Class ShopManagementMitchellSE
 
         If Parameters.IsStatusTracker Then
             Dim Value As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
-            SqlParams &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp > DateAdd(Second, 1, '{0}') ", Value.ToString("yyyy-MM-dd HH:mm:ss"))
+            SqlParams &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp >= DateAdd(Second, 1, '{0}') ", Value.ToString("yyyy-MM-dd HH:mm:ss"))
             If SqlSort = String.Empty Then SqlSort = " ORDER BY BOT_RepairOrderPhase.DateTimeStamp DESC "
         End If
 
@@ -89,7 +89,7 @@ Partial Public Class ShopManagementMitchellSE
         End If
 
         If Parameters.EndDate <> Nothing Then
-            SqlParams &= String.Format(" AND  ro.DatePosted <= '{0} 23:59' ", Parameters.EndDate.ToString("yyyy-MM-dd"))
+            SqlParams &= String.Format(" AND  ro.DatePosted < '{0}' ", Parameters.EndDate.AddDays(1).ToString("yyyy-MM-dd"))
             If SqlSort = String.Empty Then SqlSort = " ORDER BY ro.DatePosted "
         End If
 
