@@ -98,7 +98,7 @@ Partial Public Class ShopManagementMitchellSE
             SQL &= " FROM            SM.RepairOrder LEFT OUTER JOIN"
             SQL &= "                          SM.Category ON SM.RepairOrder.CategoryId = SM.Category.CategoryId LEFT OUTER JOIN"
             SQL &= "                          SM.Customers ON SM.RepairOrder.CustId = SM.Customers.CustId"
-            SQL &= " WHERE        (SM.RepairOrder.RepairOrderPhaseId <> 8) AND SM.RepairOrder.ScheduleDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:00'"
+            SQL &= " WHERE        (SM.RepairOrder.RepairOrderPhaseId <> 8) AND SM.RepairOrder.ScheduleDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:59'"
             ' Only this branch orders by date. The enhanced query has no ORDER BY, so its rows
             ' come back in no guaranteed order.
             SQL &= " ORDER BY ScheduleDate"
