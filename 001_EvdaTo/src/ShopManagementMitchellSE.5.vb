@@ -90,8 +90,8 @@ Partial Public Class ShopManagementMitchellSE
                 If Not IsNumeric(sOdo1) And Not IsNumeric(sOdo2) Then Return 0
                 If Not IsNumeric(sOdo1) Then Return sOdo2
                 If Not IsNumeric(sOdo2) Then Return sOdo1
-                If Val(sOdo1) >= Val(sOdo2) Then Return sOdo1
-                If Val(sOdo1) < Val(sOdo2) Then Return sOdo2
+                If CDbl(sOdo1) >= CDbl(sOdo2) Then Return sOdo1
+                If CDbl(sOdo1) < CDbl(sOdo2) Then Return sOdo2
 
             Catch
 
