@@ -92,7 +92,7 @@ Partial Public Class ShopManagementMitchellSE
         SQL &= "                                           SM.BOT_MPI_Header INNER JOIN"
         SQL &= "                                           SM.BOT_MPI_Group ON SM.BOT_MPI_Header.MPIHeaderID = SM.BOT_MPI_Group.MPIHeaderID ON SM.BOT_MPI_GroupPoint.MPIGroupID = SM.BOT_MPI_Group.MPIGroupID"
         SQL &= "                  WHERE        (SM.BOT_MPI_Header.MPIHeaderID = {0}) AND (SM.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(SM.BOT_MPI_Point.IsDeleted, 0) = 0)"
-        SQL &= "                  ORDER BY SM.BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        SQL &= "                  ORDER BY SM.BOT_MPI_Group.SequenceNo, SM.BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         SQL = String.Format(SQL, MPIHeaderID)
 
