@@ -187,7 +187,8 @@ Partial Public Class ShopManagementMitchellSE
                                 End If
                             Next
                         Catch ex As Exception
-
+                            Success = False
+                            wo = New WorkOrderItem
                         End Try
                         If Not Success Then 'Try again in the laziest workaround yet identified...
                             Dim batchPaymentClass As String = Win32Helper.GetClassName(batchPaymentHandle).ToLower
