@@ -129,12 +129,13 @@ Partial Public Class ShopManagementMitchellSE
             'Insert the Holiday list
             Dim strHolidaySQL As String = String.Empty
             ' All holiday inserts go in one batch inside a single transaction. Each date is
-            ' written as a yyyy-MM-dd literal with no time part. With an empty holiday list, the
+            ' written as a yyyyMMdd literal with no time part, which SQL Server reads the same
+            ' under every language and date format. With an empty holiday list, the
             ' table is created and left empty.
             strHolidaySQL &= "BEGIN TRANSACTION" & System.Environment.NewLine
 
             For Each boDate As Date In Utilities.HolidayList()
-                strHolidaySQL &= String.Format(" INSERT INTO SM.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", boDate.ToString("yyyy-MM-dd"))
+                strHolidaySQL &= String.Format(" INSERT INTO SM.BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", boDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
                 strHolidaySQL &= System.Environment.NewLine
             Next
 
@@ -832,22 +833,17 @@ Partial Public Class ShopManagementMitchellSE
             sqlTrigger &= " 				 DECLARE @RepairOrderID int"
             sqlTrigger &= " 				 DECLARE @StatusDescription nvarchar(21)"
             sqlTrigger &= " 				 DECLARE @PrevStatusDescription nvarchar(21)"
-            ' Reads one row from inserted. An UPDATE that touches several orders therefore logs at
-            ' most one of them.
-            sqlTrigger &= " 				   SELECT @RepairOrderID = i.RepairOrderID FROM inserted i"
-            sqlTrigger &= " 				   SELECT @StatusDescription = isNull(i.StatusDescription, '') FROM inserted i"
-            ' 'BOT' stands in for "no history yet", so the first non-empty status of an order is
-            ' always logged. After that, a row is added only when the status differs from the
-            ' latest logged one. Blank or NULL statuses are never logged.
-            sqlTrigger &= " 				   SET @PrevStatusDescription = 'BOT'"
-            sqlTrigger &= " 				   SELECT TOP 1 @PrevStatusDescription = ISNULL([SM].[BOT_RepairOrderStatus].[StatusDescription], 'BOT')"
-            sqlTrigger &= "              		FROM [SM].[BOT_RepairOrderStatus] WHERE [SM].[BOT_RepairOrderStatus].[RepairOrderID] = @RepairOrderID"
-            sqlTrigger &= "              		ORDER BY DateTimeStamp DESC"
+            ' Each updated order is compared on its own row of inserted, so an UPDATE that touches
+            ' several orders logs each of them. 'BOT' stands in for "no history yet", so the first
+            ' non-empty status of an order is always logged. After that, a row is added only when
+            ' the status differs from the latest logged one. Blank or NULL statuses are never logged.
             sqlTrigger &= " 				   INSERT INTO [SM].[BOT_RepairOrderStatus] (RepairOrderID, StatusDescription)"
-            sqlTrigger &= " 				   SELECT RepairOrderID, StatusDescription FROM SM.RepairOrder "
-            sqlTrigger &= "              		WHERE RepairOrderID = @RepairOrderID"
-            sqlTrigger &= "              		AND @StatusDescription <> ''"
-            sqlTrigger &= "              		AND @StatusDescription <> @PrevStatusDescription"
+            sqlTrigger &= " 				   SELECT RO.RepairOrderID, RO.StatusDescription FROM SM.RepairOrder RO"
+            sqlTrigger &= "              		INNER JOIN inserted i ON i.RepairOrderID = RO.RepairOrderID"
+            sqlTrigger &= "              		WHERE isNull(i.StatusDescription, '') <> ''"
+            sqlTrigger &= "              		AND isNull(i.StatusDescription, '') <> ISNULL((SELECT TOP 1 ISNULL(S.StatusDescription, 'BOT')"
+            sqlTrigger &= "              		FROM [SM].[BOT_RepairOrderStatus] S WHERE S.RepairOrderID = i.RepairOrderID"
+            sqlTrigger &= "              		ORDER BY S.DateTimeStamp DESC), 'BOT')"
             sqlTrigger &= "              END"
             Try
                 _DatabaseConnection.Execute(sqlTrigger)
@@ -885,7 +881,7 @@ Partial Public Class ShopManagementMitchellSE
             ' first time each phase was reached.
             sqlTrigger &= " 			SM.[BOT_RepairOrderPhase] ON RepairOrder.RepairOrderID = [BOT_RepairOrderPhase].RepairOrderID AND "
             sqlTrigger &= " 					RepairOrder.RepairOrderPhaseID = [BOT_RepairOrderPhase].RepairOrderPhaseID"
-            sqlTrigger &= " 	WHERE RepairOrder.RepairOrderID = @RepairOrderID  AND [BOT_RepairOrderPhase].RepairOrderPhaseID IS NULL"
+            sqlTrigger &= " 	WHERE RepairOrder.RepairOrderID IN (SELECT i.RepairOrderID FROM inserted i)  AND [BOT_RepairOrderPhase].RepairOrderPhaseID IS NULL"
             sqlTrigger &= " 	"
             sqlTrigger &= " END"
             Try
@@ -896,8 +892,9 @@ Partial Public Class ShopManagementMitchellSE
 
         'Function BOT_JsonEscape
         If Not lstFunctions.Contains("BOT_JsonEscape") Then
-            ' NULL becomes the JSON literal null. Strings that parse as float go out unquoted, so
-            ' '12.5' gives 12.5 and 'abc' gives "abc". Backslashes are escaped before quotes, so
+            ' NULL becomes the JSON literal null. Strings written as a plain JSON number that parse
+            ' as float go out unquoted, so '12.5' gives 12.5 and 'abc' gives "abc"; control
+            ' characters are written as \u00XX escapes. Backslashes are escaped before quotes, so
             ' the backslashes added for quotes are not doubled; a"b gives "a\"b". TRY_PARSE needs
             ' SQL Server 2012 or later.
             Dim sqlFunction As String = "
@@ -906,10 +903,21 @@ Partial Public Class ShopManagementMitchellSE
 	                    as begin
  
 	                     if (@value is null) return 'null'
-	                     if (TRY_PARSE( @value as float) is not null) return @value
+	                     if (TRY_PARSE( @value as float) is not null
+	                         and @value not like '%[^0-9.eE+-]%'
+	                         and @value not like '+%' and @value not like '-[^0-9]%' and @value not like '[.eE]%'
+	                         and @value not like '0[0-9]%' and @value not like '-0[0-9]%'
+	                         and @value not like '%.' and @value not like '%.[^0-9]%' and @value not like '%[^0-9].%') return @value
 
 	                     set @value=replace(@value,'\','\\')
 	                     set @value=replace(@value,'""','\""')
+
+	                     declare @i int
+	                     set @i=0
+	                     while @i<32 begin
+	                       set @value=replace(@value collate Latin1_General_BIN,nchar(@i),'\u00'+substring('0123456789abcdef',@i/16+1,1)+substring('0123456789abcdef',@i%16+1,1))
+	                       set @i=@i+1
+	                     end
 
 	                     return '""'+@value+'""'
                     end
