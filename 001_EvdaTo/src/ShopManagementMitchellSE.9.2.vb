@@ -195,16 +195,9 @@ Partial Public Class ShopManagementMitchellSE
             'reverting to registry. make sure the client knows config should be off
             ConfigInfo.IsConfigOnDatabaseHostRequired = True
             Try
-                Dim RegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine _
-                             .OpenSubKey("Software") _
-                             .OpenSubKey("Microsoft") _
-                             .OpenSubKey("Microsoft SQL Server") _
-                             .OpenSubKey("SHOPSTREAM") _
-                             .OpenSubKey("MSSQLServer") _
-                             .OpenSubKey("SuperSocketNetLib") _
-                             .OpenSubKey("Tcp")
-                ConfigInfo.Port = RegKey.GetValue("TcpPort")
-                RegKey.Close()
+                Using RegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Microsoft SQL Server\SHOPSTREAM\MSSQLServer\SuperSocketNetLib\Tcp")
+                    ConfigInfo.Port = RegKey.GetValue("TcpPort")
+                End Using
                 ConfigInfo.IPAddress = NetworkComputerHelper.GetLocalIPAddress
             Catch ex As Exception
 
@@ -216,12 +209,13 @@ Partial Public Class ShopManagementMitchellSE
 
     Public Overrides Function CreateDatabaseConnection() As String
         Dim DSN As String = String.Empty
-        Dim Add As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "ShopMgt")
-        Add.ShowDialog()
-        If Add.IsCancelled = False Then
-            DSN = "BOT_M1SK"
-            OdbcHelper.CreateSQLServerODBC(DSN, Add.ServerName, Add.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
-        End If
+        Using Add As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "ShopMgt")
+            Add.ShowDialog()
+            If Add.IsCancelled = False Then
+                DSN = "BOT_M1SK"
+                OdbcHelper.CreateSQLServerODBC(DSN, Add.ServerName, Add.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
+            End If
+        End Using
         Return DSN
     End Function
 
@@ -270,10 +264,14 @@ Partial Public Class ShopManagementMitchellSE
         Dim Tbl As DataTable = _DatabaseConnection.FillDataTable(strSQL)
         If Tbl.Rows.Count = 1 Then
             Dim Results As DataRow = Tbl.Rows(0)
-            Dim urlParams As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", GetShop.Phone, Results.Item("TotalBeforeInspection"), Results.Item("TotalAfterInspection"), Results.Item("TotalDifference"), Results.Item("AverageBeforeInspection"), Results.Item("AverageAfterInspection"), Results.Item("AverageDifference"), Results.Item("TotalCount"), Results.Item("StartDate"), Results.Item("AverageBeforeStart"), Results.Item("AverageAfterStart"))
+            Dim urlParams As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", UrlValue(GetShop.Phone), UrlValue(Results.Item("TotalBeforeInspection")), UrlValue(Results.Item("TotalAfterInspection")), UrlValue(Results.Item("TotalDifference")), UrlValue(Results.Item("AverageBeforeInspection")), UrlValue(Results.Item("AverageAfterInspection")), UrlValue(Results.Item("AverageDifference")), UrlValue(Results.Item("TotalCount")), UrlValue(Results.Item("StartDate")), UrlValue(Results.Item("AverageBeforeStart")), UrlValue(Results.Item("AverageAfterStart")))
             HttpHelper.ExecuteUrlAsync("https://stats.example/bot/web/inbound/reportmpistats.asp" & urlParams)
         End If
     End Sub
+
+    Private Shared Function UrlValue(Value As Object) As String
+        Return Uri.EscapeDataString(Convert.ToString(Value))
+    End Function
 
 #End Region
 
