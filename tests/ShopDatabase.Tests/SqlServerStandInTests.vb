@@ -199,6 +199,14 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub MitchellSEPhoneCallsCoverTheWholeLastDay()
+        Dim Shop As ShopManagement = Start("Mitchell/ShopKey TeamWorks SE", "BOT_M1SK")
+        Dim Day As Date = New Date(2001, 1, 1).AddDays(Id Mod 3000)
+        Shop.InsertPhoneCall(New PhoneCallItem With {.CallDate = Day.AddSeconds(86370), .CallName = "LATE " & Id, .PhoneNum = "555" & Id & "0"})
+        Assert.Single(Shop.GetPhoneCalls(Day, Day, Nothing, 0).Where(Function(c) c.CallName = "LATE " & Id))
+    End Sub
+
+    <Fact>
     Public Sub MaxxTraxxTeamChatShowsTheMessage()
         Dim Shop As ShopManagement = StartMaxxTraxx()
         Vendor(Shop, "BOT_MAXXTRAXX", "INSERT INTO Customers (ID, FirstName, LastName) VALUES (" & Id & ", 'ADA', 'BRAKE')", "INSERT INTO Employees (ID, CusID) VALUES (" & Id & ", " & Id & ")")
