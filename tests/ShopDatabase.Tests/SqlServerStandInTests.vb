@@ -207,6 +207,20 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub MitchellSEStatusTrackerListsALaterChangeInTheSameSecond()
+        Dim Shop As ShopManagement = Start("Mitchell/ShopKey TeamWorks SE", "BOT_M1SK")
+        Dim Second As String = Date.Now.AddSeconds(-5).ToString("yyyy-MM-dd HH:mm:ss")
+        ' The backend's own CREATE of SM.BOT_RepairOrderStatus (ON [PRIMARY], ADD DEFAULT ... FOR) does not pass the stand-in.
+        Tables(Shop, "BOT_M1SK", "SM.RepairOrder (RepairOrderID int)", "SM.RecordNumber (RecordNumberID int, RepairOrderId int)",
+               "SM.BOT_RepairOrderStatus (RepairOrderID int, StatusDescription nvarchar(21), DateTimeStamp datetime)")
+        Vendor(Shop, "BOT_M1SK", "INSERT INTO SM.RepairOrder (RepairOrderID) VALUES (" & Id & ")",
+               "INSERT INTO SM.BOT_RepairOrderStatus (RepairOrderID, StatusDescription, DateTimeStamp) VALUES (" & Id & ", 'WAITING', '" & Second & ".200')")
+        Assert.Equal("WAITING", Assert.Single(Shop.GetStatusTrackerItems().Where(Function(s) s.WorkOrderId = Id.ToString)).StatusText)
+        Vendor(Shop, "BOT_M1SK", "INSERT INTO SM.BOT_RepairOrderStatus (RepairOrderID, StatusDescription, DateTimeStamp) VALUES (" & Id & ", 'DONE', '" & Second & ".600')")
+        Assert.Equal("DONE", Assert.Single(Shop.GetStatusTrackerItems().Where(Function(s) s.WorkOrderId = Id.ToString)).StatusText)
+    End Sub
+
+    <Fact>
     Public Sub MaxxTraxxTeamChatShowsTheMessage()
         Dim Shop As ShopManagement = StartMaxxTraxx()
         Vendor(Shop, "BOT_MAXXTRAXX", "INSERT INTO Customers (ID, FirstName, LastName) VALUES (" & Id & ", 'ADA', 'BRAKE')", "INSERT INTO Employees (ID, CusID) VALUES (" & Id & ", " & Id & ")")
