@@ -81,4 +81,32 @@ Public Class BackendsBTests
         Assert.Equal(String.Empty, Unconnected.GetDatabaseConnectionSettings().UserName)
     End Sub
 
+    ''' <summary>
+    ''' ROWriterSQL on its DSN through the shared connection that ShopManagement.Instance sets.
+    ''' </summary>
+    Private Class ROWriterSQLOnDsn
+        Inherits ShopManagementROWriterSQL
+        Public Sub New(DSN As String)
+            Dim Settings As DatabaseConnectionSettings = GetDatabaseConnectionSettings()
+            Settings.DSN = DSN
+            _DatabaseConnection = New DatabaseConnectionManager(Settings)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ROWriterSqlAppointmentWithoutTimeKeepsItsDate()
+        INIHelper.WriteConfig("ShopManagementROWriterSQL", "BOT_ROWSQL")
+        Dim Backend As New ROWriterSQLOnDsn("BOT_ROWSQL")
+        Dim Database As DatabaseConnectionManager = Backend.DatabaseConnection
+        Database.Execute("CREATE TABLE Appoints (ROWID int IDENTITY(1,1) NOT NULL, CUST_NO nvarchar(20), VEH_NO nvarchar(20), [Date] datetime, [Time] nvarchar(10), HOURS float, DESC_LINES nvarchar(100))")
+        Database.Execute("CREATE TABLE Customer (CUST_NO nvarchar(20), BNAME nvarchar(50), FNAME nvarchar(50), LNAME nvarchar(50))")
+        Database.Execute("CREATE TABLE Vehicle (VEH_NO nvarchar(20), [Year] nvarchar(4), Make nvarchar(20), Model nvarchar(20))")
+        Database.Execute("DELETE FROM Appoints")
+        Database.Execute("INSERT INTO Appoints (CUST_NO, [Date], [Time], HOURS, DESC_LINES) VALUES ('', '2024-03-05', 'P9:30', 1, 'Oil')")
+        Database.Execute("INSERT INTO Appoints (CUST_NO, [Date], [Time], HOURS, DESC_LINES) VALUES ('', '2024-03-05', NULL, 2, 'Brakes')")
+
+        Dim Appointments As List(Of AppointmentItem) = Backend.GetAppointments(New Date(2024, 3, 5), New Date(2024, 3, 5))
+        Assert.Equal({New Date(2024, 3, 5), New Date(2024, 3, 5, 21, 30, 0)}, Appointments.Select(Function(a) a.AppointmentDate).OrderBy(Function(d) d))
+    End Sub
+
 End Class
