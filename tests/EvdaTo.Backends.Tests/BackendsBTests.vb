@@ -109,4 +109,22 @@ Public Class BackendsBTests
         Assert.Equal({New Date(2024, 3, 5), New Date(2024, 3, 5, 21, 30, 0)}, Appointments.Select(Function(a) a.AppointmentDate).OrderBy(Function(d) d))
     End Sub
 
+    <Fact>
+    Public Sub ROWriterSqlWelcomeStationListsOnlyThePopularJobs()
+        INIHelper.WriteConfig("ShopManagementROWriterSQL", "BOT_ROWSQL")
+        Dim Backend As New ROWriterSQLOnDsn("BOT_ROWSQL")
+        Dim Database As DatabaseConnectionManager = Backend.DatabaseConnection
+        Database.Execute("CREATE TABLE Catagory (CATAGORY nvarchar(10), DESCRIPT nvarchar(50))")
+        Database.Execute("CREATE TABLE Labor_Op (row_GUID uniqueidentifier, LABOR_OP nvarchar(20), DESC_LINES nvarchar(100), CATAGORY nvarchar(10))")
+        Database.Execute("CREATE TABLE BOT_Kiosk_Joblist (JobId int IDENTITY(1,1) NOT NULL, CannedJobId uniqueidentifier)")
+        Database.Execute("DELETE FROM Labor_Op")
+        Database.Execute("DELETE FROM BOT_Kiosk_Joblist")
+        Dim Popular As String = Guid.NewGuid().ToString()
+        Database.Execute("INSERT INTO Labor_Op (row_GUID, LABOR_OP, DESC_LINES) VALUES ('" & Popular & "', 'OIL', 'Oil change')")
+        Database.Execute("INSERT INTO Labor_Op (row_GUID, LABOR_OP, DESC_LINES) VALUES ('" & Guid.NewGuid().ToString() & "', 'ALIGN', 'Alignment')")
+
+        Backend.InsertWelcomeStationPopularJob(New CannedJobItem With {.CannedJobID = Popular})
+        Assert.Equal({"OIL"}, Backend.GetWelcomeStationPopularJobs().Select(Function(j) j.Name))
+    End Sub
+
 End Class
