@@ -138,9 +138,9 @@ Partial Public Class ShopManagementSoldemexFirebird
             Dim r As DataRow
             r = dt.Rows(0)
 
-            ' Numbers are added in the order Contact, Day, Evening, Cell. Blank values are skipped
+            ' Numbers are added in the order Business, Day, Evening, Cell. Blank values are skipped
             ' because null columns were coalesced to ''.
-            If Not String.IsNullOrEmpty(r("ContactPhone").ToString) Then Numbers.Add(BuildOnePhoneNumber("Contact", r("ContactPhone")))
+            If Not String.IsNullOrEmpty(r("ContactPhone").ToString) Then Numbers.Add(BuildOnePhoneNumber("Business", r("ContactPhone")))
             If Not String.IsNullOrEmpty(r("DayNumber").ToString) Then Numbers.Add(BuildOnePhoneNumber("Day", r("DayNumber")))
             If Not String.IsNullOrEmpty(r("EveningNumber").ToString) Then Numbers.Add(BuildOnePhoneNumber("Evening", r("EveningNumber")))
             If Not String.IsNullOrEmpty(r("Cell").ToString) Then Numbers.Add(BuildOnePhoneNumber("Cell", r("Cell")))
@@ -152,7 +152,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim PhoneNumber As New PhoneNumberItem
         PhoneNumber.PhoneType = inType
         PhoneNumber.PhoneNumber = Utilities.RemoveNonNumeric(inPhoneNum)
-        ' The setting titles are compared against the labels passed in (Contact, Day, Evening,
+        ' The setting titles are compared against the labels passed in (Business, Day, Evening,
         ' Cell). When both settings hold the same title, only the primary flag is set.
         If PhoneNumber.PhoneType = Settings("BOT.MessageManager.sMobileTitle1") Then
             PhoneNumber.IsPrimarySMS = True
@@ -508,8 +508,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim selectCommand As String = "select * from BOT_Text_Template where templateid = " & CLng(Val(TemplateID))
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(selectCommand)
         If dt.Rows.Count > 0 Then
-            ' TemplateMessage fills both the second and third arguments.
-            Item = New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateMessage"), dt.Rows(0)("TemplateMessage"))
+            Item = New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateName"), dt.Rows(0)("TemplateMessage"))
             Return Item
         End If
         ' A missing template returns Nothing.
