@@ -402,8 +402,8 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= "              coalesce(VEH.MODEL,'') AS VehicleModel,  "
         sql &= "              coalesce(ODOMETERIN, 0) AS OdometerIn, coalesce(ODOMETEROUT, 0) AS OdometerOut, ROH.COMPLETEDATE AS OrderDate, TOTAL AS OrderTotal, roh.totaltax AS TaxTotal, ROH.TOTAL - roh.totaltax AS SubTotal"
         sql &= "            FROM VEH INNER JOIN (CUSTOMER c INNER JOIN ROH ON c.CUSTID = ROH.CUSTID) ON VEH.VEHID = ROH.VEHID "
-        sql &= "            WHERE ROSTATUS <> 'Canceled' AND   ROH.COMPLETEDATE >= '{0} 0:0' AND ROH.COMPLETEDATE <= '{1} 23:59'   "
-        sql = String.Format(sql, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        sql &= "            WHERE ROSTATUS <> 'Canceled' AND   ROH.COMPLETEDATE >= '{0} 0:0' AND ROH.COMPLETEDATE < '{1} 0:0'   "
+        sql = String.Format(sql, StartDate.ToString("yyyy-MM-dd"), EndDate.Date.AddDays(1).ToString("yyyy-MM-dd"))
 
         Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
 
