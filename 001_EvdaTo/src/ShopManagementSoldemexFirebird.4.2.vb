@@ -332,8 +332,8 @@ Partial Public Class ShopManagementSoldemexFirebird
         SQL &= "              coalesce(VEH.MODEL,'') AS VehicleModel,  "
         SQL &= "              coalesce(ODOMETERIN, 0) AS OdometerIn, coalesce(ODOMETEROUT, 0) AS OdometerOut, ROH.COMPLETEDATE AS OrderDate, TOTAL AS OrderTotal, roh.totaltax AS TaxTotal, ROH.TOTAL - roh.totaltax AS SubTotal"
         SQL &= "            FROM VEH INNER JOIN (CUSTOMER c INNER JOIN ROH ON c.CUSTID = ROH.CUSTID) ON VEH.VEHID = ROH.VEHID "
-        SQL &= "            WHERE ROSTATUS <> 'Canceled' AND   ROH.COMPLETEDATE >= '{0} 0:0' AND ROH.COMPLETEDATE <= '{1} 23:59'   "
-        SQL = String.Format(SQL, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        SQL &= "            WHERE ROSTATUS <> 'Canceled' AND   ROH.COMPLETEDATE >= '{0} 0:0' AND ROH.COMPLETEDATE < '{1} 0:0'   "
+        SQL = String.Format(SQL, StartDate.ToString("yyyy-MM-dd"), EndDate.Date.AddDays(1).ToString("yyyy-MM-dd"))
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
         Return ParseWorkOrdersDataTable(dt)
