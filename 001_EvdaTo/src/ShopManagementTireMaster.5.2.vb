@@ -152,11 +152,11 @@ Partial Public Class ShopManagementTireMaster
         SQL &= "       FROM HINVOICE LEFT OUTER JOIN"
         SQL &= "         CUSTOMER ON HINVOICE.CUCD = CUSTOMER.CUCD AND HINVOICE.CUCD_S = CUSTOMER.SITENO LEFT OUTER JOIN"
         SQL &= "         VEHICLE ON HINVOICE.VHNO = VEHICLE.VHNO AND HINVOICE.VHNO_S = VEHICLE.SITENO"
-        ' The date range includes StartDate from 00:00 through EndDate at 23:59. Any time part
-        ' of the Date arguments is dropped because only the yyyy-MM-dd part is formatted in.
-        SQL &= "       WHERE   TRIM(KEYMOD) IN ('', 'NA') AND HINVOICE.SITENO = {0}  AND ( HINVOICE.INVDate >= '{1} 0:0' AND HINVOICE.INVDate <= '{2} 23:59'   )"
+        ' The date range runs from StartDate at 00:00 up to, but not including, midnight after
+        ' EndDate. Any time part of the Date arguments is dropped.
+        SQL &= "       WHERE   TRIM(KEYMOD) IN ('', 'NA') AND HINVOICE.SITENO = {0}  AND ( HINVOICE.INVDate >= '{1} 0:0' AND HINVOICE.INVDate < '{2} 0:0'   )"
 
-        SQL = String.Format(SQL, GetLocationID(), StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        SQL = String.Format(SQL, GetLocationID(), StartDate.ToString("yyyy-MM-dd"), EndDate.Date.AddDays(1).ToString("yyyy-MM-dd"))
 
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(SQL)
         Return ParseWorkOrdersDataTable(Results)
