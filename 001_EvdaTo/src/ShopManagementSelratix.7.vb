@@ -84,13 +84,17 @@ Partial Public Class ShopManagementSelratix
 
             Dim query As String = String.Empty
             query = "DECLARE @NextPayID int"
+            ' UPDLOCK with SERIALIZABLE holds the range until commit, so two concurrent callers
+            ' cannot both read the same MAX and take the same next ID.
+            query &= " begin tran"
             ' The next payment number is one past the highest already stored for this location and
             ' order, or 1 when the order has no payments yet.
-            query &= " SET @NextPayID = (SELECT ISNULL(MAX(SrPaymentID), 0) + 1 from SrPayment WHERE CompanyID = 1 AND LocationID = ? AND srOrderID = ?)"
+            query &= " SET @NextPayID = (SELECT ISNULL(MAX(SrPaymentID), 0) + 1 from SrPayment with (updlock,serializable) WHERE CompanyID = 1 AND LocationID = ? AND srOrderID = ?)"
             query &= "INSERT INTO SrPayment (CompanyID, LocationID, SrOrderID, SrPaymentID, PaymentTypeID, PaymentAmount, CheckNumber, CreditCardName, IsGenerated, IsForPos, IsForReport, DateCreated, ModTs, PaymentStatus, AuthorizationNumber)"
             ' PaymentTypeID is always written as 3; the chosen payment type goes into
             ' CreditCardName and the card digits go into CheckNumber.
             query &= " SELECT 1,?,?,@NextPayID,3,?,?,?,0,0,0,GETDATE(),GETDATE(), '',?"
+            query &= " commit tran"
             ' ODBC binds "?" markers by position, not by name, so the parameters below must be
             ' added in the same order as the markers appear. Location and work order are added
             ' twice because both the next-ID lookup and the INSERT use them.
@@ -160,9 +164,9 @@ Partial Public Class ShopManagementSelratix
         ' A Date left as Nothing is its minimum value; the range filter applies only when both
         ' dates are set.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            ' Bounds are strict: a call at exactly midnight on the start date, or after 23:59 on
-            ' the end date, is not returned.
-            query &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            ' The range covers whole days: from midnight of the start date up to, but not
+            ' including, midnight after the end date.
+            query &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
             query &= String.Format(" AND CustID = '{0}' ", Replace(Customer.CustomerID, "'", "''"))
