@@ -178,6 +178,26 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub SelratixFindsEveryMemberWithThatNumberAndOnlyTheMembersPhones()
+        Dim Shop As ShopManagement = Start("Selratix TireWorks HD", "BOT_SELRATIX", "1")
+        Tables(Shop, "BOT_SELRATIX", "Contact (ContactId int, ContactTypeId nvarchar(20), ContactData nvarchar(50), PhoneType nvarchar(20), PhoneExtension nvarchar(10))",
+               "ContactCustomerMemberXref (ContactId int, CompanyId int, CustomerId int, CustomerMemberId int)",
+               "CustomerMember (UniqueId uniqueidentifier, CompanyId int, CustomerId int, CustomerMemberId int, NameFirst nvarchar(20), NameLast nvarchar(20))",
+               "Customer (CompanyId int, CustomerId int, CompanyName nvarchar(40))",
+               "CustomerAddress (CustomerId int, CustomerAddressId nvarchar(10), Address1 nvarchar(40), Address2 nvarchar(40), City nvarchar(20), [State] nvarchar(2), Zipcode nvarchar(10))")
+        ' Two members of one customer: ADA's cell and BO's home share a number, BO also has a work phone.
+        Dim Phone As String = "555" & Id & "2"
+        Vendor(Shop, "BOT_SELRATIX", "INSERT INTO Customer (CompanyId, CustomerId, CompanyName) VALUES (1, " & Id & ", '')",
+               "INSERT INTO CustomerMember (UniqueId, CompanyId, CustomerId, CustomerMemberId, NameFirst, NameLast) VALUES ('" & Guid.NewGuid().ToString & "', 1, " & Id & ", 1, 'ADA', 'TREAD'), ('" & Guid.NewGuid().ToString & "', 1, " & Id & ", 2, 'BO', 'TREAD')",
+               "INSERT INTO Contact (ContactId, ContactTypeId, ContactData, PhoneType) VALUES (" & Id & "1, 'Phone', '" & Phone & "', 'Cell'), (" & Id & "2, 'Phone', '" & Phone & "', 'Home'), (" & Id & "3, 'Phone', '5550100003', 'Work')",
+               "INSERT INTO ContactCustomerMemberXref (ContactId, CompanyId, CustomerId, CustomerMemberId) VALUES (" & Id & "1, 1, " & Id & ", 1), (" & Id & "2, 1, " & Id & ", 2), (" & Id & "3, 1, " & Id & ", 2)")
+        Dim Customers As List(Of CustomerItem) = Shop.GetCustomersFromPhone(New PhoneNumberItem(Phone), False)
+        Assert.Equal({"ADA", "BO"}, Customers.Select(Function(c) c.FirstName).OrderBy(Function(n) n))
+        Dim Ada As CustomerItem = Customers.Single(Function(c) c.FirstName = "ADA")
+        Assert.Equal("Cell", Assert.Single(Shop.GetCustomerPhones(Ada)).PhoneType)
+    End Sub
+
+    <Fact>
     Public Sub MaxxTraxxStatusTrackerListsTheStatusChange()
         Dim Shop As ShopManagement = StartMaxxTraxx()
         ' The last row stands for the one the backend's trigger on InvoiceHeader writes on SQL Server.
