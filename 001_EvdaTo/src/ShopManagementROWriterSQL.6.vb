@@ -123,10 +123,9 @@ Partial Public Class ShopManagementROWriterSQL
         ' Dates are written as yyyy-MM-dd so the text does not depend on the current culture.
         ' The filter applies only when both dates differ from the default Date.
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
-            ' Both bounds are exclusive and the time of day of StartDate and EndDate is
-            ' ignored. A call at exactly midnight on StartDate, or at 23:59:30 on EndDate, is
-            ' not returned.
-            SQL += String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+            ' The time of day of StartDate and EndDate is ignored. The range covers every
+            ' moment from 0:00 on StartDate through the end of EndDate.
+            SQL += String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         End If
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
             SQL += String.Format(" AND CustID = '{0}' ", EscapeSqlLiteral(Customer.CustomerID))
@@ -223,10 +222,8 @@ Partial Public Class ShopManagementROWriterSQL
             SQL += " FROM"
             SQL += " 	(			 "
             SQL += " 	SELECT        SUM(AR_AMOUNT) AS BalanceDue"
-            SQL += " 	FROM            Customer INNER JOIN"
-            SQL += " 								HRO ON Customer.CUST_NO = HRO.CUST_NO INNER JOIN"
-            SQL += " 								AR ON HRO.BILLTO = AR.ARCUSTNO"
-            SQL += " 	WHERE        Customer.CUST_NO = @CustID AND ar_paid IS NULL"
+            SQL += " 	FROM            AR"
+            SQL += " 	WHERE        AR.ARCUSTNO IN (SELECT HRO.BILLTO FROM HRO WHERE HRO.CUST_NO = @CustID) AND ar_paid IS NULL"
             SQL += " 	) t1,"
             SQL += " 	("
             SQL += " 		SELECT MIN(RODATE) AS FirstVisited, "
@@ -290,9 +287,7 @@ Partial Public Class ShopManagementROWriterSQL
             SQL += " INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             SQL += " SELECT 1, MPIID, VehicleID, DateTimeStamp, 'Inspection Created', ReportTitle, Technician, NULL"
             SQL += " FROM dbo.BOT_Mobile_MPI_Header"
-            ' Type 1 uses the same StartDateTime filter as type 2, so only started inspections
-            ' appear as created.
-            SQL += " WHERE CustID = @CustomerID AND StartDateTime IS NOT NULL"
+            SQL += " WHERE CustID = @CustomerID"
 
             SQL += " INSERT INTO @EventTimeLine (TypeID, ItemID, VehicleID, DateTimeStamp, Title, Description, Technician, Dollars)"
             SQL += " SELECT 2, MPIID, VehicleID, StartDateTime, 'Inspection Started', ReportTitle, Technician,  OrderTotalBeforeInspection"
