@@ -217,27 +217,27 @@ Partial Class ShopManagementROWriterSQL
 
             Dim R As DataRow = DT.Rows(0)
             ScoreCard.isPassedRuleCheckRequired = CBool(R("IsPassedRuleCheckRequired"))
-            ScoreCard.totalRed = CInt(R("TotalRed"))
-            ScoreCard.totalRedWithRecs = CInt(R("TotalRedWithRecs"))
-            ScoreCard.totalRedWithNotes = CInt(R("TotalRedWithNote"))
-            ScoreCard.totalRedPictures = CInt(R("TotalRedPictures"))
+            ScoreCard.totalRed = CInt(CheckDbNull(R("TotalRed"), 0))
+            ScoreCard.totalRedWithRecs = CInt(CheckDbNull(R("TotalRedWithRecs"), 0))
+            ScoreCard.totalRedWithNotes = CInt(CheckDbNull(R("TotalRedWithNote"), 0))
+            ScoreCard.totalRedPictures = CInt(CheckDbNull(R("TotalRedPictures"), 0))
 
-            ScoreCard.totalYellow = CInt(R("TotalYellow"))
-            ScoreCard.totalYellowWithRecs = CInt(R("TotalYellowWithRecs"))
-            ScoreCard.totalYellowWithNotes = CInt(R("TotalYellowWithNote"))
-            ScoreCard.totalYellowPictures = CInt(R("TotalYellowPictures"))
+            ScoreCard.totalYellow = CInt(CheckDbNull(R("TotalYellow"), 0))
+            ScoreCard.totalYellowWithRecs = CInt(CheckDbNull(R("TotalYellowWithRecs"), 0))
+            ScoreCard.totalYellowWithNotes = CInt(CheckDbNull(R("TotalYellowWithNote"), 0))
+            ScoreCard.totalYellowPictures = CInt(CheckDbNull(R("TotalYellowPictures"), 0))
 
-            ScoreCard.totalGreen = CInt(R("TotalGreen"))
-            ScoreCard.totalGreenPictures = CInt(R("TotalGreenPictures"))
+            ScoreCard.totalGreen = CInt(CheckDbNull(R("TotalGreen"), 0))
+            ScoreCard.totalGreenPictures = CInt(CheckDbNull(R("TotalGreenPictures"), 0))
 
             ScoreCard.ruleRedNote = CBool(R("IsRedNoteRequired"))
             ScoreCard.ruleRedRec = CBool(R("IsRedRecRequired"))
             ScoreCard.ruleYellowNote = CBool(R("IsYellowNoteRequired"))
             ScoreCard.ruleYellowRec = CBool(R("IsYellowRecRequired"))
 
-            ScoreCard.ruleRedPicturesRequired = CInt(R("RedPicturesRequired"))
-            ScoreCard.ruleYellowPicturesRequired = CInt(R("YellowPicturesRequired"))
-            ScoreCard.ruleGreenPicturesRequired = CInt(R("GreenPicturesRequired"))
+            ScoreCard.ruleRedPicturesRequired = CInt(CheckDbNull(R("RedPicturesRequired"), 0))
+            ScoreCard.ruleYellowPicturesRequired = CInt(CheckDbNull(R("YellowPicturesRequired"), 0))
+            ScoreCard.ruleGreenPicturesRequired = CInt(CheckDbNull(R("GreenPicturesRequired"), 0))
 
             ScoreCard.isVehicleImageRequired = CBool(R("IsVehicleImageRequired"))
             ScoreCard.isVehicleImage = CBool(R("IsVehicleImage"))
@@ -418,6 +418,7 @@ Partial Class ShopManagementROWriterSQL
                     MobileConfig.Instance = CStr(Key.GetValue("ServerName"))
                 Catch ex As Exception
                 End Try
+                If MobileConfig.Instance Is Nothing Then MobileConfig.Instance = String.Empty
 
                 ' Only the part after the backslash is kept: "HOST\SQLEXPRESS" gives
                 ' "SQLEXPRESS". A backslash at position 0 is not stripped.
