@@ -48,15 +48,18 @@ Partial Public Class ShopManagementROWriterSQL
 
             'ShopManagement table stores the A/P marker as the first character of the time, so you have to parse and rearrange
             'to get valid appointment time.
-            Dim sTime As String = Row("Time")
-            ' The first character is the A/P marker, e.g. "P2:30". It is stripped and appended as
-            ' " PM", so the result is "2:30 PM". "A9:15" likewise becomes "9:15 AM".
-            Dim sH As String = sTime.Substring(0, 1)
-            sTime = sTime.Replace(sH, String.Empty)
-            sTime = sTime & String.Format(" {0}M", sH)
-            ' Only the date part of the stored Date column is kept. The parsed time replaces
-            ' whatever time of day it held, and parsing follows the current culture.
-            oAppointment.AppointmentDate = DateTime.Parse(oAppointment.AppointmentDate.ToShortDateString & " " & sTime)
+            ' A NULL or empty Time leaves the date as read.
+            Dim sTime As String = Utilities.CheckDbNull(Row("Time"), String.Empty).ToString
+            If String.IsNullOrWhiteSpace(sTime) = False Then
+                ' The first character is the A/P marker, e.g. "P2:30". It is stripped and appended as
+                ' " PM", so the result is "2:30 PM". "A9:15" likewise becomes "9:15 AM".
+                Dim sH As String = sTime.Substring(0, 1)
+                sTime = sTime.Replace(sH, String.Empty)
+                sTime = sTime & String.Format(" {0}M", sH)
+                ' Only the date part of the stored Date column is kept. The parsed time replaces
+                ' whatever time of day it held, and parsing follows the current culture.
+                oAppointment.AppointmentDate = DateTime.Parse(oAppointment.AppointmentDate.ToShortDateString & " " & sTime)
+            End If
 
             oAppointment.Hours = Utilities.CheckDbNull(Row("ScheduledHours"), 0)
             oAppointment.Note = Utilities.CheckDbNull(Row("Note"), String.Empty)
@@ -151,8 +154,8 @@ Partial Public Class ShopManagementROWriterSQL
         sSQL &= " 				Customer ON Appoints.CUST_NO = Customer.CUST_NO LEFT OUTER JOIN"
         sSQL &= " 				Vehicle ON Appoints.VEH_NO = Vehicle.VEH_NO"
         ' Only the date parts of StartDate and EndDate are used, so the range runs from the start
-        ' of StartDate to 23:59:00 on EndDate.
-        sSQL &= "          WHERE [Appoints].[Date] IS NOT NULL AND [Appoints].[Date] BETWEEN '{0} 00:00:00' AND '{1} 23:59:0'"
+        ' of StartDate to 23:59:59 on EndDate.
+        sSQL &= "          WHERE [Appoints].[Date] IS NOT NULL AND [Appoints].[Date] BETWEEN '{0} 00:00:00' AND '{1} 23:59:59'"
         sSQL &= "          ORDER BY Appoints.Date "
 
         sSQL = String.Format(sSQL, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
