@@ -55,8 +55,7 @@ Partial Public Class ShopManagementROWriter
         Dim SQL As String = "select * from BOT_Text_Template where templateid = " & TemplateID
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If Results.Rows.Count > 0 Then
-            ' TemplateMessage fills both the second and the third constructor argument.
-            ReturnValue = New TitleDescriptionItem(Results.Rows(0).Item("TemplateID"), Results.Rows(0).Item("TemplateMessage"), Results.Rows(0).Item("TemplateMessage"))
+            ReturnValue = New TitleDescriptionItem(Results.Rows(0).Item("TemplateID"), Results.Rows(0).Item("TemplateName"), Results.Rows(0).Item("TemplateMessage"))
             Return ReturnValue
         Else
             Return Nothing
