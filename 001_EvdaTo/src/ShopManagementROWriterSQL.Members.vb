@@ -268,8 +268,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     ''' <summary>
-    ''' Returns Nothing for a non-numeric or unknown ID; the message fills both title and text, as
-    ''' in the other R.O. Writer backend.
+    ''' Returns Nothing for a non-numeric or unknown ID.
     ''' </summary>
     Public Overrides Function GetTextMessageTempate(ByRef TemplateID As String) As TitleDescriptionItem
         If Not IsNumeric(TemplateID) Then Return Nothing
@@ -277,7 +276,7 @@ Partial Public Class ShopManagementROWriterSQL
         Command.Parameters.AddWithValue("@TemplateID", CInt(TemplateID))
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(Command)
         If Results.Rows.Count = 0 Then Return Nothing
-        Return New TitleDescriptionItem(Results.Rows(0)("TemplateID"), Results.Rows(0)("TemplateMessage"), Results.Rows(0)("TemplateMessage"))
+        Return New TitleDescriptionItem(Results.Rows(0)("TemplateID"), Results.Rows(0)("TemplateName"), Results.Rows(0)("TemplateMessage"))
     End Function
 
     Public Overrides Function InsertTextMessageTemplate(Template As TitleDescriptionItem) As Integer
