@@ -462,9 +462,8 @@ Partial Public Class ShopManagementMaxxTraxx
         SQL &= " WHERE 1 = 1 "
         SQL = String.Format(SQL, MaxCount)
         ' Comparing a Date with Nothing checks for Date.MinValue, so the filter applies only when
-        ' both dates are set. The bounds are exclusive: a call at exactly midnight on the start
-        ' day, or after 23:59 on the end day, is left out.
-        If StartDate <> Nothing AndAlso EndDate <> Nothing Then SQL &= String.Format(" AND CallDate > '{0} 0:00' AND CallDate < '{1} 23:59'", StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
+        ' both dates are set. The range covers StartDate through EndDate by whole day.
+        If StartDate <> Nothing AndAlso EndDate <> Nothing Then SQL &= String.Format(" AND CallDate >= '{0} 0:00' AND CallDate < '{1} 0:00'", StartDate.ToString("yyyy-MM-dd"), EndDate.AddDays(1).ToString("yyyy-MM-dd"))
         ' Single quotes are doubled because the ID is placed inside a quoted literal.
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then SQL &= String.Format(" AND CustID = '{0}' ", Replace(Customer.CustomerID, "'", "''"))
         SQL &= " ORDER BY CallDate DESC"
