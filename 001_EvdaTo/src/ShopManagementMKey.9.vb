@@ -72,7 +72,7 @@ Partial Public Class ShopManagementMKey
 				' Dates are written with a fixed pattern instead of the current culture's
 				' default ToString. The time part is dropped, so each row holds midnight of
 				' that day.
-				sSql &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", BlackOutDate.ToString("yyyy-MM-dd")) & Environment.NewLine
+				sSql &= String.Format(" INSERT INTO  BOT_LSP_BlackOut (BlackOutDate) VALUES ('{0}')", BlackOutDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)) & Environment.NewLine
 			Next
 			sSql &= "COMMIT TRANSACTION"
 			_DatabaseConnection.Execute(sSql)
