@@ -189,7 +189,7 @@ Partial Public Class ShopManagementMaxxTraxx
     Public Overrides Sub DeleteBlackOutDate(ByVal BlackOutDate As Date)
         ' Only the date part is compared, so any time of day in the argument is ignored. Every row
         ' with that date is removed, including duplicates.
-        Dim SQL As String = String.Format("DELETE FROM  BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}'  ", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        Dim SQL As String = String.Format("DELETE FROM  BOT_LSP_BlackOut WHERE BlackOutDate =  '{0}'  ", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
         _DatabaseConnection.Execute(SQL)
     End Sub
 
@@ -197,7 +197,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
         ' The time of day is dropped before the insert, so stored values use the same form that
         ' DeleteBlackOutDate compares against. An existing date is not checked for here.
-        Dim SQL As String = String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd"))
+        Dim SQL As String = String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
         _DatabaseConnection.Execute(SQL)
 
     End Sub
