@@ -39,7 +39,7 @@ Partial Public Class ShopManagementMKey
         sql += vbTab & vbTab & "isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sql += vbTab & vbTab & "isNull(cus.Cust_FName, '') AS FirstName, "
         sql += vbTab & vbTab & "isNull(cus.Cust_LName, '') AS LastName, "
-        sql += vbTab & vbTab & "isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sql += vbTab & vbTab & "isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sql += vbTab & vbTab & "isNull(veh.Make, '') AS VehicleMake, "
         sql += vbTab & vbTab & "isNull(veh.Model, '') AS VehicleModel, "
         ' Style 126 cut to 10 characters gives the date as yyyy-mm-dd, e.g. 2020-03-07.
@@ -195,7 +195,7 @@ Partial Public Class ShopManagementMKey
             ' fragment would merge with the first of the next.
             sql += "             SELECT "
             sql += "             " & vbTab & "Vehicle.ID As VehicleID, "
-            sql += "             " & vbTab & "isNull(Veh_Year, '') AS VehicleYear, "
+            sql += "             " & vbTab & "isNull(CONVERT(nvarchar(4), Veh_Year), '') AS VehicleYear, "
             sql += "             " & vbTab & "isNull(Make, '') AS VehicleMake, "
             sql += "             " & vbTab & "isNull(Model, '') AS VehicleModel, "
             sql += "             " & vbTab & "isNull(Tag_Number, '') AS License, "
@@ -321,7 +321,7 @@ Partial Public Class ShopManagementMKey
         sql += vbTab & vbTab & "isNull(CASE WHEN cus.Cust_FName + ' ' + cus.Cust_LName <> cus.Name then cus.Name ELSE '' END, '') AS Company, "
         sql += vbTab & vbTab & "isNull(cus.Cust_FName, '') AS FirstName, "
         sql += vbTab & vbTab & "isNull(cus.Cust_LName, '') AS LastName, "
-        sql += vbTab & vbTab & "isNull(veh.Veh_Year, '') AS VehicleYear, "
+        sql += vbTab & vbTab & "isNull(CONVERT(nvarchar(4), veh.Veh_Year), '') AS VehicleYear, "
         sql += vbTab & vbTab & "isNull(veh.Make, '') AS VehicleMake, "
         sql += vbTab & vbTab & "isNull(veh.Model, '') AS VehicleModel, "
         ' OrderDate is the raw datetime here, not the yyyy-mm-dd text used by GetWorkInProgress.
