@@ -228,7 +228,7 @@ Partial Public Class ShopManagementVast
         Dim SqlQuery As String = "select * from BOT_Text_Template where templateid = '" & Replace(TemplateID, "'", "''") & "'"
         Dim ResultsDataTable As DataTable = _DatabaseConnection.FillDataTable(SqlQuery)
         If ResultsDataTable.Rows.Count > 0 Then
-            NewItem = New TitleDescriptionItem(ResultsDataTable.Rows(0)("TemplateID"), ResultsDataTable.Rows(0)("TemplateMessage"), ResultsDataTable.Rows(0)("TemplateMessage"))
+            NewItem = New TitleDescriptionItem(ResultsDataTable.Rows(0)("TemplateID"), ResultsDataTable.Rows(0)("TemplateName"), ResultsDataTable.Rows(0)("TemplateMessage"))
         End If
         Return NewItem
     End Function
