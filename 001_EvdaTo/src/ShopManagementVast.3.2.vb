@@ -186,7 +186,7 @@ Partial Public Class ShopManagementVast
         Dim sql As String = "select * from BOT_Text_Template where templateid = '" & Replace(TemplateID, "'", "''") & "'"
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
         If dt.Rows.Count > 0 Then
-            MyReturn = New TitleDescriptionItem(dt.Rows(0).Item("TemplateID"), dt.Rows(0).Item("TemplateMessage"), dt.Rows(0).Item("TemplateMessage"))
+            MyReturn = New TitleDescriptionItem(dt.Rows(0).Item("TemplateID"), dt.Rows(0).Item("TemplateName"), dt.Rows(0).Item("TemplateMessage"))
         End If
         Return MyReturn
 
