@@ -105,9 +105,7 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "   LEFT OUTER JOIN Vehicle ON Appointment.VehicleID = Vehicle.VehicleID  "
         SQL &= "   WHERE Appointment.Deleted = 0 "
         SQL &= "     And AppointMent.CustomerID = {0} "
-        ' The comparison is strictly greater than midnight of StartDate, so an appointment stored
-        ' at exactly that midnight is not returned.
-        SQL &= "     and Appointment.AppointmentDate > '{1} 00:00:00'  "
+        SQL &= "     and Appointment.AppointmentDate >= '{1} 00:00:00'  "
 
         ' The custom format writes a literal '-', so the date text does not depend on the current
         ' culture.
@@ -140,9 +138,8 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "   LEFT OUTER JOIN Customer ON Appointment.CustomerID = Customer.CustomerID "
         SQL &= "   LEFT OUTER JOIN Vehicle ON Appointment.VehicleID = Vehicle.VehicleID  "
         SQL &= "   WHERE Appointment.Deleted = 0"
-        ' BETWEEN is inclusive at both ends. Anything later than 23:59:00 on EndDate is not
-        ' returned.
-        SQL &= "     And AppointmentDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:00'"
+        ' BETWEEN is inclusive at both ends, so the range runs through 23:59:59 on EndDate.
+        SQL &= "     And AppointmentDate BETWEEN '{0} 0:0:0' AND '{1} 23:59:59'"
 
         SQL = String.Format(SQL, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
 
