@@ -229,11 +229,11 @@ Partial Public Class ShopManagementCymeRio
         If Table.Rows.Count = 1 Then
             Dim Row As DataRow = Table.Rows(0)
             Inspection.MPIID = MPIID
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
+            If IsDBNull(Row.Item("RepairOrderID")) = False Then Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
             Inspection.Customer = GetCustomer(New CustomerItem(Row.Item("CustID")))
             Inspection.Vehicle = GetVehicle(New VehicleItem(Row.Item("VehicleID")))
-            ' The technician is optional. The other looked-up columns are read without a NULL
-            ' check.
+            ' The work order and the technician are optional. The other looked-up columns are read
+            ' without a NULL check.
             If IsDBNull(Row.Item("TechnicianID")) = False Then Inspection.Technician = GetEmployee(New EmployeeItem(Row.Item("TechnicianID")))
             Inspection.MPIHeaderID = Row.Item("MPITypeID")
             Inspection.Odometer = Row.Item("Odometer")
