@@ -19,7 +19,7 @@ Partial Public Class ShopManagementVast
         Query += "                            				ISNULL(MILEAGE_IN, 0)  AS OdometerIn, ISNULL(MILEAGE_OUT, 0) As OdometerOut"
         Query += "                            FROM            HISTHDR  "
         Query += "                            WHERE Company = '{0}' AND HISTHDR.INVOICE_NUMBER > 0   AND ("
-        Query += "                                    HISTHDR.DatePosted >= '{1} 0:0' AND HISTHDR.DatePosted <= '{2} 23:59' "
+        Query += "                                    HISTHDR.DatePosted >= '{1} 0:0' AND HISTHDR.DatePosted < DATEADD(day, 1, '{2}') "
         Query += " 						   )"
         Query = String.Format(Query, Utilities.Parameter(GetLocationID), StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(Query)
@@ -161,7 +161,7 @@ Partial Public Class ShopManagementVast
         Query += "                                           BOT_MPI_Header INNER JOIN"
         Query += "                                           BOT_MPI_Group ON BOT_MPI_Header.MPIHeaderID = BOT_MPI_Group.MPIHeaderID ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID"
         Query += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
-        Query += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo"
+        Query += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
         Dim Row As InspectionGroupItem = New InspectionGroupItem
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(String.Format(Query, Utilities.Parameter(MPIHeaderID)))
