@@ -18,7 +18,7 @@ Partial Public Class ShopManagementVast
 		SqlString &= <![CDATA[                            WHERE Company = '{0}' AND HISTHDR.INVOICE_NUMBER > 0   AND (]]>.Value
 		' The filter is on DatePosted while OrderDate comes from INVOICE_DATE, so an order can
 		' fall in the range even when its shown date lies outside it.
-		SqlString &= <![CDATA[                                    HISTHDR.DatePosted >= '{1} 0:0' AND HISTHDR.DatePosted <= '{2} 23:59' ]]>.Value
+		SqlString &= <![CDATA[                                    HISTHDR.DatePosted >= '{1} 0:0' AND HISTHDR.DatePosted < DATEADD(day, 1, '{2}') ]]>.Value
 		SqlString &= <![CDATA[ 						   )]]>.Value
 		' The custom format yields year-month-day with fixed digits and a literal hyphen, whatever
 		' the machine's regional date format.
@@ -194,7 +194,7 @@ Partial Public Class ShopManagementVast
 		' ISNULL on the point's IsDeleted keeps those NULL rows of empty groups. A plain IsDeleted
 		' = 0 would drop such groups entirely.
 		SqlString &= <![CDATA[                  WHERE        (BOT_MPI_Header.MPIHeaderID = {0}) AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)]]>.Value
-		SqlString &= <![CDATA[                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo]]>.Value
+		SqlString &= <![CDATA[                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo]]>.Value
 
 		Dim CurrentGroup As New InspectionGroupItem
 
