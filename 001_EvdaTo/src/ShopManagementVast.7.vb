@@ -179,14 +179,14 @@ Partial Class ShopManagementVast
         SQL &= "          		VALUES ({0}, {1}, {2}, {3})"
         SQL &= "          END IF"
 
-        SQL = String.Format(SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
 
         ' The log row is written by a second statement after the summary statement has run.
         SQL = " 		INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL &= " 		VALUES ({0}, {1}, {2}, {3})"
 
-        SQL = String.Format(SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
+        SQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
 
     End Sub
