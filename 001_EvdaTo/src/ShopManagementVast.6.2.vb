@@ -125,8 +125,8 @@ Partial Public Class ShopManagementVast
             Inspection.DateTimeStamp = Row("DateTimeStamp")
             ' A NULL total becomes 0.
             Inspection.OrderTotalBeforeInspection = CDec(Utilities.CheckDbNull(Row("OrderTotalBeforeInspection"), 0))
-            Inspection.Title = Row("ReportTitle")
-            Inspection.Status = Row("InspectionStatus")
+            Inspection.Title = CStr(Utilities.CheckDbNull(Row("ReportTitle"), String.Empty))
+            Inspection.Status = CStr(Utilities.CheckDbNull(Row("InspectionStatus"), String.Empty))
             ' A NULL start or end time becomes the default Date value, midnight of year 1, not
             ' Nothing.
             Inspection.StartDateTime = CDate(Utilities.CheckDbNull(Row("StartDateTime"), Nothing))
@@ -342,7 +342,7 @@ Partial Public Class ShopManagementVast
         Query &= "                                                   WHERE MPIID = @MPIID"
         Query &= "                                               ), '')"
         ' This aggregate has no GROUP BY, so it yields one row even when the inspection has no
-        ' points. In that case the SUM and picture columns come back NULL, not 0.
+        ' points. In that case the SUM and picture columns come back NULL and are read as 0.
         Query &= "                      SELECT"
         Query &= "                              @IsPassedRuleCheckRequired AS IsPassedRuleCheckRequired,"
         ' Decision 3 counts as red, 2 as yellow and 1 as green. Any other value falls outside
@@ -390,23 +390,23 @@ Partial Public Class ShopManagementVast
             ScoreCard = New ScoreCardItem()
             Dim Row As DataRow = ReturnData.Rows(0)
             ScoreCard.isPassedRuleCheckRequired = Row("IsPassedRuleCheckRequired")
-            ScoreCard.totalRed = Row("TotalRed")
-            ScoreCard.totalRedWithRecs = Row("TotalRedWithRecs")
-            ScoreCard.totalRedWithNotes = Row("TotalRedWithNote")
-            ScoreCard.totalRedPictures = Row("TotalRedPictures")
-            ScoreCard.totalYellow = Row("TotalYellow")
-            ScoreCard.totalYellowWithRecs = Row("TotalYellowWithRecs")
-            ScoreCard.totalYellowWithNotes = Row("TotalYellowWithNote")
-            ScoreCard.totalYellowPictures = Row("TotalYellowPictures")
-            ScoreCard.totalGreen = Row("TotalGreen")
-            ScoreCard.totalGreenPictures = Row("TotalGreenPictures")
+            ScoreCard.totalRed = Utilities.CheckDbNull(Row("TotalRed"), 0)
+            ScoreCard.totalRedWithRecs = Utilities.CheckDbNull(Row("TotalRedWithRecs"), 0)
+            ScoreCard.totalRedWithNotes = Utilities.CheckDbNull(Row("TotalRedWithNote"), 0)
+            ScoreCard.totalRedPictures = Utilities.CheckDbNull(Row("TotalRedPictures"), 0)
+            ScoreCard.totalYellow = Utilities.CheckDbNull(Row("TotalYellow"), 0)
+            ScoreCard.totalYellowWithRecs = Utilities.CheckDbNull(Row("TotalYellowWithRecs"), 0)
+            ScoreCard.totalYellowWithNotes = Utilities.CheckDbNull(Row("TotalYellowWithNote"), 0)
+            ScoreCard.totalYellowPictures = Utilities.CheckDbNull(Row("TotalYellowPictures"), 0)
+            ScoreCard.totalGreen = Utilities.CheckDbNull(Row("TotalGreen"), 0)
+            ScoreCard.totalGreenPictures = Utilities.CheckDbNull(Row("TotalGreenPictures"), 0)
             ScoreCard.ruleRedNote = Row("IsRedNoteRequired")
             ScoreCard.ruleRedRec = Row("IsRedRecRequired")
             ScoreCard.ruleYellowNote = Row("IsYellowNoteRequired")
             ScoreCard.ruleYellowRec = Row("IsYellowRecRequired")
-            ScoreCard.ruleRedPicturesRequired = Row("RedPicturesRequired")
-            ScoreCard.ruleYellowPicturesRequired = Row("YellowPicturesRequired")
-            ScoreCard.ruleGreenPicturesRequired = Row("GreenPicturesRequired")
+            ScoreCard.ruleRedPicturesRequired = Utilities.CheckDbNull(Row("RedPicturesRequired"), 0)
+            ScoreCard.ruleYellowPicturesRequired = Utilities.CheckDbNull(Row("YellowPicturesRequired"), 0)
+            ScoreCard.ruleGreenPicturesRequired = Utilities.CheckDbNull(Row("GreenPicturesRequired"), 0)
             ScoreCard.isVehicleImageRequired = Row("IsVehicleImageRequired")
             ScoreCard.isVehicleImage = Row("IsVehicleImage")
             ScoreCard.Technician = Row("Technician")
