@@ -87,9 +87,8 @@ Partial Public Class ShopManagementVast
         SQL &= "                          ISNULL(ESTMTEHDR.LAST_NAME, '') AS LastName, '' AS Company, APPOINT.WORK_TYPE AS Note, APPOINT.WORK_TYPE AS Category"
         SQL &= " FROM            ESTMTEHDR INNER JOIN"
         SQL &= "                          APPOINT ON ESTMTEHDR.COMPANY = APPOINT.COMPANY AND ESTMTEHDR.ESTIMATE_NUMBER = APPOINT.ESTIMATE_NUMBER"
-        ' BETWEEN includes both ends, but the upper end is 23:59:00. Arrivals later in that last
-        ' minute of EndDate fall outside. Time parts of both dates are ignored.
-        SQL &= " WHERE ESTMTEHDR.COMPANY = '{0}' AND ARRIVAL_TIME BETWEEN '{1} 0:0:0' AND '{2} 23:59:00'"
+        ' BETWEEN includes both ends, through 23:59:59 on EndDate. Times on both dates are ignored.
+        SQL &= " WHERE ESTMTEHDR.COMPANY = '{0}' AND ARRIVAL_TIME BETWEEN '{1} 0:0:0' AND '{2} 23:59:59'"
         Return ParseAppointmentsDataTable(_DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))))
     End Function
 
