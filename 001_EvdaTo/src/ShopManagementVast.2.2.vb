@@ -109,9 +109,8 @@ Partial Public Class ShopManagementVast
         Query += "                          ISNULL(ESTMTEHDR.LAST_NAME, '') AS LastName, '' AS Company, APPOINT.WORK_TYPE AS Note, APPOINT.WORK_TYPE AS Category"
         Query += " FROM            ESTMTEHDR INNER JOIN"
         Query += "                          APPOINT ON ESTMTEHDR.COMPANY = APPOINT.COMPANY AND ESTMTEHDR.ESTIMATE_NUMBER = APPOINT.ESTIMATE_NUMBER"
-        ' Both days are inclusive, but the upper bound is 23:59:00. An arrival later within the
-        ' last minute of EndDate is not returned.
-        Query += " WHERE ESTMTEHDR.COMPANY = '{0}' AND ARRIVAL_TIME BETWEEN '{1} 0:0:0' AND '{2} 23:59:00'"
+        ' Both days are inclusive, up to 23:59:59 on EndDate.
+        Query += " WHERE ESTMTEHDR.COMPANY = '{0}' AND ARRIVAL_TIME BETWEEN '{1} 0:0:0' AND '{2} 23:59:59'"
 
         Return ParseAppointmentsDataTable(_DatabaseConnection.FillDataTable(String.Format(Query, GetLocationID(), StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))))
 
