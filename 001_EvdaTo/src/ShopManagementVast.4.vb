@@ -109,7 +109,7 @@ Partial Public Class ShopManagementVast
     End Function
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
-        _DatabaseConnection.Execute(String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate, LocationID) VALUES ('{0}', '{1}')", BlackOutDate.Date.ToString("yyyy-MM-dd"), GetLocationID))
+        _DatabaseConnection.Execute(String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate, LocationID) VALUES ('{0}', '{1}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture), GetLocationID))
     End Sub
 
     Public Overrides Sub InsertCloudPrint(CloudPrint As CloudPrintItem)
