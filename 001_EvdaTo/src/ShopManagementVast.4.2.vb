@@ -94,7 +94,7 @@ Partial Public Class ShopManagementVast
     End Function
 
     Public Overrides Sub InsertBlackOutDate(ByVal BlackOutDate As Date)
-        Dim InsertBlackOutDate As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate, LocationID) VALUES ('{0}', '{1}')", BlackOutDate.Date.ToString("yyyy-MM-dd"), GetLocationID())
+        Dim InsertBlackOutDate As String = String.Format("INSERT INTO [BOT_LSP_BlackOut] (BlackOutDate, LocationID) VALUES ('{0}', '{1}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture), GetLocationID())
         _DatabaseConnection.Execute(InsertBlackOutDate)
     End Sub
 
