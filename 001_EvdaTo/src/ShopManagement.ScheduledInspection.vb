@@ -111,7 +111,7 @@ Partial Public Class ShopManagementCymeRio : Inherits ShopManagement
 
         ' The time of day is dropped before the insert. Nothing here stops the same day from being
         ' stored twice.
-        Dim SqlCmd As String = $"INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{BlackOutDate.Date.ToString("yyyy-MM-dd")}')"
+        Dim SqlCmd As String = $"INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{BlackOutDate.Date.ToString("yyyyMMdd", CultureInfo.InvariantCulture)}')"
 
         _DatabaseConnection.Execute(SqlCmd)
 
