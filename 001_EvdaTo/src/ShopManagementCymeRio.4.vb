@@ -97,7 +97,7 @@ Partial Public Class ShopManagementCymeRio
 
     Public Overrides Sub InsertBlackOutDate(BlackOutDate As Date)
         ' Only the date part is stored. Nothing here prevents a second row for the same day.
-        _DatabaseConnection.Execute(String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyy-MM-dd")))
+        _DatabaseConnection.Execute(String.Format("INSERT INTO  [BOT_LSP_BlackOut] (BlackOutDate) VALUES ('{0}')", BlackOutDate.Date.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)))
     End Sub
 
 
