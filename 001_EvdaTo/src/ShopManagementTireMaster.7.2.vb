@@ -49,7 +49,7 @@ Partial Public Class ShopManagementTireMaster
         Try
             _DatabaseConnection.Execute(Command)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -140,12 +140,13 @@ Partial Public Class ShopManagementTireMaster
              FROM
              	(
 						
-					SELECT MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited, SUM(TotalSpent) AS TotalSpent, AVG(AverageSpent) AS AverageSpent, SUM(TotalVisits) AS TotalVisits
+					SELECT MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited, SUM(TotalSpent) AS TotalSpent, SUM(TotalSpent) / NULLIF(SUM(SpentCount), 0) AS AverageSpent, SUM(TotalVisits) AS TotalVisits
 					FROM (
 						SELECT MIN(INVDATE) AS FirstVisited, 
 							MAX(INVDATE) AS LastVisited, 
 							SUM(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS TotalSpent, 
 							AVG(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS AverageSpent, 
+							COUNT(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM HINVOICE
 						WHERE CUCD = @CustID AND CUCD_S = @CustLocationID
@@ -156,6 +157,7 @@ Partial Public Class ShopManagementTireMaster
 							MAX(INVDATE) AS LastVisited, 
 							SUM(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS TotalSpent, 
 							AVG(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS AverageSpent, 
+							COUNT(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM WINVOICE
 						WHERE CUCD = @CustID AND CUCD_S = @CustLocationID
