@@ -7,8 +7,8 @@ Partial Public Class ShopManagementTireMaster
 
     ''' <summary>
     ''' Writes the caller-ID fields for one logged call, and also its customer link when
-    ''' IsCustomerUpdate is set and a customer is attached. Any exception from Execute is caught and
-    ''' dropped, so the caller gets no signal when no row was written.
+    ''' IsCustomerUpdate is set and a customer is attached. An exception from Execute reaches the
+    ''' caller.
     ''' </summary>
     Public Overrides Sub UpdatePhoneCall(PhoneCall As PhoneCallItem, IsCustomerUpdate As Boolean)
         'Make sure use string is set up
@@ -48,7 +48,7 @@ Partial Public Class ShopManagementTireMaster
         Try
             _DatabaseConnection.Execute(command)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Public Overrides Function GetVehicles(Customer As CustomerItem) As System.Collections.Generic.List(Of VehicleItem)
@@ -110,9 +110,9 @@ Partial Public Class ShopManagementTireMaster
             ' yields exactly one row, all NULL when there are no invoices. The outer query folds
             ' those two rows together, and the cross join with the appointment subquery keeps the
             ' result at one row. If any amount column is NULL in an invoice, the sum for that
-            ' invoice is NULL, and SUM and AVG skip it. AverageSpent is the average of the two
-            ' per-table averages, not a weighted average. For example, with one H invoice of 100
-            ' and three W invoices of 20, it gives (100 + 20) / 2 = 60, while 160 / 4 = 40.
+            ' invoice is NULL, and SUM and AVG skip it. AverageSpent is the total spent divided by
+            ' the number of invoices with a non-NULL sum across both tables. For example, with one
+            ' H invoice of 100 and three W invoices of 20, it gives 160 / 4 = 40.
             Dim sql As String = "
 
              DECLARE @CustID INT
@@ -125,12 +125,13 @@ Partial Public Class ShopManagementTireMaster
              FROM
              	(
 						
-					SELECT MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited, SUM(TotalSpent) AS TotalSpent, AVG(AverageSpent) AS AverageSpent, SUM(TotalVisits) AS TotalVisits
+					SELECT MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited, SUM(TotalSpent) AS TotalSpent, SUM(TotalSpent) / NULLIF(SUM(SpentCount), 0) AS AverageSpent, SUM(TotalVisits) AS TotalVisits
 					FROM (
 						SELECT MIN(INVDATE) AS FirstVisited, 
 							MAX(INVDATE) AS LastVisited, 
 							SUM(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS TotalSpent, 
 							AVG(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS AverageSpent, 
+							COUNT(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM HINVOICE
 						WHERE CUCD = @CustID AND CUCD_S = @CustLocationID
@@ -141,6 +142,7 @@ Partial Public Class ShopManagementTireMaster
 							MAX(INVDATE) AS LastVisited, 
 							SUM(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS TotalSpent, 
 							AVG(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS AverageSpent, 
+							COUNT(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM WINVOICE
 						WHERE CUCD = @CustID AND CUCD_S = @CustLocationID
