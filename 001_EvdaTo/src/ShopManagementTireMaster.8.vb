@@ -268,7 +268,7 @@ Partial Public Class ShopManagementTireMaster
             SQL = SQL & "                                      CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
             SQL = SQL & "                                      BOT_Mobile_TeamChat.DateTimeStamp"
             SQL = SQL & "                                  FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-            SQL = SQL & "                                                              Employee ON BOT_Mobile_TeamChat.SentFromUserID = Employee.ECUCD"
+            SQL = SQL & "                                                              Employee ON BOT_Mobile_TeamChat.SentFromUserID = Employee.ECUCD AND  BOT_Mobile_TeamChat.SentFromUserLocationID = Employee.SITENO "
             SQL = SQL & "                                  WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())"
             SQL = SQL & "                                              AND SentToUserID IS NULL AND LocationID = {0} "
             SQL = SQL & "                                  ORDER BY DateTimeStamp"
@@ -316,7 +316,7 @@ Partial Public Class ShopManagementTireMaster
         Dim SQL As String = String.Empty
         SQL = SQL & " SELECT    TOP 1 TeamChatID, SentFromUserID, SentFromUserLocationID, SentToUserID, SentToUserLocationID, MessageText, BOT_Mobile_TeamChat.DateTimeStamp, ISNULL(Employee.Name, '') AS SentFromUserName"
         SQL = SQL & "             FROM             BOT_Mobile_TeamChat LEFT OUTER JOIN"
-        SQL = SQL & "                                       Employee ON  BOT_Mobile_TeamChat.SentFromUserID =  Employee.ECUCD"
+        SQL = SQL & "                                       Employee ON  BOT_Mobile_TeamChat.SentFromUserID =  Employee.ECUCD AND BOT_Mobile_TeamChat.SentFromUserLocationID = Employee.SITENO"
         SQL = SQL & "             WHERE BOT_Mobile_TeamChat.IsDeleted = 0  AND LocationID = {0}  "
         SQL = SQL & "             ORDER BY DateTimeStamp DESC"
         SQL = String.Format(SQL, GetLocationID)
