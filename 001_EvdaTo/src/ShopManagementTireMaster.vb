@@ -300,7 +300,7 @@ Partial Public Class ShopManagementTireMaster
             Query &= "                                      CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
             Query &= "                                      BOT_Mobile_TeamChat.DateTimeStamp"
             Query &= "                                  FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-            Query &= "                                                              Employee ON BOT_Mobile_TeamChat.SentFromUserID = Employee.ECUCD"
+            Query &= "                                                              Employee ON BOT_Mobile_TeamChat.SentFromUserID = Employee.ECUCD AND BOT_Mobile_TeamChat.SentFromUserLocationID = Employee.SITENO"
             Query &= "                                  WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())"
             Query &= "                                              AND SentToUserID IS NULL AND LocationID = {0} "
             Query &= "                                  ORDER BY DateTimeStamp"
@@ -352,7 +352,7 @@ Partial Public Class ShopManagementTireMaster
         Dim Query As String = String.Empty
         Query &= " SELECT    TOP 1 TeamChatID, SentFromUserID, SentFromUserLocationID, SentToUserID, SentToUserLocationID, MessageText, BOT_Mobile_TeamChat.DateTimeStamp, ISNULL(Employee.Name, '') AS SentFromUserName"
         Query &= "             FROM             BOT_Mobile_TeamChat LEFT OUTER JOIN"
-        Query &= "                                       Employee ON  BOT_Mobile_TeamChat.SentFromUserID =  Employee.ECUCD"
+        Query &= "                                       Employee ON  BOT_Mobile_TeamChat.SentFromUserID =  Employee.ECUCD AND BOT_Mobile_TeamChat.SentFromUserLocationID = Employee.SITENO"
         Query &= "             WHERE BOT_Mobile_TeamChat.IsDeleted = 0  AND LocationID = {0}  "
         Query &= "             ORDER BY DateTimeStamp DESC"
 
