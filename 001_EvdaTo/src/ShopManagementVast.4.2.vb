@@ -82,9 +82,9 @@ Partial Public Class ShopManagementVast
                                           GetLocationID,
                                           Utilities.Parameter(Appointment.Customer.CustomerID),
                                           Utilities.Parameter(Appointment.Vehicle.VehicleID),
-                                          Appointment.AppointmentDate,
-                                          DateAdd(DateInterval.Hour, Convert.ToDouble(Appointment.Hours),
-                                          Appointment.AppointmentDate),
+                                          Appointment.AppointmentDate.ToString("s"),
+                                          DateAdd(DateInterval.Minute, Convert.ToDouble(Appointment.Hours * 60),
+                                          Appointment.AppointmentDate).ToString("s"),
                                           Appointment.Note.Replace("'", "''"))
 
             Appointment.AppointmentID = _DatabaseConnection.Scalar(Query)
@@ -308,7 +308,7 @@ Partial Public Class ShopManagementVast
             Query += " 								  Class ON BOT_Report_Coupons.CategoryID = Class.Class  INNER JOIN"
             Query += "                                   HISTLINE ON Class.Class = HISTLINE.Class  INNER JOIN"
             Query += " 								  HISTHDR ON HISTLINE.ESTIMATE_NUMBER = HISTHDR.ESTIMATE_NUMBER"
-            Query += " 		 WHERE   HISTLINE.DECLINED = 1 AND HISTHDR.CAR_NUMBER = '{0}' AND LocationID = '{1}'"
+            Query += " 		 WHERE   HISTLINE.DECLINED = 1 AND HISTHDR.CUSTOMER_NUMBER = '{0}' AND LocationID = '{1}'"
 
             Query = String.Format(Query, Utilities.Parameter(WorkOrder.Customer.CustomerID), GetLocationID())
 
