@@ -98,8 +98,8 @@ Partial Public Class ShopManagementVast
                                 GetLocationID(),
                                 Utilities.Parameter(Appointment.Customer.CustomerID),
                                 Utilities.Parameter(Appointment.Vehicle.VehicleID),
-                                Appointment.AppointmentDate,
-                                DateAdd(DateInterval.Hour, Appointment.Hours, Appointment.AppointmentDate),
+                                Appointment.AppointmentDate.ToString("s"),
+                                DateAdd(DateInterval.Minute, Appointment.Hours * 60, Appointment.AppointmentDate).ToString("s"),
                                 Appointment.Note.Replace("'", "''"))
 
             Appointment.AppointmentID = CStr(_DatabaseConnection.Scalar(SQL))
@@ -307,7 +307,7 @@ Partial Public Class ShopManagementVast
             _SQL += " 								  Class ON BOT_Report_Coupons.CategoryID = Class.Class  INNER JOIN"
             _SQL += "                                   HISTLINE ON Class.Class = HISTLINE.Class  INNER JOIN"
             _SQL += " 								  HISTHDR ON HISTLINE.ESTIMATE_NUMBER = HISTHDR.ESTIMATE_NUMBER"
-            _SQL += " 		 WHERE   HISTLINE.DECLINED = 1 AND HISTHDR.CAR_NUMBER = '{0}' AND LocationID = '{1}'"
+            _SQL += " 		 WHERE   HISTLINE.DECLINED = 1 AND HISTHDR.CUSTOMER_NUMBER = '{0}' AND LocationID = '{1}'"
 
             _SQL = String.Format(_SQL, Utilities.Parameter(WorkOrder.Customer.CustomerID), GetLocationID)
 

@@ -178,6 +178,18 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub VastCouponsOfAWorkOrderFollowTheCustomersDeclinedWork()
+        Dim Shop As ShopManagement = Start("Vast", "BOT_VAST", (Id Mod 9000 + 1000).ToString)
+        Tables(Shop, "BOT_VAST", "HISTHDR (ESTIMATE_NUMBER int, CUSTOMER_NUMBER varchar(10), CAR_NUMBER float)", "HISTLINE (ESTIMATE_NUMBER int, Class int, DECLINED bit)", "Class (Class int, [DESCRIPTION] nvarchar(40))")
+        ' The customer's car has another number than the customer.
+        Vendor(Shop, "BOT_VAST", "INSERT INTO HISTHDR (ESTIMATE_NUMBER, CUSTOMER_NUMBER, CAR_NUMBER) VALUES (" & Id & ", '" & Id & "', " & Id + 1 & ")",
+               "INSERT INTO HISTLINE (ESTIMATE_NUMBER, Class, DECLINED) VALUES (" & Id & ", " & Id & ", 1)", "INSERT INTO Class (Class, [DESCRIPTION]) VALUES (" & Id & ", 'BRAKES')")
+        Shop.InsertCoupon(New CouponItem("", "BRAKE DEAL " & Id, "", "", Id.ToString, ""))
+        Dim Order As New WorkOrderItem(Id.ToString) With {.Customer = New CustomerItem(Id.ToString)}
+        Assert.Equal("BRAKE DEAL " & Id, Assert.Single(Shop.GetCoupons(Order)).Title)
+    End Sub
+
+    <Fact>
     Public Sub SelratixFindsEveryMemberWithThatNumberAndOnlyTheMembersPhones()
         Dim Shop As ShopManagement = Start("Selratix TireWorks HD", "BOT_SELRATIX", "1")
         Tables(Shop, "BOT_SELRATIX", "Contact (ContactId int, ContactTypeId nvarchar(20), ContactData nvarchar(50), PhoneType nvarchar(20), PhoneExtension nvarchar(10))",
