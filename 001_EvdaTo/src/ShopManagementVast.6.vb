@@ -102,7 +102,9 @@ Partial Public Class ShopManagementVast
             Dim Row As DataRow = Table.Rows(0)
 
             Header.MPIID = MPIID
-            Header.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            If Not IsDBNull(Row("RepairOrderID")) Then
+                Header.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            End If
             Header.Customer = GetCustomer(New CustomerItem(Row("CustID")))
             Header.Vehicle = GetVehicle(New VehicleItem(Row("VehicleID")))
             ' Technician is loaded only when TechnicianID is set. Otherwise it keeps the
@@ -351,7 +353,8 @@ Partial Public Class ShopManagementVast
         SQL &= "                              SUM(CASE WHEN Decision = 1 THEN ImageCount ELSE 0 END) AS TotalGreenPictures,"
         SQL &= "                              CAST(CEILING(@GreenPicturesRequired * SUM(CASE WHEN Decision = 1 THEN 1 ELSE 0 END)) AS int) AS GreenPicturesRequired,"
         SQL &= "                              @IsVehicleImage AS IsVehicleImage,"
-        SQL &= "                              @IsVehicleImageRequired AS IsVehicleImageRequired"
+        SQL &= "                              @IsVehicleImageRequired AS IsVehicleImageRequired,"
+        SQL &= "                              @Technician AS Technician"
         SQL &= "                       FROM ("
         ' Details are grouped first so each point counts once in the colour totals, however many
         ' images it has. Without the grouping, the image join would repeat a point once per image.
