@@ -167,24 +167,24 @@ Partial Class ShopManagementVast
 
         'BOT_Text_ReviewSummary (  ONLY HAS CURRENT INFO )
         SQL &= "          IF EXISTS (SELECT TOP 1 ReviewSummaryID FROM  BOT_Text_ReviewSummary WHERE SourceID = {1} AND LocationID = '{0}') "
-        SQL &= "          THEN "
+        SQL &= "          BEGIN "
         SQL &= "          		UPDATE  BOT_Text_ReviewSummary"
         SQL &= "          			SET SourceID = {1},"
         SQL &= "          				AverageRating = {2},"
         SQL &= "          				TotalRatings = {3},"
         SQL &= "          				DateTimeStamp = getdate()"
-        SQL &= "          		WHERE SourceID = {1} AND LocationID = {0}"
-        SQL &= "          ELSE "
+        SQL &= "          		WHERE SourceID = {1} AND LocationID = '{0}'"
+        SQL &= "          END ELSE BEGIN "
         SQL &= "          		INSERT INTO  BOT_Text_ReviewSummary (LocationID, SourceID, AverageRating, TotalRatings)"
-        SQL &= "          		VALUES ({0}, {1}, {2}, {3})"
-        SQL &= "          END IF"
+        SQL &= "          		VALUES ('{0}', {1}, {2}, {3})"
+        SQL &= "          END"
 
         SQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
 
         ' The log row is written by a second statement after the summary statement has run.
         SQL = " 		INSERT INTO BOT_Text_ReviewSummaryLog (LocationID, SourceID, AverageRating, TotalRatings)"
-        SQL &= " 		VALUES ({0}, {1}, {2}, {3})"
+        SQL &= " 		VALUES ('{0}', {1}, {2}, {3})"
 
         SQL = String.Format(System.Globalization.CultureInfo.InvariantCulture, SQL, Utilities.Parameter(GetLocationID), CInt(Review.Source), Review.AverageRating, Review.TotalRatings)
         _DatabaseConnection.Execute(SQL)
@@ -200,7 +200,7 @@ Partial Class ShopManagementVast
         Dim SelectSQL As String = String.Empty
 
         SelectSQL &= " SELECT      [CUSTOMER_NUMBER] AS CustID, "
-        SelectSQL &= "      ISNULL(FIRST_NAME, '') + ' ' + ISNULL(LAST_NAME, '') AS CustName"
+        SelectSQL &= "      MAX(ISNULL(FIRST_NAME, '') + ' ' + ISNULL(LAST_NAME, '')) AS CustName"
         SelectSQL &= " FROM            HISTHDR  LEFT OUTER JOIN "
         ' The LEFT JOIN together with QueueID IS NULL skips any customer who already has a queue
         ' row, whatever its type or state.
@@ -210,9 +210,10 @@ Partial Class ShopManagementVast
         ' The window is measured from the current server time, including the time of day. At
         ' 10:00, it covers invoices after 10:00 seven days earlier.
         SelectSQL &= " 			HISTHDR.INVOICE_DATE >  DATEADD(day, -7, getdate())  AND dbo.BOT_Text_Queue.QueueID IS NULL"
+        SelectSQL &= " GROUP BY HISTHDR.CUSTOMER_NUMBER"
 
-        ' There is no DISTINCT, so a customer with two qualifying invoices yields two rows, and
-        ' each row is queued.
+        ' Rows are grouped by customer, so a customer with two qualifying invoices yields one
+        ' row, and one item is queued.
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SelectSQL, GetLocationID))
 
         If dt.Rows.Count > 0 Then
