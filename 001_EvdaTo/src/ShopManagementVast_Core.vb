@@ -129,17 +129,17 @@ Partial Public Class ShopManagementVast
         Dim SQL As String = String.Empty
 
         SQL &= "          IF EXISTS (SELECT TOP 1 ReviewSummaryID FROM  BOT_Text_ReviewSummary WHERE SourceID = ? AND LocationID = ?) "
-        SQL &= "          THEN "
+        SQL &= "          BEGIN "
         SQL &= "          		UPDATE  BOT_Text_ReviewSummary"
         SQL &= "          			SET SourceID = ?,"
         SQL &= "          				AverageRating = ?,"
         SQL &= "          				TotalRatings = ?,"
         SQL &= "          				DateTimeStamp = getdate()"
         SQL &= "          		WHERE SourceID = ? AND LocationID = ?"
-        SQL &= "          ELSE "
+        SQL &= "          END ELSE BEGIN "
         SQL &= "          		INSERT INTO  BOT_Text_ReviewSummary (LocationID, SourceID, AverageRating, TotalRatings)"
         SQL &= "          		VALUES (?, ?, ?, ?)"
-        SQL &= "          END IF"
+        SQL &= "          END"
         Dim _OdbcCommand As New Odbc.OdbcCommand(SQL)
         ' There are eleven positional markers, filled in text order: the exists check (source,
         ' location), the SET list (source, average, total), the update WHERE (source, location),
@@ -176,7 +176,7 @@ Partial Public Class ShopManagementVast
         SQL &= " SELECT      [CUSTOMER_NUMBER] AS CustID, "
         ' ISNULL keeps the name non-null when one part is missing, which leaves a leading or
         ' trailing space instead.
-        SQL &= "      ISNULL(FIRST_NAME, '') + ' ' + ISNULL(LAST_NAME, '') AS CustName"
+        SQL &= "      MAX(ISNULL(FIRST_NAME, '') + ' ' + ISNULL(LAST_NAME, '')) AS CustName"
         SQL &= " FROM            HISTHDR  LEFT OUTER JOIN "
         ' The join is on CustID only. Any existing queue row for a customer excludes them,
         ' whatever its type, location, or sent or deleted state.
@@ -185,6 +185,7 @@ Partial Public Class ShopManagementVast
         ' HISTHDR.Company is compared with the location ID.
         SQL &= "             AND  Company = '{0}'  AND CUSTOMER_NUMBER IS NOT NULL AND  "
         SQL &= " 			HISTHDR.INVOICE_DATE >  DATEADD(day, -7, getdate())  AND dbo.BOT_Text_Queue.QueueID IS NULL"
+        SQL &= " GROUP BY [CUSTOMER_NUMBER]"
         Dim dtCustomers As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, ShopManagement.GetLocationID))
 
         If dtCustomers.Rows.Count > 0 Then
