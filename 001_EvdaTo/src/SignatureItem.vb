@@ -19,7 +19,9 @@ Public Class SignatureItem
             ' File.Delete does not throw when the file is absent. Any other failure makes Save
             ' return False.
             System.IO.File.Delete(GetSignaturePath)
-            Image.Save(GetSignaturePath)
+            Using img As System.Drawing.Image = Image
+                img.Save(GetSignaturePath)
+            End Using
         Catch ex As Exception
             Return False
         End Try
