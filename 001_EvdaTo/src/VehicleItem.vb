@@ -192,6 +192,9 @@ Public Class VehicleItem
         ' Recommendations are attached to the loaded vehicle after it is fetched, so they replace
         ' whatever the fetched item held.
         Dim Output = ShopManagement.Instance.GetVehicle(Me)
+        If Output Is Nothing Then
+            Return Nothing
+        End If
         Output.Recommendations = ShopManagement.Instance.GetRecommendations(Me)
         Return Output
     End Function
