@@ -16,7 +16,7 @@ Public Class WebBrowserControlEmulation
     Public Shared Function GetInstalledIEmajorVersion() As Integer
         Dim ieVer As Integer = 0
         Try
-            Dim rkInternetExplorer As RegistryKey = Registry.LocalMachine.OpenSubKey(InternetExplorerRootKey)
+            Using rkInternetExplorer As RegistryKey = Registry.LocalMachine.OpenSubKey(InternetExplorerRootKey)
             If rkInternetExplorer IsNot Nothing Then
                 ' svcVersion takes precedence. Version is used only when svcVersion is absent.
                 Dim ieRawVer As Object = If(rkInternetExplorer.GetValue("svcVersion", Nothing), rkInternetExplorer.GetValue("Version", Nothing))
@@ -30,6 +30,7 @@ Public Class WebBrowserControlEmulation
                     End If
                 End If
             End If
+            End Using
         Catch ex As System.Security.SecurityException
         Catch ex As UnauthorizedAccessException
         End Try
@@ -39,12 +40,13 @@ Public Class WebBrowserControlEmulation
     Public Shared Function GetReportProBrowserEmulationVersion() As Integer
         Dim browserEmulationStartVersion As Integer = 0
         Try
-            Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey(BrowserEmulationKey, False)
+            Using regKey As RegistryKey = Registry.CurrentUser.OpenSubKey(BrowserEmulationKey, False)
             If regKey IsNot Nothing Then
                 ' A missing value makes GetValue return Nothing, so ToString throws and the Catch
                 ' returns 0.
                 Integer.TryParse(regKey.GetValue(ProgramName()).ToString(), browserEmulationStartVersion)
             End If
+            End Using
         Catch ex As Exception
         End Try
         Return browserEmulationStartVersion
@@ -70,10 +72,12 @@ Public Class WebBrowserControlEmulation
                 Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey(BrowserEmulationKey, True)
                 If regKey Is Nothing Then
                     ' CreateSubKey creates any missing parent keys along the path.
-                    Registry.CurrentUser.CreateSubKey(BrowserEmulationKey)
+                    Registry.CurrentUser.CreateSubKey(BrowserEmulationKey).Close()
                     regKey = Registry.CurrentUser.OpenSubKey(BrowserEmulationKey, True)
                 End If
-                regKey.SetValue(ProgramName(), ieVer, RegistryValueKind.DWord)
+                Using regKey
+                    regKey.SetValue(ProgramName(), ieVer, RegistryValueKind.DWord)
+                End Using
                 browserEmulationSet = True
             Catch ex As System.Security.SecurityException
             Catch ex As UnauthorizedAccessException
