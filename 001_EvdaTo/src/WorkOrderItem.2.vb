@@ -210,6 +210,7 @@ Public Class WorkOrderItem
     ''' </summary>
     Public Shared Function PopulateData(WorkOrder As WorkOrderItem) As WorkOrderItem
         Dim filledWorkOrder As WorkOrderItem = ShopManagement.Instance.GetWorkOrder(WorkOrder)
+        If filledWorkOrder Is Nothing Then Return Nothing
         filledWorkOrder.LineItems = ShopManagement.Instance.GetLineItems(filledWorkOrder)
         If Not filledWorkOrder.LineItems Is Nothing Then filledWorkOrder.LineItems.ForEach(Sub(x) x.WorkOrder = Nothing)
         If Not filledWorkOrder.Customer Is Nothing Then
@@ -257,18 +258,19 @@ Public Class WorkOrderItem
     ''' </summary>
     Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
         Dim filledWorkOrder As WorkOrderItem = ShopManagement.Instance.GetWorkOrder(Me)
+        If filledWorkOrder Is Nothing Then Return Nothing
         filledWorkOrder.LineItems = ShopManagement.Instance.GetLineItems(filledWorkOrder)
         If Not filledWorkOrder.LineItems Is Nothing Then
-            For Each item In filledWorkOrder.LineItems
-                item = item.PopulateData
+            For i As Integer = 0 To filledWorkOrder.LineItems.Count - 1
+                filledWorkOrder.LineItems(i) = CType(filledWorkOrder.LineItems(i).PopulateData, LineItemItem)
             Next
         End If
         If Not filledWorkOrder.Customer Is Nothing Then filledWorkOrder.Customer = filledWorkOrder.Customer.PopulateData
         If Not filledWorkOrder.Vehicle Is Nothing Then
             filledWorkOrder.Vehicle = filledWorkOrder.Vehicle.PopulateData
             ' Cleared so the vehicle does not lead back to the customer that the order already
-            ' holds.
-            filledWorkOrder.Vehicle.Customer = Nothing
+            ' holds. A vehicle that is not found is left as Nothing.
+            If Not filledWorkOrder.Vehicle Is Nothing Then filledWorkOrder.Vehicle.Customer = Nothing
         End If
         Return filledWorkOrder
     End Function
