@@ -137,6 +137,7 @@ Public Class WorkOrderItem
     ''' </summary>
     Public Shared Function PopulateData(ByVal WorkOrder As WorkOrderItem) As WorkOrderItem
         Dim PopulatedWorkOrder As WorkOrderItem = ShopManagement.Instance.GetWorkOrder(WorkOrder)
+        If PopulatedWorkOrder Is Nothing Then Return Nothing
 
         PopulatedWorkOrder.LineItems = ShopManagement.Instance.GetLineItems(PopulatedWorkOrder)
 
@@ -194,8 +195,8 @@ Public Class WorkOrderItem
         If PopulatedWorkOrder IsNot Nothing Then
             PopulatedWorkOrder.LineItems = ShopManagement.Instance.GetLineItems(PopulatedWorkOrder)
             If PopulatedWorkOrder.LineItems IsNot Nothing Then
-                For Each lineItem As LineItemItem In PopulatedWorkOrder.LineItems
-                    lineItem = lineItem.PopulateData
+                For i As Integer = 0 To PopulatedWorkOrder.LineItems.Count - 1
+                    PopulatedWorkOrder.LineItems(i) = PopulatedWorkOrder.LineItems(i).PopulateData
                 Next
             End If
             If PopulatedWorkOrder.Customer IsNot Nothing Then
