@@ -26,6 +26,7 @@ Public Class frmMain
 
         'Create the webclient
         Dim wcClient As New WebClient()
+        Dim bStarted As Boolean = False
 
         Try
             'Set current step as DownloadingUpdates
@@ -61,11 +62,18 @@ Public Class frmMain
 
             'Shell the installed update app
             Shell("""" & AppPath & sExeLoad & """ /startup", AppWinStyle.NormalFocus, False)
+            bStarted = True
 
             'Delete the old archive
             Kill(AppPath & sFileName)
         Catch ex As Exception
-            'Don't do anything
+            'Start the existing app if it was not started
+            If Not bStarted Then
+                Try
+                    Shell("""" & AppPath & sExeLoad & """ /startup", AppWinStyle.NormalFocus, False)
+                Catch
+                End Try
+            End If
         End Try
 
         'Set current step as Ready

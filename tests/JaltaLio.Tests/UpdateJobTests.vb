@@ -85,6 +85,19 @@ Public Class UpdateJobTests
     End Sub
 
     <Fact>
+    Public Sub FailedUpdateStartsInstalledMessaging()
+        File.WriteAllText(_app & "update.xml", "<update><messaging>5</messaging></update>")
+        File.WriteAllText(_app & "version.xml", "<version><messaging>3</messaging></version>")
+        WriteMessagingExe(_app, "old")
+
+        RunJaltaLio()
+
+        Assert.Equal("old /startup", Ran())
+        Assert.Contains("<messaging>3</messaging>", File.ReadAllText(_app & "version.xml"))
+        Assert.Equal("Ready", File.ReadAllText(_app & "log.txt"))
+    End Sub
+
+    <Fact>
     Public Sub MissingMessagingStartsNothing()
         File.WriteAllText(Path.Combine(_update, "update.xml"), "<update><messaging>3</messaging></update>")
 
