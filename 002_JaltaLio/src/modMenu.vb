@@ -45,11 +45,15 @@ Module modMenu
             pList = System.Diagnostics.Process.GetProcesses
             For i As Integer = 0 To pList.Length - 1
                 p = pList(i)
-                If LCase(p.ProcessName) = LCase(sProcessName) Then
-                    p.Kill()
-                    Do Until p.HasExited = True
-                    Loop
-                End If
+                Try
+                    If LCase(p.ProcessName) = LCase(sProcessName) Then
+                        p.Kill()
+                        Do Until p.HasExited = True
+                        Loop
+                    End If
+                Catch
+
+                End Try
             Next
         Catch
 
@@ -105,13 +109,13 @@ Module modMenu
     End Sub
 
     Public Function IsUpdateAvailable(ByVal sNode As String) As Boolean
+        Dim txtRead As Xml.XmlTextReader = Nothing
         Try
             sNode = LCase(sNode)
 
             Dim updateVER As String 'VERSION FROM THE UPDATE SERVER
             Dim APPVER As String 'VERSION OF THIS SITE
 
-            Dim txtRead As Xml.XmlTextReader
             txtRead = New XmlTextReader(AppPath & "update.xml")
             txtRead.WhitespaceHandling = System.Xml.WhitespaceHandling.None
 
@@ -133,6 +137,10 @@ Module modMenu
             End If
         Catch ex As Exception
             Return False
+        Finally
+            If txtRead IsNot Nothing Then
+                txtRead.Close()
+            End If
         End Try
     End Function
 
