@@ -96,6 +96,7 @@ Module modMenu
     '
     '
     ' ****************************************************************************************************
+    Dim allKilled As Boolean = True
     Try
       Dim currentUserName As String = Nothing
       If currentUserOnly Then
@@ -108,27 +109,34 @@ Module modMenu
       Dim processList = searcher.Get()
       If processList.Count = 0 Then Return False
       For Each item In processList
-        Dim moProcess = DirectCast(item, ManagementObject)
-        Dim pid = Convert.ToInt32(moProcess("ProcessId"))
-        Dim process As Process = Process.GetProcessById(pid)
-        If currentUserOnly Then
-          Dim param(1) As Object
-          moProcess.InvokeMethod("GetOwner", param)
-          Dim userName As String = CStr(param(0))
-          Dim domain As String = CStr(param(1))
-          If Not String.IsNullOrEmpty(domain) Then
-            userName = String.Format("{0}\{1}", domain, userName)
-          End If
-          If String.CompareOrdinal(userName, currentUserName) = 0 Then
+        Try
+          Dim moProcess = DirectCast(item, ManagementObject)
+          Dim pid = Convert.ToInt32(moProcess("ProcessId"))
+          Dim process As Process = Process.GetProcessById(pid)
+          If currentUserOnly Then
+            Dim param(1) As Object
+            moProcess.InvokeMethod("GetOwner", param)
+            Dim userName As String = CStr(param(0))
+            Dim domain As String = CStr(param(1))
+            If Not String.IsNullOrEmpty(domain) Then
+              userName = String.Format("{0}\{1}", domain, userName)
+            End If
+            If String.CompareOrdinal(userName, currentUserName) = 0 Then
+              process.Kill()
+            End If
+          Else
             process.Kill()
           End If
-        Else
-          process.Kill()
-        End If
+        Catch ex As ArgumentException
+          'The process has already exited
+        Catch ex As Exception
+          allKilled = False
+        End Try
       Next
     Catch ex As Exception
+      Return False
     End Try
-    Return True
+    Return allKilled
   End Function
 
   Public Sub CheckStatus()
@@ -190,12 +198,13 @@ Module modMenu
       Dim nNewVersion As String
       Dim currentXmlNode As XmlNode
 
-      Dim reader As New XmlTextReader(AppPath & "update.xml")
-      reader.XmlResolver = Nothing
-      reader.WhitespaceHandling = WhitespaceHandling.None
-      reader.ReadToFollowing(sNode)
-      nNewVersion = reader.ReadElementContentAsString
-      reader.Close()
+      Using reader As New XmlTextReader(AppPath & "update.xml")
+        reader.XmlResolver = Nothing
+        reader.WhitespaceHandling = WhitespaceHandling.None
+        reader.ReadToFollowing(sNode)
+        nNewVersion = reader.ReadElementContentAsString
+        reader.Close()
+      End Using
 
       'setup the document from the update url to find the value
       Dim nXMLDocument = New Xml.XmlDocument
@@ -228,20 +237,22 @@ Module modMenu
       Dim nNewVersion, nCurrentVersion As String
 
       'get new version number
-      Dim reader1 As New XmlTextReader(AppPath & "update.xml")
-      reader1.XmlResolver = Nothing
-      reader1.WhitespaceHandling = WhitespaceHandling.None
-      reader1.ReadToFollowing(sNode)
-      nNewVersion = reader1.ReadElementContentAsString
-      reader1.Close()
+      Using reader1 As New XmlTextReader(AppPath & "update.xml")
+        reader1.XmlResolver = Nothing
+        reader1.WhitespaceHandling = WhitespaceHandling.None
+        reader1.ReadToFollowing(sNode)
+        nNewVersion = reader1.ReadElementContentAsString
+        reader1.Close()
+      End Using
 
       'get current version number
-      Dim reader2 As New XmlTextReader(AppPath & "version.xml")
-      reader2.XmlResolver = Nothing
-      reader2.WhitespaceHandling = WhitespaceHandling.None
-      reader2.ReadToFollowing(sNode)
-      nCurrentVersion = reader2.ReadElementContentAsString
-      reader2.Close()
+      Using reader2 As New XmlTextReader(AppPath & "version.xml")
+        reader2.XmlResolver = Nothing
+        reader2.WhitespaceHandling = WhitespaceHandling.None
+        reader2.ReadToFollowing(sNode)
+        nCurrentVersion = reader2.ReadElementContentAsString
+        reader2.Close()
+      End Using
 
       frmUpdate.NewVersion = (nNewVersion)
 
