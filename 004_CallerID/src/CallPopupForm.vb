@@ -106,9 +106,9 @@ Public Class CallPopupForm
         ' increment the popup count
         ProCallHelper.PopupCount += 1
         'X-Axis Position
-        Dim x As Integer = PrimaryScreen.WorkingArea.Size.Width - Width
+        Dim x As Integer = PrimaryScreen.WorkingArea.Right - Width
         'Y-Axis Position
-        Dim y As Integer = PrimaryScreen.WorkingArea.Size.Height - Height - ((Height + 5) * ProCallHelper.PopupCount)
+        Dim y As Integer = PrimaryScreen.WorkingArea.Bottom - Height - ((Height + 5) * ProCallHelper.PopupCount)
         'change the location
         Location = New Point(x, y)
         'Set Opacity Level to 0
@@ -186,6 +186,7 @@ Public Class CallPopupForm
                 If Not singleSelection.IsCancelled Then
                     selection = singleSelection.SelectionKeyValue
                 End If
+                singleSelection.Dispose()
                 If selection.Key IsNot Nothing AndAlso selection.Key <> String.Empty Then
                     For Each Customer As CustomerItem In _CallRecord.CustomerList
                         ' If several customers share the selected ID, only the first one is used.
@@ -210,6 +211,7 @@ Public Class CallPopupForm
                 If SearchDialog.SelectedCustomer IsNot Nothing Then
                     UpdateCallRecordAndOpenInfo(SearchDialog.SelectedCustomer)
                 End If
+                SearchDialog.Dispose()
         End Select
     End Sub
 

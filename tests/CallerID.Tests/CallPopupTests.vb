@@ -109,7 +109,7 @@ Public Class CallPopupTests
                     Return Arrived.Count = 3
                 End Function)
 
-        Dim Bottom As Integer = Screen.PrimaryScreen.WorkingArea.Height - Arrived(0).Height
+        Dim Bottom As Integer = Screen.PrimaryScreen.WorkingArea.Bottom - Arrived(0).Height
         Dim Slot As Func(Of Integer, Integer) = Function(N) Bottom - (Arrived(0).Height + 5) * N
         Assert.Equal(3, ProCallHelper.PopupCount)
         Assert.Equal({"ADA BRAKE", "(555) 010-0002", "WIRELESS CALLER"}, Arrived.Select(Function(Popup) Popup.HeaderLabel.Text))
