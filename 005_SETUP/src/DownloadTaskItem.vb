@@ -58,6 +58,9 @@ Public Class DownloadTaskItem
         End Try
     End Sub
     Private Sub ClientDownloadCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
+        If e.Error IsNot Nothing OrElse e.Cancelled Then
+            PostDownloadAction = PostDownloadActions.None
+        End If
         _IsComplete = True
         RaiseEvent DownloadComplete()
     End Sub

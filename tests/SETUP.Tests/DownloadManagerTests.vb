@@ -70,6 +70,16 @@ Public Class DownloadManagerTests
         Assert.True(File.Exists(Folder & "readme.txt"))
     End Sub
 
+    <Fact>
+    Public Sub FailedDownloadIsNotRun()
+        ServeZip("pkg.zip", "readme.txt")
+        AddTask("missing.exe", DownloadTaskItem.PostDownloadActions.Run)
+        AddTask("pkg.zip", DownloadTaskItem.PostDownloadActions.Unzip)
+        'starting the empty file WebClient leaves would throw, and Finished would never be raised
+        BeginAndWait()
+        Assert.True(File.Exists(Folder & "readme.txt"))
+    End Sub
+
     Private Sub AddTask(FileName As String, Action As DownloadTaskItem.PostDownloadActions, Optional Arguments As String = "")
         Dim Task As New DownloadTaskItem With {.Description = FileName, .URL = EvdaTo.URLConstants.DOWNLOAD & "/" & FileName,
                                                .FileName = Folder & FileName, .PostDownloadAction = Action, .Arguments = Arguments}
