@@ -21,15 +21,21 @@ Public Class ConnectionForm
     Public Shared Function GetODBC() As List(Of String)
         Dim list As List(Of String) = New List(Of String)
         Dim Data_Source As String
-        Dim registeredKey As RegistryKey
+        Dim registeredKey As RegistryKey = Nothing
 
         Try
 
             ' Open a subkey for Software...
             registeredKey = Registry.LocalMachine.OpenSubKey("Software")
-            registeredKey = registeredKey.OpenSubKey("ODBC")
-            registeredKey = registeredKey.OpenSubKey("ODBC.INI")
-            registeredKey = registeredKey.OpenSubKey("ODBC Data Sources")
+            Using parentKey As RegistryKey = registeredKey
+                registeredKey = parentKey.OpenSubKey("ODBC")
+            End Using
+            Using parentKey As RegistryKey = registeredKey
+                registeredKey = parentKey.OpenSubKey("ODBC.INI")
+            End Using
+            Using parentKey As RegistryKey = registeredKey
+                registeredKey = parentKey.OpenSubKey("ODBC Data Sources")
+            End Using
 
 
             ' Look at all the names of all the data sources...
@@ -44,6 +50,8 @@ Public Class ConnectionForm
             registeredKey.Close()
 
         Catch
+        Finally
+            If registeredKey IsNot Nothing Then registeredKey.Close()
         End Try
 
         Return list
