@@ -69,7 +69,10 @@ Public Class MainForm
                 End If
             Next
 
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        Finally
+            con.Dispose()
         End Try
     End Sub
 
