@@ -94,7 +94,11 @@ Public Class SqlControl
 
         For Each Row As DataRow In Table.Rows
             For i As Integer = 0 To Table.Columns.Count - 1
-                Builder.Append(Row(i).ToString)
+                Dim Value As String = Row(i).ToString
+                If Value.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+                    Value = """" & Value.Replace("""", """""") & """"
+                End If
+                Builder.Append(Value)
                 Builder.Append(If(i = Table.Columns.Count - 1, Environment.NewLine, ","))
             Next
         Next
@@ -123,11 +127,13 @@ Public Class SqlControl
             Dim result As DialogResult = sfd.ShowDialog()
 
             If result = DialogResult.OK Then
-                Dim file As New StreamWriter(sfd.FileName)
-                file.Write(DatatableToCSV(dt))
-                file.Close()
+                Using file As New StreamWriter(sfd.FileName)
+                    file.Write(DatatableToCSV(dt))
+                    file.Close()
+                End Using
             End If
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 End Class

@@ -131,9 +131,10 @@ Public Class SytaToTests
         table.Columns.Add("Code")
         table.Rows.Add(1, "abc")
         table.Rows.Add(2, DBNull.Value)
+        table.Rows.Add(3, "Smith, ""Jr""")
         Using control As New SqlControl
             Dim nl As String = Environment.NewLine
-            Assert.Equal("Id,Code" & nl & "1,abc" & nl & "2," & nl, control.DatatableToCSV(table))
+            Assert.Equal("Id,Code" & nl & "1,abc" & nl & "2," & nl & "3,""Smith, """"Jr""""""" & nl, control.DatatableToCSV(table))
         End Using
     End Sub
 
