@@ -51,19 +51,19 @@ Public Class MessageManagerHelper
         Dim ndf As New MessageNewForm
         ndf.ShowDialog()
     End Sub
-    Public Shared Sub SendTextMessage(RecipientPhone As String, MessageText As String, Customer As CustomerItem)
+    Public Shared Function SendTextMessage(RecipientPhone As String, MessageText As String, Customer As CustomerItem) As Boolean
 
         ' Formatting is stripped first, so "(555) 123-4567" becomes "5551234567". Anything that is
         ' not then exactly 10 digits is dropped silently.
         RecipientPhone = Utilities.RemoveNonNumeric(RecipientPhone)
         If RecipientPhone.Length <> 10 Then
             'Shouldn't be possible
-            Exit Sub
+            Exit Function
         End If
         If Not IsNumeric(RecipientPhone) Then
-            Exit Sub
+            Exit Function
         End If
-        If MessageText.Trim.Length = 0 Then Exit Sub
+        If MessageText.Trim.Length = 0 Then Exit Function
         With ShopManagement.Instance
             Dim phoneNumber = .GetMessageManagerNumber
 
@@ -71,7 +71,7 @@ Public Class MessageManagerHelper
             ' sent.
             If phoneNumber = String.Empty Then
                 'We can't send the data to the cloud at this point
-                Exit Sub
+                Exit Function
             End If
 
             Dim ti As New TextMessageItem
@@ -93,7 +93,7 @@ Public Class MessageManagerHelper
                 Dim errorAttempts = 0
                 ' Tries up to 11 times and stops at the first call that returns 1. An exception
                 ' counts as a failed attempt. A message is stored only after a successful send.
-                ' After 11 failures nothing is stored and no error reaches the caller.
+                ' After 11 failures nothing is stored and False is returned.
                 Do
                     errorAttempts += 1
                     Try
@@ -109,6 +109,7 @@ Public Class MessageManagerHelper
                     End Try
 
                     If success = 1 Then
+                        SendTextMessage = True
                         ShopManagement.Instance.InsertTextMessageTransaction(ti)
                     End If
                 Loop While Not (success = 1 Or errorAttempts > 10)
@@ -118,7 +119,7 @@ Public Class MessageManagerHelper
         End With
 
 
-    End Sub
+    End Function
     Public Shared Function IsLoadedOnStartup() As Boolean
         Dim startup As Boolean = False
         If Environment.GetCommandLineArgs.Length > 1 Then
@@ -260,9 +261,9 @@ Public Class MessageManagerHelper
 
                                                 If msgSend = False Then
                                                     Dim Message As String = ReplaceWildCards(.Settings.Setting("BOT.MessageManager.sAutoMessage"), Nothing, Nothing, app, Nothing, True)
-                                                    SendTextMessage(smsphone.PhoneNumber, Message, app.Customer)
+                                                    Dim sent As Boolean = SendTextMessage(smsphone.PhoneNumber, Message, app.Customer)
                                                     phoneNumberListMessaged.Add(smsphone.PhoneNumber)
-                                                    CreateUnifiedProductLog(UnifiedProductLog.UnifiedActions.AppointmentReminderSent)
+                                                    If sent Then CreateUnifiedProductLog(UnifiedProductLog.UnifiedActions.AppointmentReminderSent)
                                                 End If
 
                                             End If
@@ -281,12 +282,13 @@ Public Class MessageManagerHelper
                                     If smsphone IsNot Nothing AndAlso smsphone.PhoneNumber <> String.Empty Then
                                         Item.Message = ReplaceWildCards(Item.Message, Customer, Nothing, Nothing, Nothing, True)
                                         If Not String.IsNullOrEmpty(smsphone.PhoneNumber) AndAlso (Len(smsphone.PhoneNumber) = 10 And IsNumeric(smsphone.PhoneNumber)) AndAlso Not IsOptedOut(smsphone) Then
-                                            SendTextMessage(smsphone.PhoneNumber, Item.Message, Customer)
+                                            If Not SendTextMessage(smsphone.PhoneNumber, Item.Message, Customer) Then Continue For
                                             Item.IsSent = True
                                             ShopManagement.Instance.UpdateTextMessageQueueItem(Item)
                                         End If
                                     End If
-                                    ' Every queue item is either sent or marked deleted. Items
+                                    ' Every queue item is sent, kept for a later run when the
+                                    ' send fails, or marked deleted. Items
                                     ' with no valid SMS phone, or whose phone opted out, are
                                     ' dropped rather than retried the next day.
                                     If Item.IsSent = False Then
@@ -404,7 +406,7 @@ Public Class MessageManagerHelper
 
         ' Query parameters are appended before Format, so {0} to {2} are filled regardless of
         ' which optional parameters were added.
-        url = String.Format(url, ShopManagement.Instance.Settings.Setting("BOT.MessageManager.GoogleUrl"), ShopManagement.Instance.Settings.Setting("BOT.MessageManager.FacebookUrl"), ShopManagement.Instance.GetShop.Phone)
+        url = String.Format(url, HttpHelper.UrlEncode(ShopManagement.Instance.Settings.Setting("BOT.MessageManager.GoogleUrl")), HttpHelper.UrlEncode(ShopManagement.Instance.Settings.Setting("BOT.MessageManager.FacebookUrl")), ShopManagement.Instance.GetShop.Phone)
         Return HttpHelper.UrlShorten(HttpHelper.UrlShorterType.ReveiwMe, url, True)
 
     End Function
@@ -698,8 +700,7 @@ Public Class MessageManagerHelper
                                                         ' stay as literal text in the reply.
                                                         If from <> "5555550100" Then
                                                             msgResponse = ReplaceWildCards(msgResponse, customer, Nothing, Nothing, Nothing, False)
-                                                            SendTextMessage(from, msgResponse, customer)
-                                                            CreateUnifiedProductLog(UnifiedProductLog.UnifiedActions.TextMessageAutoResponder)
+                                                            If SendTextMessage(from, msgResponse, customer) Then CreateUnifiedProductLog(UnifiedProductLog.UnifiedActions.TextMessageAutoResponder)
                                                         End If
                                                     End If
                                                 End If
