@@ -149,6 +149,10 @@ Public Class MessageManagerReviewHelper
     End Sub
 
     Private Sub PopulateQueueBackgroundWorker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            EvdaTo.DebugHelper.WriteLog("Review queue not filled: " & e.Error.Message)
+            Exit Sub
+        End If
         ' The badge is blank for 0 or less, shows the count for 1 to 99, and shows "!" above 99.
         Select Case _QueueCount
             Case Is <= 0
