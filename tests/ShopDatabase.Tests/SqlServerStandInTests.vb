@@ -141,6 +141,16 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub CymeRioExtendedStatsAverageEveryOrderAlike()
+        Dim Today As String = Date.Today.ToString("yyyy-MM-dd")
+        WithCymeRioOrders("'" & Today & " 09:00', 100", "'" & Today & " 08:00', '" & Today & " 08:30', 50",
+                          Sub(Shop)
+                              Vendor(Shop, "BOT_CYMERIO", "INSERT INTO ERCHistory (ERCID, CustomerID, PostedDate, Total) VALUES (" & Id + 2 & ", " & Id & ", '" & Today & " 08:45', 30)")
+                              Assert.Equal(60D, Shop.GetCustomerExtendedStats(New CustomerItem(Id.ToString)).AverageSpent)
+                          End Sub)
+    End Sub
+
+    <Fact>
     Public Sub CustomerSearchIgnoresCase()
         Dim Shop As ShopManagement = StartCymeRio()
         Vendor(Shop, "BOT_CYMERIO", "INSERT INTO Customer (NameFirst, NameLast) VALUES ('ADA', 'DRUM" & Id & "')")
