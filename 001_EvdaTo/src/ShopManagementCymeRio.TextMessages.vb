@@ -375,15 +375,15 @@ Partial Public Class ShopManagementCymeRio
              SET @CustID = {0}
              SELECT * FROM
              (
-					SELECT SUM(TotalSpent) AS TotalSpent, AVG(AverageSpent) AS AverageSpent, SUM(TotalVisits) AS TotalVisits, MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited
+					SELECT SUM(TotalSpent) AS TotalSpent, SUM(TotalSpent) / NULLIF(SUM(SpentCount), 0) AS AverageSpent, SUM(TotalVisits) AS TotalVisits, MIN(FirstVisited) AS FirstVisited, MAX(LastVisited) AS LastVisited
 					FROM (
-						SELECT SUM(Total) AS TotalSpent, AVG(Total) AS AverageSpent, COUNT(ERCID) AS TotalVisits, MIN(CreateDate) AS FirstVisited, MAX(CreateDate) AS LastVisited
+						SELECT SUM(Total) AS TotalSpent, COUNT(Total) AS SpentCount, COUNT(ERCID) AS TotalVisits, MIN(CreateDate) AS FirstVisited, MAX(CreateDate) AS LastVisited
              			FROM ERC
              			WHERE ERC.CustomerID = @CustID  
 
 						UNION ALL
 
-						SELECT SUM(Total) AS TotalSpent, AVG(Total) AS AverageSpent, COUNT(ERCID) AS TotalVisits, MIN(PostedDate) AS FirstVisited, MAX(PostedDate) AS LastVisited
+						SELECT SUM(Total) AS TotalSpent, COUNT(Total) AS SpentCount, COUNT(ERCID) AS TotalVisits, MIN(PostedDate) AS FirstVisited, MAX(PostedDate) AS LastVisited
              			FROM ERCHistory
              			WHERE ERCHistory.CustomerID = @CustID 
 					) s1			
