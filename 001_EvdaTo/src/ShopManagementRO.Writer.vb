@@ -143,9 +143,9 @@ Partial Public Class ShopManagementROWriter
 			sql &= " 		MIN(FirstVisited2) AS FirstVisited, "
 			sql &= " 		MAX(LastVisited2) AS LastVisited, "
 			sql &= " 		SUM(TotalSpent2) AS TotalSpent, "
-			' AverageSpent is the mean of the RO and HRO averages, not weighted by order
-			' count: 1 open order of 100 and 3 posted orders averaging 200 give 150, not 175.
-			sql &= " 		AVG(AverageSpent2) AS AverageSpent, "
+			' AverageSpent is weighted by order: 1 open order of 100 and 3 posted orders
+			' averaging 200 give 175.
+			sql &= " 		IIF(SUM(SpentCount2) = 0, NULL, SUM(TotalSpent2) / SUM(SpentCount2)) AS AverageSpent, "
 			' Visits and spending add open (RO) and posted (HRO) orders together.
 			sql &= " 		SUM(TotalVisits2) AS TotalVisits, "
 			sql &= " 		MIN(NextAppointment2) AS NextAppointment"
@@ -153,7 +153,7 @@ Partial Public Class ShopManagementROWriter
 			sql &= " ("
 			' This row sets the column names and literal types for the whole union; its ID of
 			' -1 keeps it out of the result through the outer WHERE ID = 1.
-			sql &= " 	SELECT TOP 1 -1 AS ID, 0 AS BalanceDue2, CDATE('2000-01-01') AS FirstVisited2, CDATE('2000-01-01') AS LastVisited2, 1.11 AS TotalSpent2, 1.11 AS AverageSpent2, 0 AS TotalVisits2, CDATE('2000-01-01') AS NextAppointment2"
+			sql &= " 	SELECT TOP 1 -1 AS ID, 0 AS BalanceDue2, CDATE('2000-01-01') AS FirstVisited2, CDATE('2000-01-01') AS LastVisited2, 1.11 AS TotalSpent2, 0 AS SpentCount2, 0 AS TotalVisits2, CDATE('2000-01-01') AS NextAppointment2"
 			sql &= " 	FROM CUSTOMER"
 
 			sql &= " 	UNION ALL"
@@ -164,12 +164,12 @@ Partial Public Class ShopManagementROWriter
 			sql &= " 			WHERE CUST_NO = '{0}' AND Appoints.DATE > now()"
 
 			sql &= " 	UNION ALL"
-			sql &= " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), AVG(Total), COUNT(RO_NO), NULL"
+			sql &= " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), COUNT(Total), COUNT(RO_NO), NULL"
 			sql &= " 	FROM RO"
 			sql &= " 	WHERE CUST_NO = '{0}'"
 
 			sql &= " 	UNION ALL"
-			sql &= " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), AVG(Total), COUNT(RO_NO), NULL"
+			sql &= " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), COUNT(Total), COUNT(RO_NO), NULL"
 			sql &= " 	FROM HRO"
 			sql &= " 	WHERE CUST_NO = '{0}'"
 
