@@ -80,32 +80,31 @@ Partial Public Class ShopManagementROWriter
             _SQL += " 		MIN(FirstVisited2) AS FirstVisited, "
             _SQL += " 		MAX(LastVisited2) AS LastVisited, "
             _SQL += " 		SUM(TotalSpent2) AS TotalSpent, "
-            _SQL += " 		AVG(AverageSpent2) AS AverageSpent, "
+            _SQL += " 		IIF(SUM(SpentCount2) = 0, NULL, SUM(TotalSpent2) / SUM(SpentCount2)) AS AverageSpent, "
             _SQL += " 		SUM(TotalVisits2) AS TotalVisits, "
             _SQL += " 		MIN(NextAppointment2) AS NextAppointment"
             _SQL += " FROM"
             _SQL += " ("
             ' This seed row gives the union its column names and value kinds, such as dates
             ' and the 1.11 decimal. Its ID of -1 drops it in the outer WHERE.
-            _SQL += " 	SELECT TOP 1 -1 AS ID, 0 AS BalanceDue2, CDATE('2000-01-01') AS FirstVisited2, CDATE('2000-01-01') AS LastVisited2, 1.11 AS TotalSpent2, 1.11 AS AverageSpent2, 0 AS TotalVisits2, CDATE('2000-01-01') AS NextAppointment2"
+            _SQL += " 	SELECT TOP 1 -1 AS ID, 0 AS BalanceDue2, CDATE('2000-01-01') AS FirstVisited2, CDATE('2000-01-01') AS LastVisited2, 1.11 AS TotalSpent2, 0 AS SpentCount2, 0 AS TotalVisits2, CDATE('2000-01-01') AS NextAppointment2"
             _SQL += " 	FROM CUSTOMER"
             _SQL += " 	UNION ALL"
             ' Each branch below is an aggregate with no GROUP BY, so it yields exactly one row
-            ' even when nothing matches. The outer MIN, MAX, SUM and AVG skip the NULLs of the
+            ' even when nothing matches. The outer MIN, MAX and SUM skip the NULLs of the
             ' other branches.
             _SQL += " 	SELECT 1, NULL, NULL, NULL, NULL, NULL, NULL, MIN(Appoints.DATE)"
             _SQL += " 			FROM Appoints"
             _SQL += " 			WHERE CUST_NO = '{0}' AND Appoints.DATE > now()"
             _SQL += " 	UNION ALL"
             ' RO and HRO are summed together: 2 RO rows plus 3 HRO rows give TotalVisits 5.
-            _SQL += " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), AVG(Total), COUNT(RO_NO), NULL"
+            _SQL += " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), COUNT(Total), COUNT(RO_NO), NULL"
             _SQL += " 	FROM RO"
             _SQL += " 	WHERE CUST_NO = '{0}'"
             _SQL += " 	UNION ALL"
-            ' AverageSpent is the plain mean of the two branch averages. With an RO average of
-            ' 100 over 1 order and an HRO average of 300 over 3 orders, the result is 200, not
-            ' 250.
-            _SQL += " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), AVG(Total), COUNT(RO_NO), NULL"
+            ' AverageSpent is weighted by order: with an RO average of 100 over 1 order and an
+            ' HRO average of 300 over 3 orders, the result is 250.
+            _SQL += " 	SELECT 1, NULL, MIN(RODATE), MAX(RODATE), SUM(Total), COUNT(Total), COUNT(RO_NO), NULL"
             _SQL += " 	FROM HRO"
             _SQL += " 	WHERE CUST_NO = '{0}'"
             _SQL += " 	UNION ALL"
