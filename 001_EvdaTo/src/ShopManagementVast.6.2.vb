@@ -113,7 +113,9 @@ Partial Public Class ShopManagementVast
             Dim Row As DataRow = ReturnData.Rows(0)
             Inspection.MPIID = MPIID
             ' Each related item comes from its own lookup, so one header costs several queries.
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            If Not IsDBNull(Row("RepairOrderID")) Then
+                Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            End If
             Inspection.Customer = GetCustomer(New CustomerItem(Row("CustID")))
             Inspection.Vehicle = GetVehicle(New VehicleItem(Row("VehicleID")))
             ' When TechnicianID is NULL, Technician stays unset.
