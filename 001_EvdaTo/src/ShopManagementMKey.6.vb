@@ -185,7 +185,7 @@ Partial Public Class ShopManagementMKey
         If IT.Rows.Count = 1 Then
             Dim Row As DataRow = IT.Rows(0)
             I.MPIID = MPIID
-            I.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
+            If Not IsDBNull(Row.Item("RepairOrderID")) Then I.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
             I.Customer = GetCustomer(New CustomerItem(Row.Item("CustID")))
             I.Vehicle = GetVehicle(New VehicleItem(Row.Item("VehicleID")))
             ' The technician is optional, and Technician stays unset when TechnicianID is null.
