@@ -433,7 +433,7 @@ Partial Public Class ShopManagementMaxxTraxx
                 .MPIID = MPIID
                 ' Each of these lookups runs its own query, so one header costs several round
                 ' trips.
-                .WorkOrder = GetWorkOrder(New WorkOrderItem(dr("RepairOrderID")))
+                If Not IsDBNull(dr("RepairOrderID")) Then .WorkOrder = GetWorkOrder(New WorkOrderItem(dr("RepairOrderID")))
                 .Customer = GetCustomer(New CustomerItem(dr("CustID")))
                 .Vehicle = GetVehicle(New VehicleItem(dr("VehicleID")))
                 ' A NULL technician leaves Technician unset instead of looking up an employee.
