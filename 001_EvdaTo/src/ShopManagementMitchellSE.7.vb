@@ -61,7 +61,7 @@ Partial Public Class ShopManagementMitchellSE
         If dt.Rows.Count = 1 Then
             Dim dr As DataRow = dt.Rows(0)
             item.MPIID = MPIID
-            item.WorkOrder = GetWorkOrder(New WorkOrderItem(dr("RepairOrderID")))
+            If Not IsDBNull(dr("RepairOrderID")) Then item.WorkOrder = GetWorkOrder(New WorkOrderItem(dr("RepairOrderID")))
             item.Customer = GetCustomer(New CustomerItem(dr("CustID")))
             item.Vehicle = GetVehicle(New VehicleItem(dr("VehicleID")))
             ' Technician stays Nothing when no technician is assigned.
