@@ -169,7 +169,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
             Inspection.MPIID = MPIID
             ' Each of these calls runs its own lookup for the related record.
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(DR("RepairOrderID")))
+            If IsDBNull(DR("RepairOrderID")) = False Then Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(DR("RepairOrderID")))
             Inspection.Customer = GetCustomer(New CustomerItem(DR("CustID")))
             Inspection.Vehicle = GetVehicle(New VehicleItem(DR("VehicleID")))
             If IsDBNull(DR("TechnicianID")) = False Then Inspection.Technician = GetEmployee(New EmployeeItem(DR("TechnicianID")))
