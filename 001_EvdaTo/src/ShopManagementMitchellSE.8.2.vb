@@ -21,7 +21,7 @@ Partial Public Class ShopManagementMitchellSE
         If dt.Rows.Count = 1 Then
             Dim Row = dt.Rows(0)
             Inspection.MPIID = MPIID
-            Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
+            If Not IsDBNull(Row("RepairOrderID")) Then Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row("RepairOrderID")))
             Inspection.Customer = GetCustomer(New CustomerItem(Row("CustID")))
             Inspection.Vehicle = GetVehicle(New VehicleItem(Row("VehicleID")))
 
