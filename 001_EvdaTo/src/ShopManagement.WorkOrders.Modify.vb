@@ -157,7 +157,7 @@ Partial Public Class ShopManagementMKey
 		If dt.Rows.Count = 1 Then
 			With dt.Rows(0)
 				Inspection.MPIID = MPIID
-				Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(.Item("RepairOrderID")))
+				If Not IsDBNull(.Item("RepairOrderID")) Then Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(.Item("RepairOrderID")))
 				Inspection.Customer = GetCustomer(New CustomerItem(.Item("CustID")))
 				Inspection.Vehicle = GetVehicle(New VehicleItem(.Item("VehicleID")))
 				If Not IsDBNull(.Item("TechnicianID")) Then
