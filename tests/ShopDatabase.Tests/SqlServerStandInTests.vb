@@ -241,6 +241,26 @@ Public Class SqlServerStandInTests
     End Sub
 
     <Fact>
+    Public Sub VastQueuesOneReviewRequestForACustomerWithTwoInvoices()
+        Dim Location As String = (Id Mod 9000 + 1000).ToString
+        Dim Shop As ShopManagement = Start("Vast", "BOT_VAST", Location)
+        Tables(Shop, "BOT_VAST", "HISTHDR (CUSTOMER_NUMBER nvarchar(10), FIRST_NAME nvarchar(20), LAST_NAME nvarchar(20), COMPANY nvarchar(10), PHONE_QUOTE bit, QUICK_QUOTE bit, INVOICE_DATE datetime)")
+        Dim Invoice As String = "('" & Id & "', 'ADA', 'BRAKE', '" & Location & "', 0, 0, '" & Date.Today.AddDays(-1).ToString("yyyy-MM-dd") & "')"
+        Vendor(Shop, "BOT_VAST", "INSERT INTO HISTHDR (CUSTOMER_NUMBER, FIRST_NAME, LAST_NAME, COMPANY, PHONE_QUOTE, QUICK_QUOTE, INVOICE_DATE) VALUES " & Invoice & ", " & Invoice)
+        Shop.InsertTextMessageQueueReviewRequests()
+        Assert.Equal("ADA BRAKE", Assert.Single(Shop.GetTextMessageQueueItems().Where(Function(q) q.Customer.CustomerID = Id.ToString)).ContactName)
+    End Sub
+
+    <Fact>
+    Public Sub VastSavesTheReviewSummaryAndThenUpdatesIt()
+        Dim Shop As ShopManagement = Start("Vast", "BOT_VAST", "0" & (Id Mod 900 + 100))
+        For Each Total As Integer In {3, 4}
+            Shop.InsertOrUpdateReviewSummary(New ReviewItem With {.Source = ReviewItem.ReviewSource.Google, .AverageRating = 4.5D, .TotalRatings = Total})
+        Next
+        Assert.Equal(4, Assert.Single(Shop.GetReviews()).TotalRatings)
+    End Sub
+
+    <Fact>
     Public Sub MitchellSEPhoneCallsCoverTheWholeLastDay()
         Dim Shop As ShopManagement = Start("Mitchell/ShopKey TeamWorks SE", "BOT_M1SK")
         Dim Day As Date = New Date(2001, 1, 1).AddDays(Id Mod 3000)
