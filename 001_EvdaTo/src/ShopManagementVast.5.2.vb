@@ -155,11 +155,11 @@ Partial Public Class ShopManagementVast
 		' The LEFT JOIN gives one row per canned item, or a single row with CannedItemType -1 and
 		' empty texts when a point has none. A point with three canned items fills three rows.
 		SqlString &= <![CDATA[                                        dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN]]>.Value
-		SqlString &= <![CDATA[                                        dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN]]>.Value
+		SqlString &= <![CDATA[                                        dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID AND ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0 LEFT OUTER JOIN]]>.Value
 		SqlString &= <![CDATA[                                        dbo.Class ON dbo.BOT_MPI_Point.CategoryID = Class.Class]]>.Value
-		' ISNULL on the canned item's IsDeleted keeps points with no canned items while dropping
-		' deleted canned items.
-		SqlString &= <![CDATA[               WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}]]>.Value
+		' Deleted canned items are left out in the join above, so a point whose canned items are
+		' all deleted still gives its single row, as a point with none does.
+		SqlString &= <![CDATA[               WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}]]>.Value
 		' Rows follow group sequence, then point sequence within each group.
 		SqlString &= <![CDATA[               ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo ]]>.Value
 
