@@ -231,8 +231,8 @@ Partial Public Class ShopManagementMKey
         ' Returns one row per group point per canned item, ordered by group and then point
         ' sequence. A point with three canned items appears three times. A point with none
         ' appears once, with CannedItemType -1 and an empty title and text. The deleted-item
-        ' test sits in WHERE, so a point whose canned items are all deleted drops out rather
-        ' than appearing with -1. The shop phone is repeated on every row.
+        ' test sits in the join, so a point whose canned items are all deleted appears so too.
+        ' The shop phone is repeated on every row.
         Dim sql As String = " DECLARE @ShopPhone NVARCHAR(200) SET @ShopPhone = '{0}' SELECT        @ShopPhone AS ShopPhone, dbo.BOT_MPI_Header.ReportTitle, dbo.BOT_MPI_Group.GroupName, dbo.BOT_MPI_Point.Description, dbo.BOT_MPI_Point.MonthInterval, dbo.BOT_MPI_Point.MileInterval, " & _
             "                          ISNULL(dbo.LineClass.LongDescr, '') AS Category, " & _
             " 						 ISNULL(dbo.BOT_MPI_PointCannedItem.CannedItemType, -1) AS CannedItemType, ISNULL(dbo.BOT_MPI_PointCannedItem.Title, '') AS Title, " & _
@@ -242,9 +242,9 @@ Partial Public Class ShopManagementMKey
                      "                          dbo.BOT_MPI_Group ON dbo.BOT_MPI_Header.MPIHeaderID = dbo.BOT_MPI_Group.MPIHeaderID INNER JOIN" & _
                      "                          dbo.BOT_MPI_GroupPoint ON dbo.BOT_MPI_Group.MPIGroupID = dbo.BOT_MPI_GroupPoint.MPIGroupID INNER JOIN" & _
                      "                          dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN" & _
-                     "                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN" & _
+                     "                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID AND ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0 LEFT OUTER JOIN" & _
                      "                          dbo.LineClass ON dbo.BOT_MPI_Point.CategoryID = dbo.LineClass.ID" & _
-                     " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_Point.IsDeleted, 0) = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'" & _
+                     " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_Point.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'" & _
         " ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
         ' {0} is the shop phone from GetShop and {1} is the template header ID.
