@@ -246,12 +246,12 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "                          dbo.BOT_MPI_Group ON dbo.BOT_MPI_Header.MPIHeaderID = dbo.BOT_MPI_Group.MPIHeaderID INNER JOIN"
         sqlQuery &= "                          dbo.BOT_MPI_GroupPoint ON dbo.BOT_MPI_Group.MPIGroupID = dbo.BOT_MPI_GroupPoint.MPIGroupID INNER JOIN"
         sqlQuery &= "                          dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN"
-        sqlQuery &= "                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN"
+        sqlQuery &= "                          dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID AND ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0 LEFT OUTER JOIN"
         sqlQuery &= "                          dbo.LineClass ON dbo.BOT_MPI_Point.CategoryID = dbo.LineClass.ID"
-        ' The ISNULL on the canned item's IsDeleted keeps points that have no canned items, since
-        ' the left join gives those rows NULL there. Placeholder {0} is the shop phone and {1} is
-        ' the header ID.
-        sqlQuery &= " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (dbo.BOT_MPI_Point.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}"
+        ' Deleted canned items are left out in the join above, so a point whose canned items are
+        ' all deleted still gives one row. Placeholder {0} is the shop phone and {1} is the header
+        ' ID.
+        sqlQuery &= " WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (dbo.BOT_MPI_Point.IsDeleted = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = {1}"
         ' Rows come out in the same group-then-point order used by the template editor.
         sqlQuery &= " ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
