@@ -182,10 +182,10 @@ Partial Public Class ShopManagementROWriter
         SQL &= " 					IIF(BOT_MPI_PointCannedItem.Description IS NULL, '', BOT_MPI_PointCannedItem.Description) AS CannedItemDescription, "
         SQL &= " 					IIF(BOT_MPI_PointCannedItem.IsDefaultYellow IS NULL, False, BOT_MPI_PointCannedItem.IsDefaultYellow) AS IsDefaultYellow, "
         SQL &= " 					IIF(BOT_MPI_PointCannedItem.IsDefaultRed IS NULL, False, BOT_MPI_PointCannedItem.IsDefaultRed) AS IsDefaultRed	"
-        SQL &= " FROM Catagory RIGHT JOIN (BOT_MPI_PointCannedItem RIGHT JOIN (BOT_MPI_Point INNER JOIN (BOT_MPI_GroupPoint INNER JOIN (BOT_MPI_Group INNER JOIN BOT_MPI_Header ON BOT_MPI_Group.MPIHeaderID = BOT_MPI_Header.MPIHeaderID) ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID) ON BOT_MPI_Point.MPIPointID = BOT_MPI_GroupPoint.MPIPointID) ON BOT_MPI_PointCannedItem.MPIPointID = BOT_MPI_Point.MPIPointID) ON Catagory.CATAGORY = BOT_MPI_Point.CategoryID"
-        ' Points with no canned items come out of the outer join with a null IsDeleted. Treating
-        ' null as 0 keeps those points instead of filtering them out.
-        SQL &= " WHERE        (BOT_MPI_Group.IsDeleted = 0)  AND IIF ( BOT_MPI_PointCannedItem.IsDeleted IS NULL, 0,BOT_MPI_PointCannedItem.IsDeleted ) = 0 AND BOT_MPI_Header.MPIHeaderID = {1} "
+        SQL &= " FROM Catagory RIGHT JOIN (BOT_MPI_PointCannedItem RIGHT JOIN (BOT_MPI_Point INNER JOIN (BOT_MPI_GroupPoint INNER JOIN (BOT_MPI_Group INNER JOIN BOT_MPI_Header ON BOT_MPI_Group.MPIHeaderID = BOT_MPI_Header.MPIHeaderID) ON BOT_MPI_GroupPoint.MPIGroupID = BOT_MPI_Group.MPIGroupID) ON BOT_MPI_Point.MPIPointID = BOT_MPI_GroupPoint.MPIPointID) ON (BOT_MPI_PointCannedItem.MPIPointID = BOT_MPI_Point.MPIPointID AND BOT_MPI_PointCannedItem.IsDeleted = 0)) ON Catagory.CATAGORY = BOT_MPI_Point.CategoryID"
+        ' Deleted canned items are left out in the join above, so a point whose canned items are
+        ' all deleted still comes through, as a point with none does.
+        SQL &= " WHERE        (BOT_MPI_Group.IsDeleted = 0) AND BOT_MPI_Header.MPIHeaderID = {1} "
         SQL &= " ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_GroupPoint.SequenceNo "
 
         ' The shop phone is repeated as a constant column on every row. CInt throws on a
