@@ -458,11 +458,11 @@ Partial Public Class ShopManagementROWriterSQL
         SQL += "                                                dbo.BOT_MPI_Group ON dbo.BOT_MPI_Header.MPIHeaderID = dbo.BOT_MPI_Group.MPIHeaderID INNER JOIN"
         SQL += "                                                dbo.BOT_MPI_GroupPoint ON dbo.BOT_MPI_Group.MPIGroupID = dbo.BOT_MPI_GroupPoint.MPIGroupID INNER JOIN"
         SQL += "                                                dbo.BOT_MPI_Point ON dbo.BOT_MPI_GroupPoint.MPIPointID = dbo.BOT_MPI_Point.MPIPointID LEFT OUTER JOIN"
-        SQL += "                                                dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID LEFT OUTER JOIN"
+        SQL += "                                                dbo.BOT_MPI_PointCannedItem ON dbo.BOT_MPI_Point.MPIPointID = dbo.BOT_MPI_PointCannedItem.MPIPointID AND ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0 LEFT OUTER JOIN"
         SQL += "                                                dbo.Catagory ON dbo.BOT_MPI_Point.CategoryID = dbo.Catagory.CATAGORY"
-        ' ISNULL lets points with no canned item through while still filtering out deleted canned
-        ' items.
-        SQL += "                       WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(dbo.BOT_MPI_PointCannedItem.IsDeleted, 0) = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'"
+        ' Deleted canned items are left out in the join above, so a point whose canned items are
+        ' all deleted still comes through.
+        SQL += "                       WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'"
         SQL += "                       ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
 
         Return _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(GetShop().Phone), Parameter(MPIHeaderID)))
