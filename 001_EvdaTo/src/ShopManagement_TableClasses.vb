@@ -258,10 +258,13 @@ Public Class CustomerItem
 
     ''' <summary>
     ''' Returns the record loaded by ShopManagement rather than filling this instance, which
-    ''' stays unchanged. GetCustomer must not return Nothing, or the next line throws.
+    ''' stays unchanged, or Nothing when the customer is not found.
     ''' </summary>
     Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
         Dim Output As CustomerItem = ShopManagement.Instance.GetCustomer(Me)
+        If Output Is Nothing Then
+            Return Nothing
+        End If
         Output.Phones = ShopManagement.Instance.GetCustomerPhones(Me)
         If (Not (Output.Phones Is Nothing)) Then
             ' Each phone's Customer link is cleared so that serializing the result does not

@@ -111,6 +111,22 @@ Public Class JoinTests
     End Sub
 
     <Fact>
+    Public Sub WorkOrderWhoseCustomerAndVehicleAreGoneStillFillsForTheUpload()
+        Dim database As DatabaseConnectionManager = Shop().DatabaseConnection
+        CymeRioTables.Create(database)
+        database.Execute(NewCommand("DELETE FROM dbo.Customer WHERE CustomerID = ?; DELETE FROM dbo.Vehicle WHERE VehicleID = ?; DELETE FROM dbo.ERC WHERE ERCID = ?; " &
+            "INSERT INTO dbo.ERC (ERCID, RONumber, CustomerID, VehicleID, ERCType) VALUES (?, ?, ?, ?, ?)", 987654, 987654, 6002, 6002, "6002", 987654, 987654, 86))
+        Try
+            Dim order As WorkOrderItem = (New WorkOrderItem With {.WorkOrderID = "6002"}).Clone(True)    ' as the sync fills it
+            Assert.Equal("6002", order.WorkOrderNumber)
+            Assert.Null(order.Customer)
+            Assert.Null(order.Vehicle)
+        Finally
+            database.Execute(NewCommand("DELETE FROM dbo.ERC WHERE ERCID = ?", 6002))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RewardsTransactionEarnsPoints()
         Dim rewards As New BayIQHelper("user@shop.example", "secret", "1")
         Assert.True(rewards.RegisterCustomer(New BayIQHelper.CustomerData With {.customer = New BayIQHelper.Customer With {.first_name = "Ann", .phone = "5550003333"}}).IsSuccess)
