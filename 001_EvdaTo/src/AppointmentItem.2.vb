@@ -134,18 +134,18 @@ Public Class AppointmentItem
 
     ''' <summary>
     ''' Changes and returns this same instance rather than a copy. Linked customer and vehicle are
-    ''' replaced with the records fetched from ShopManagement.
+    ''' replaced with the records fetched from ShopManagement, or with Nothing when not found.
     ''' </summary>
     Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
         Dim Appointment As AppointmentItem = Me
 
         With Appointment
             If Customer IsNot Nothing Then
-                .Customer = CType(ShopManagement.Instance.GetCustomer(Customer).PopulateData(), CustomerItem)
+                .Customer = CType(ShopManagement.Instance.GetCustomer(Customer)?.PopulateData(), CustomerItem)
             End If
 
             If Vehicle IsNot Nothing Then
-                .Vehicle = CType(ShopManagement.Instance.GetVehicle(Vehicle).PopulateData(), VehicleItem)
+                .Vehicle = CType(ShopManagement.Instance.GetVehicle(Vehicle)?.PopulateData(), VehicleItem)
             End If
         End With
 
