@@ -25,6 +25,7 @@ Public Class frmUpdate
 
         'Create the webclient
         Dim wcClient As New WebClient()
+        Dim bStarted As Boolean = False
 
         Try
             'Set current step as DownloadingUpdates
@@ -45,11 +46,18 @@ Public Class frmUpdate
 
             'Run the updated program
             StartProgram()
+            bStarted = True
 
             'Delete the old archive
             Kill(AppPath & sFileName)
         Catch ex As Exception
-            'Don't do anything
+            'Run the installed program if the updated one was not started
+            If Not bStarted Then
+                Try
+                    StartProgram()
+                Catch
+                End Try
+            End If
         End Try
 
         'Set current step as Ready

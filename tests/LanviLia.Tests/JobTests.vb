@@ -42,6 +42,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub FailedUpdateStartsTheOldProgram()
+        RunJob("btnYes", True)
+        Assert.Equal("messaging.exe /startup", WaitForStart())
+        Assert.Contains("<messaging>4</messaging>", File.ReadAllText(AppFolder & "version.xml"))
+        Assert.Equal("Ready", File.ReadAllText(AppFolder & "log.txt"))
+    End Sub
+
+    <Fact>
     Public Sub ProgramNotInFolderShowsLicenceMessage()
         Dim caption As String = Nothing
         Dim closer As New Windows.Forms.Timer With {.Interval = 200}
@@ -98,7 +106,7 @@ Public Class JobTests
         File.WriteAllText(Path.Combine(updateFolder, "version.xml"), "<version><messaging>4</messaging></version>")
         File.Copy(AppFolder & "LaunchedProgram.exe", Path.Combine(package, "messaging.exe"))
         File.WriteAllText(Path.Combine(package, "messaging-5.txt"), "5")
-        Call New FastZip().CreateZip(Path.Combine(updateFolder, "messaging.zip"), package, False, "")
+        If job <> NameOf(FailedUpdateStartsTheOldProgram) Then Call New FastZip().CreateZip(Path.Combine(updateFolder, "messaging.zip"), package, False, "")
         If versionsKnown Then
             File.Copy(Path.Combine(updateFolder, "update.xml"), AppFolder & "update.xml")
             File.Copy(Path.Combine(updateFolder, "version.xml"), AppFolder & "version.xml")
