@@ -21,8 +21,8 @@ Public Class TeamChatNotifyForm
     Private _StartingYPosition As Integer = 0
     Private _Direction As Integer = 1
     Private Sub Me_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim _X As Integer = Windows.Forms.Screen.PrimaryScreen.WorkingArea.Size.Width - Me.Width
-        Dim _Y As Integer = Windows.Forms.Screen.PrimaryScreen.WorkingArea.Size.Height - Me.Height
+        Dim _X As Integer = Windows.Forms.Screen.PrimaryScreen.WorkingArea.Right - Me.Width
+        Dim _Y As Integer = Windows.Forms.Screen.PrimaryScreen.WorkingArea.Bottom - Me.Height
         Me.Location = New Point(_X, _Y)
         MessageCountLabel.Text = NewMessageList.Count
         _StartingYPosition = MessageCountLabel.Location.Y
