@@ -67,10 +67,10 @@ Public Class StatusTrackerHelper
                     Next
                     If AlreadyChecked = False Then
                         Dim FinalMessage As String = MessageManagerHelper.ReplaceWildCards(Message, Workorder.Customer, Workorder.Vehicle, Nothing, Workorder, True)
-                        MessageManagerHelper.SendTextMessage(CustomerPhoneNumber.PhoneNumber, FinalMessage, Workorder.Customer)
+                        Dim Sent As Boolean = MessageManagerHelper.SendTextMessage(CustomerPhoneNumber.PhoneNumber, FinalMessage, Workorder.Customer)
                         ' The log entry is written once for each text sent.
                         CheckedNumbers.Add(CustomerPhoneNumber.PhoneNumber)
-                        MessageManagerHelper.CreateUnifiedProductLog(EvdaTo.UnifiedProductLog.UnifiedActions.StatusTrackerSent, Nothing)
+                        If Sent Then MessageManagerHelper.CreateUnifiedProductLog(EvdaTo.UnifiedProductLog.UnifiedActions.StatusTrackerSent, Nothing)
                     End If
                 End If
             End If
