@@ -28,6 +28,13 @@ Public MustInherit Class WebStandInTest
             Return _Web.State.Requests.Where(Function(r) r.ToLower.Contains("request=" & Type)).Count
         End SyncLock
     End Function
+
+    ''' <summary>The long URL that a link from a stand-in shortener stands for.</summary>
+    Protected Function LongUrl(ShortLink As String) As String
+        SyncLock _Web.State.ShortUrls
+            Return _Web.State.ShortUrls(ShortLink.Substring(ShortLink.LastIndexOf("/"c) + 1))
+        End SyncLock
+    End Function
 End Class
 
 ''' <summary>

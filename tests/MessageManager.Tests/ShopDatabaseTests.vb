@@ -110,6 +110,15 @@ Public Class ShopDatabaseTests
         Assert.Equal("Hi Ada, your vehicle is ready. Reply C to confirm STOP to stop [ReviewLink]", Text)
     End Sub
 
+    ' --- Review requests: a review page address with its own query reaches the redirect page whole ---
+    <Fact>
+    Public Sub GetReviewShortLink_PassesGoogleUrlWhole()
+        Dim GoogleUrl As String = "https://g.page/r/CaBc123/review?hl=en&authuser=0"
+        Shop.Settings.Setting("BOT.MessageManager.GoogleUrl") = GoogleUrl
+        Dim Query = New Uri(LongUrl(MessageManagerHelper.GetReviewShortLink(Nothing, False))).Query.TrimStart("?"c).Split("&"c).Select(Function(p) p.Split(New Char() {"="c}, 2))
+        Assert.Equal(GoogleUrl, HttpHelper.UrlDecode(Query.Single(Function(p) p(0) = "googleurl")(1)))
+    End Sub
+
     <Fact>
     Public Sub IsOptedOut_LastStopOrStartDecides()
         Dim Number As String = "555" & New Random().Next(1000000, 9999999)
