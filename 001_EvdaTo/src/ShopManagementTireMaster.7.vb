@@ -110,7 +110,7 @@ Partial Public Class ShopManagementTireMaster
             ' yields exactly one row, all NULL when there are no invoices. The outer query folds
             ' those two rows together, and the cross join with the appointment subquery keeps the
             ' result at one row. If any amount column is NULL in an invoice, the sum for that
-            ' invoice is NULL, and SUM and AVG skip it. AverageSpent is the total spent divided by
+            ' invoice is NULL, and SUM and COUNT skip it. AverageSpent is the total spent divided by
             ' the number of invoices with a non-NULL sum across both tables. For example, with one
             ' H invoice of 100 and three W invoices of 20, it gives 160 / 4 = 40.
             Dim sql As String = "
@@ -130,7 +130,6 @@ Partial Public Class ShopManagementTireMaster
 						SELECT MIN(INVDATE) AS FirstVisited, 
 							MAX(INVDATE) AS LastVisited, 
 							SUM(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS TotalSpent, 
-							AVG(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS AverageSpent, 
 							COUNT(HINVOICE.TAX+ HINVOICE.NOTAXABLE+ HINVOICE.TAXABLE+ HINVOICE.LABTAX+ HINVOICE.LNOTAXABLE+ HINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM HINVOICE
@@ -141,7 +140,6 @@ Partial Public Class ShopManagementTireMaster
 						SELECT MIN(INVDATE) AS FirstVisited, 
 							MAX(INVDATE) AS LastVisited, 
 							SUM(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS TotalSpent, 
-							AVG(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS AverageSpent, 
 							COUNT(WINVOICE.TAX+ WINVOICE.NOTAXABLE+ WINVOICE.TAXABLE+ WINVOICE.LABTAX+ WINVOICE.LNOTAXABLE+ WINVOICE.LTAXABLE) AS SpentCount, 
 							COUNT(CUCD) AS TotalVisits
 						FROM WINVOICE
