@@ -203,7 +203,6 @@ Module modMenu
         reader.WhitespaceHandling = WhitespaceHandling.None
         reader.ReadToFollowing(sNode)
         nNewVersion = reader.ReadElementContentAsString
-        reader.Close()
       End Using
 
       'setup the document from the update url to find the value
@@ -242,7 +241,6 @@ Module modMenu
         reader1.WhitespaceHandling = WhitespaceHandling.None
         reader1.ReadToFollowing(sNode)
         nNewVersion = reader1.ReadElementContentAsString
-        reader1.Close()
       End Using
 
       'get current version number
@@ -251,7 +249,6 @@ Module modMenu
         reader2.WhitespaceHandling = WhitespaceHandling.None
         reader2.ReadToFollowing(sNode)
         nCurrentVersion = reader2.ReadElementContentAsString
-        reader2.Close()
       End Using
 
       frmUpdate.NewVersion = (nNewVersion)

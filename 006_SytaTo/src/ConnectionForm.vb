@@ -46,9 +46,6 @@ Public Class ConnectionForm
 
             Next
 
-            ' close without saving...
-            registeredKey.Close()
-
         Catch
         Finally
             If registeredKey IsNot Nothing Then registeredKey.Close()

@@ -129,7 +129,6 @@ Public Class SqlControl
             If result = DialogResult.OK Then
                 Using file As New StreamWriter(sfd.FileName)
                     file.Write(DatatableToCSV(dt))
-                    file.Close()
                 End Using
             End If
         Catch ex As Exception
