@@ -115,8 +115,8 @@ Public Class ShopDatabaseTests
     Public Sub GetReviewShortLink_PassesGoogleUrlWhole()
         Dim GoogleUrl As String = "https://g.page/r/CaBc123/review?hl=en&authuser=0"
         Shop.Settings.Setting("BOT.MessageManager.GoogleUrl") = GoogleUrl
-        Dim Query = New Uri(LongUrl(MessageManagerHelper.GetReviewShortLink(Nothing, False))).Query.TrimStart("?"c).Split("&"c).Select(Function(p) p.Split(New Char() {"="c}, 2))
-        Assert.Equal(GoogleUrl, HttpHelper.UrlDecode(Query.Single(Function(p) p(0) = "googleurl")(1)))
+        Dim Query = System.Web.HttpUtility.ParseQueryString(New Uri(LongUrl(MessageManagerHelper.GetReviewShortLink(Nothing, False))).Query)
+        Assert.Equal(GoogleUrl, Query("googleurl"))
     End Sub
 
     <Fact>
