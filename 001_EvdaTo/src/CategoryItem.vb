@@ -1,75 +1,100 @@
+#Region "Imports"
+
+
+#End Region
+
 ''' <summary>
-''' Category entry in service history. CategoryID is its service history ID.
+''' Job category in service history. CategoryID doubles as the service-history ID.
 ''' </summary>
-<Serializable>
+<Serializable()> _
 Public Class CategoryItem
-    Implements IServiceHistory
+   Implements IServiceHistory
 
-    Property CategoryID As String
-    Property Category As String
+#Region " Public Properties "
+   Public Property CategoryID() As String
+   Public Property Category() As String
+#End Region
 
-    Sub New()
+    Public Sub New()
         CategoryID = String.Empty
         Category = String.Empty
     End Sub
+
     ''' <summary>
-    ''' Key becomes CategoryID and Value becomes Category. A default pair leaves both Nothing,
-    ''' replacing the empty defaults.
+    ''' The key becomes CategoryID and the value becomes the name. This mirrors toKeyValuePair, so a
+    ''' round trip keeps both.
     ''' </summary>
-    Sub New(CategoryKeyValuePair As KeyValuePair(Of String, String))
+    Public Sub New(ByVal CategoryKeyValuePair As KeyValuePair(Of String, String))
         CategoryID = String.Empty
         Category = String.Empty
         CategoryID = CategoryKeyValuePair.Key
         Category = CategoryKeyValuePair.Value
     End Sub
-    Public ReadOnly Property ServiceHistoryObjectType() As ShopManagement.ServiceHistoryObjectType Implements IServiceHistory.ServiceHistoryObjectType
+
+
+#Region "IServiceHistory"
+    Public ReadOnly Property ServiceHistoryObjectType As ShopManagement.ServiceHistoryObjectType Implements IServiceHistory.ServiceHistoryObjectType
         Get
             Return ShopManagement.ServiceHistoryObjectType.Category
         End Get
     End Property
+
     Public Function GetServiceHistoryId() As String Implements IServiceHistory.GetServiceHistoryId
-        Return Me.CategoryID
+        Return CategoryID
     End Function
-    Public Sub SetServiceHistoryId(Id As String) Implements IServiceHistory.SetServiceHistoryId
-        Me.CategoryID = Id
+
+    Public Sub SetServiceHistoryId(ByVal Id As String) Implements IServiceHistory.SetServiceHistoryId
+        CategoryID = Id
     End Sub
+
     ''' <summary>
-    ''' Same type and ID counts as equal even if the Category text differs. DetailEquals compares
-    ''' the full serialized content.
+    ''' Equal only when the runtime type is the same and CategoryID matches. The name is not
+    ''' compared.
     ''' </summary>
-    Public Overrides Function Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
-        If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
+    Public Overrides Function Equals(ByVal ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
+        If ServiceHistoryItem Is Nothing OrElse Me.GetType IsNot ServiceHistoryItem.GetType Then
             Return False
         End If
-        Return ServiceHistoryItem.GetServiceHistoryId = Me.GetServiceHistoryId
+
+        Return ServiceHistoryItem.GetServiceHistoryId() = Me.GetServiceHistoryId
     End Function
-    Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
-        If ServiceHistoryItem Is Nothing OrElse Not Me.[GetType]() Is ServiceHistoryItem.[GetType]() Then
+
+    ''' <summary>
+    ''' Compares the JSON text, so the name must match as well as the ID.
+    ''' </summary>
+    Public Function DetailEquals(ByVal ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
+        If ServiceHistoryItem Is Nothing OrElse Me.GetType IsNot ServiceHistoryItem.GetType Then
             Return False
         End If
+
         Return JsonHelper.Serialize(ServiceHistoryItem) = JsonHelper.Serialize(Me)
     End Function
+
     ''' <summary>
-    ''' Has no nested objects to load, so it returns itself.
+    ''' A category has no linked records to fetch, so it returns itself.
     ''' </summary>
-    Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
+    Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
         Return Me
     End Function
+
     ''' <summary>
-    ''' Never reports a problem; the result is always an empty string.
+    ''' There are no rules, so every category passes with an empty message.
     ''' </summary>
-    Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ValidationMessage As String = String.Empty
-        Return ValidationMessage.Trim
+    Public Function IsValid(ByVal IsPartner As Boolean) As String Implements IServiceHistory.IsValid
+        Dim Msg As String = String.Empty
+
+        Return Msg.Trim()
     End Function
-    Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
+
+    Public Function Clone(ByVal IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
         Return ServiceHistoryUtilities.CloneServiceHistory(Of CategoryItem)(Me, IsPopulated)
     End Function
-    ''' <summary>
-    ''' Uses the same mapping as the pair constructor, so a pair round-trips.
-    ''' </summary>
+
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
-        Return New KeyValuePair(Of String, String)(Me.CategoryID, Me.Category)
+        Dim kvp As New KeyValuePair(Of String, String)(CategoryID, Category)
+
+        Return kvp
     End Function
+#End Region
 
 End Class

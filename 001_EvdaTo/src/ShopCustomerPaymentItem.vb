@@ -1,13 +1,20 @@
-<Serializable()> Public Class ShopCustomerPaymentItem
+''' <summary>
+''' Payment record that is listed in service history alongside other history object types.
+''' </summary>
+<Serializable()>
+Public Class ShopCustomerPaymentItem
     Implements IServiceHistory
 
     Public Property ShopCustomerPaymentId As Integer
     Public Property PaymentRequestGuid As Guid
     Public Property CreationDateTimeStamp As String
+
     Public Property WorkOrderId As String
     Public Property WorkOrderNumber As String
+
     Public Property InvoiceGuid As Guid
     Public Property BalanceDue As Double
+
     Public Property FirstName As String
     Public Property LastName As String
     Public Property Company As String
@@ -16,35 +23,12 @@
     Public Property State As String
     Public Property Zip As String
     Public Property EmailAddress As String
+
     Public Property PaymentTransactionId As String
     Public Property PaymentAuthCode As String
     Public Property PaymentDateTimeStamp As String
-    ''' <summary>
-    ''' Unlike the other two Guids this one is nullable, so "no signature" can be held as Nothing.
-    ''' </summary>
-    Public Property SignatureGuid As Guid?
 
-    Public Sub New()
-        ShopCustomerPaymentId = 0
-        PaymentRequestGuid = Nothing
-        CreationDateTimeStamp = String.Empty
-        WorkOrderId = String.Empty
-        WorkOrderNumber = String.Empty
-        InvoiceGuid = Nothing
-        BalanceDue = 0
-        FirstName = String.Empty
-        LastName = String.Empty
-        Company = String.Empty
-        Address = String.Empty
-        City = String.Empty
-        State = String.Empty
-        Zip = String.Empty
-        EmailAddress = String.Empty
-        PaymentTransactionId = String.Empty
-        PaymentAuthCode = String.Empty
-        PaymentDateTimeStamp = String.Empty
-        SignatureGuid = Nothing
-    End Sub
+    Public Property SignatureGuid As Guid?
 
     Public ReadOnly Property ServiceHistoryObjectType As ShopManagement.ServiceHistoryObjectType Implements IServiceHistory.ServiceHistoryObjectType
         Get
@@ -52,34 +36,31 @@
         End Get
     End Property
 
+    ''' <summary>
+    ''' Id is a String but the field is an Integer, so a non-numeric value throws
+    ''' InvalidCastException.
+    ''' </summary>
     Public Sub SetServiceHistoryId(Id As String) Implements IServiceHistory.SetServiceHistoryId
-        ' CInt throws on non-numeric text and overflows beyond the Int32 range;
-        ' GetServiceHistoryId gives back the same text, e.g. 42 and "42".
-        ShopCustomerPaymentId = CInt(Id)
+        Me.ShopCustomerPaymentId = Id
     End Sub
 
     Public Function GetServiceHistoryId() As String Implements IServiceHistory.GetServiceHistoryId
-        Return CStr(ShopCustomerPaymentId)
+        ' Integer id is returned as text, so 42 becomes "42".
+        Return Me.ShopCustomerPaymentId
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim Body As String = String.Empty
-
-
-        Return Body.Trim
+        Dim ErrorMsg As String = String.Empty
+        Return ErrorMsg.Trim
     End Function
 
+    ''' <summary>
+    ''' Compares every serialized property, unlike the interface Equals below, which checks only the
+    ''' id; different runtime types never match.
+    ''' </summary>
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
-        ' Needs the exact same runtime type, so a subclass instance never compares equal.
-        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType Is ServiceHistoryItem.GetType Then
-            Return False
-        Else
-            ' Compares the JSON text of both objects, so every serialized property must match, not
-            ' just the id.
-            Dim b1 As String = JsonHelper.Serialize(ServiceHistoryItem)
-            Dim b2 As String = JsonHelper.Serialize(Me)
-            Return b1 = b2
-        End If
+        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType = ServiceHistoryItem.GetType Then Return False
+        Return JsonHelper.Serialize(ServiceHistoryItem) = JsonHelper.Serialize(Me)
     End Function
 
     Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData
@@ -90,21 +71,51 @@
         Return ServiceHistoryUtilities.CloneServiceHistory(Of ShopCustomerPaymentItem)(Me, IsPopulated)
     End Function
 
-    Public Function toKeyValuePair() As KeyValuePair(Of String, String)
-        ' Key is the numeric id as text; value is the payment request Guid's string form.
-        Dim MyKeyValuePair As New KeyValuePair(Of String, String)(CStr(ShopCustomerPaymentId), PaymentRequestGuid.ToString)
-        Return MyKeyValuePair
+    Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
+
+        ' Key is the numeric id as text and value is the payment request Guid, so an unsaved item
+        ' gives key "0".
+        Dim KVP As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(Me.ShopCustomerPaymentId, Me.PaymentRequestGuid.ToString)
+
+        Return KVP
     End Function
+
+    Public Sub New()
+        Me.ShopCustomerPaymentId = 0
+        Me.PaymentRequestGuid = Nothing
+        Me.CreationDateTimeStamp = String.Empty
+
+        Me.WorkOrderId = String.Empty
+        Me.WorkOrderNumber = String.Empty
+
+        Me.InvoiceGuid = Nothing
+        Me.BalanceDue = 0.0
+
+        Me.FirstName = String.Empty
+        Me.LastName = String.Empty
+        Me.Company = String.Empty
+        Me.Address = String.Empty
+        Me.City = String.Empty
+        Me.State = String.Empty
+        Me.Zip = String.Empty
+        Me.EmailAddress = String.Empty
+
+        Me.PaymentTransactionId = String.Empty
+        Me.PaymentAuthCode = String.Empty
+        Me.PaymentDateTimeStamp = String.Empty
+
+        Me.SignatureGuid = Nothing
+
+    End Sub
 
     ''' <summary>
-    ''' Unlike DetailEquals, this matches on the id alone.
+    ''' Identity is the history id alone, so two unsaved payments (both id 0) compare equal.
     ''' </summary>
-    Private Function IServiceHistory_Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
-        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType Is ServiceHistoryItem.GetType Then
-            Return False
-        End If
+    Private Overloads Function IServiceHistory_Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
 
-        ' Late-bound call on Object; the type check above ensures the member exists.
-        Return (ServiceHistoryItem.GetServiceHistoryId = GetServiceHistoryId)
+        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType = ServiceHistoryItem.GetType Then Return False
+
+        Return (ServiceHistoryItem.GetServiceHistoryId = Me.GetServiceHistoryId)
     End Function
+
 End Class
