@@ -82,8 +82,7 @@ Module modMenu
       Shell(AppPath & isBAT, AppWinStyle.Hide, True)
     End If
 
-    Dim ky As Boolean
-    ky = KillProcessByName(sProcessName & ".exe")
+    KillProcessByName(sProcessName & ".exe")
   End Sub
 
   Public Function KillProcessByName(ByVal processName As String, _
