@@ -72,14 +72,14 @@ Module modMenu
     '       we can't force delete open EXE files.
     '
     ' ****************************************************************************************************
-    Dim isBAT As String
-    isBAT = sProcessName.Replace(".exe", "")
-    isBAT = isBAT & ".bat"
+    Dim batchFile As String
+    batchFile = sProcessName.Replace(".exe", "")
+    batchFile = batchFile & ".bat"
     'First instantiate the fileexist variable
-    Dim FileExist As Boolean = File.Exists(AppPath & isBAT)
+    Dim FileExist As Boolean = File.Exists(AppPath & batchFile)
     'Then check its existence
     If FileExist = True Then
-      Shell(AppPath & isBAT, AppWinStyle.Hide, True)
+      Shell(AppPath & batchFile, AppWinStyle.Hide, True)
     End If
 
     KillProcessByName(sProcessName & ".exe")
@@ -235,19 +235,19 @@ Module modMenu
       Dim nNewVersion, nCurrentVersion As String
 
       'get new version number
-      Using reader1 As New XmlTextReader(AppPath & "update.xml")
-        reader1.XmlResolver = Nothing
-        reader1.WhitespaceHandling = WhitespaceHandling.None
-        reader1.ReadToFollowing(sNode)
-        nNewVersion = reader1.ReadElementContentAsString
+      Using updateReader As New XmlTextReader(AppPath & "update.xml")
+        updateReader.XmlResolver = Nothing
+        updateReader.WhitespaceHandling = WhitespaceHandling.None
+        updateReader.ReadToFollowing(sNode)
+        nNewVersion = updateReader.ReadElementContentAsString
       End Using
 
       'get current version number
-      Using reader2 As New XmlTextReader(AppPath & "version.xml")
-        reader2.XmlResolver = Nothing
-        reader2.WhitespaceHandling = WhitespaceHandling.None
-        reader2.ReadToFollowing(sNode)
-        nCurrentVersion = reader2.ReadElementContentAsString
+      Using versionReader As New XmlTextReader(AppPath & "version.xml")
+        versionReader.XmlResolver = Nothing
+        versionReader.WhitespaceHandling = WhitespaceHandling.None
+        versionReader.ReadToFollowing(sNode)
+        nCurrentVersion = versionReader.ReadElementContentAsString
       End Using
 
       frmUpdate.NewVersion = (nNewVersion)
@@ -289,10 +289,10 @@ Module modMenu
           End If
         Catch
           ' Create a new instance of Process.
-          Dim Proc_Data_Compare_ As New System.Diagnostics.Process()
+          Dim exeProcess As New System.Diagnostics.Process()
 
           ' Set the process start info.
-          With Proc_Data_Compare_
+          With exeProcess
             ' Set not to use the operating system shell.
             .StartInfo.UseShellExecute = False
             .StartInfo.FileName = AppDomain.CurrentDomain.BaseDirectory & sExeName
@@ -315,10 +315,10 @@ Module modMenu
           End If
         Catch
           ' Create a new instance of Process.
-          Dim Proc_Data_Compare_ As New System.Diagnostics.Process()
+          Dim exeProcess As New System.Diagnostics.Process()
 
           ' Set the process start info.
-          With Proc_Data_Compare_
+          With exeProcess
             ' Set not to use the operating system shell.
             .StartInfo.UseShellExecute = False
             .StartInfo.FileName = AppDomain.CurrentDomain.BaseDirectory & sExeName
