@@ -88,7 +88,7 @@ Module modMenu
     Public Sub ChangeCurrentVersion(ByVal sNode As String)
         Try
             sNode = LCase(sNode)
-            Dim updateDOC As XmlNode
+            Dim versionNode As XmlNode
             Dim sValue As String
             Dim xmlDoc As XmlDocument
             Dim txtRead As Xml.XmlTextReader = New XmlTextReader(AppPath & "update.xml")
@@ -100,8 +100,8 @@ Module modMenu
 
             xmlDoc = New XmlDocument()
             xmlDoc.Load(AppPath & "version.xml")
-            updateDOC = xmlDoc.SelectSingleNode("/version/" & sNode)
-            updateDOC.InnerText = sValue
+            versionNode = xmlDoc.SelectSingleNode("/version/" & sNode)
+            versionNode.InnerText = sValue
             xmlDoc.Save(AppPath & "version.xml")
         Catch
 
