@@ -15,7 +15,7 @@ Public Class frmMain
     End Sub
     Private Sub bWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bWorker.DoWork
         'Check if there are new updates
-        FTPCheckForUpdate()
+        CheckForUpdate()
     End Sub
     Private Sub bWorkerInstaller_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bWorkerInstaller.DoWork
         Dim sFileName As String = Replace(sExeLoad, ".exe", ".zip")

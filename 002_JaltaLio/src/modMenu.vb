@@ -174,7 +174,7 @@ Module modMenu
         End If
     End Sub
 
-    Public Sub FTPCheckForUpdate()
+    Public Sub CheckForUpdate()
         Dim UpdateFile As String = "http://www.updates.example/private/update/update.xml"
         Dim VersionFile As String = "http://www.updates.example/private/update/version.xml"
 

@@ -8,7 +8,7 @@ Public Class frmMain
     End Sub
     Private Sub bWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bWorker.DoWork
         'Check if there are new updates
-        FTPCheckForUpdate()
+        CheckForUpdate()
     End Sub
     Private Sub btnMessaging_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMessaging.Click
         MenuClick("messaging.exe")

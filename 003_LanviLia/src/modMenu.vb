@@ -334,7 +334,7 @@ Module modMenu
     End If
   End Sub
 
-  Sub FTPCheckForUpdate()
+  Sub CheckForUpdate()
     ' ****************************************************************************************************
     '
     '
