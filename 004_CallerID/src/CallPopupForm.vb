@@ -108,7 +108,7 @@ Public Class CallPopupForm
         'X-Axis Position
         Dim x As Integer = PrimaryScreen.WorkingArea.Right - Width
         'Y-Axis Position
-        Dim y As Integer = PrimaryScreen.WorkingArea.Bottom - Height - ((Height + 5) * ProCallHelper.PopupCount)
+        Dim y As Integer = PrimaryScreen.WorkingArea.Bottom - Height - ((Height + Y_OFFSET) * ProCallHelper.PopupCount)
         'change the location
         Location = New Point(x, y)
         'Set Opacity Level to 0
