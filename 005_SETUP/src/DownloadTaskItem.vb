@@ -48,11 +48,11 @@ Public Class DownloadTaskItem
         _Client.DownloadFileAsync(New Uri(URL), FileName)
     End Sub
     Private Sub ClientProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
-        Dim Recieved As Double = Double.Parse(e.BytesReceived.ToString())
-        Dim Total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim Recieved As Double = e.BytesReceived
+        Dim Total As Double = e.TotalBytesToReceive
         Dim Percent As Integer = Recieved / Total * 100
         Try
-            DownloadProgressBar.Value = Integer.Parse(Math.Truncate(Percent).ToString())
+            DownloadProgressBar.Value = Percent
         Catch ex As Exception
 
         End Try
