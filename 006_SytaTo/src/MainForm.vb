@@ -65,7 +65,7 @@ Public Class MainForm
                     If Not IsDBNull(row("TABLE_SCHEM")) AndAlso row("TABLE_SCHEM") <> String.Empty Then
                         TableName = row("TABLE_SCHEM") & "." & TableName
                     End If
-                    Dim index As Integer = TablesListBox.Items.Add(TableName)
+                    TablesListBox.Items.Add(TableName)
                 End If
             Next
 
