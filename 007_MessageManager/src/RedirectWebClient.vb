@@ -14,8 +14,8 @@ Public Class RedirectWebClient
     End Property
 
     Protected Overrides Function GetWebResponse(ByVal request As System.Net.WebRequest) As System.Net.WebResponse
-        Dim respone As System.Net.WebResponse = MyBase.GetWebResponse(request)
-        Me._responseUri = (respone.ResponseUri)
-        Return respone
+        Dim response As System.Net.WebResponse = MyBase.GetWebResponse(request)
+        Me._responseUri = (response.ResponseUri)
+        Return response
     End Function
 End Class
