@@ -5,13 +5,13 @@
 Public Class MessageManagerReviewHelper
     Private _PopulateQueueBackgroundWorker As System.ComponentModel.BackgroundWorker
 
-    Private Shared _ShopManagementInstance As MessageManagerReviewHelper
+    Private Shared _Instance As MessageManagerReviewHelper
     Public Shared ReadOnly Property Instance() As MessageManagerReviewHelper
         Get
-            If _ShopManagementInstance Is Nothing Then
-                _ShopManagementInstance = New MessageManagerReviewHelper
+            If _Instance Is Nothing Then
+                _Instance = New MessageManagerReviewHelper
             End If
-            Return _ShopManagementInstance
+            Return _Instance
         End Get
     End Property
 
