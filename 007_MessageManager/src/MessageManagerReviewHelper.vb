@@ -121,9 +121,9 @@ Public Class MessageManagerReviewHelper
         ' receives only new ones. It must stay after the summary save and the merge above, which
         ' need the full lists.
         For Each Item In Reviews
-            For Each COA In CurrentItems
-                If Item.Source = COA.Source Then
-                    Item.ReviewDetails = EvdaTo.ReviewHelper.GetNewReviewDetails(COA.ReviewDetails, Item.ReviewDetails)
+            For Each CurrentItem In CurrentItems
+                If Item.Source = CurrentItem.Source Then
+                    Item.ReviewDetails = EvdaTo.ReviewHelper.GetNewReviewDetails(CurrentItem.ReviewDetails, Item.ReviewDetails)
                 End If
             Next
         Next
