@@ -131,7 +131,7 @@ Public Class MessageManagerReviewHelper
 
         'SEND TO SERVER
         Dim post As String = EvdaTo.JsonHelper.Serialize(Reviews)
-        Dim response = EvdaTo.HttpHelper.ExecuteRalroVexApiWithPostData("reviewsinsert", post)
+        EvdaTo.HttpHelper.ExecuteRalroVexApiWithPostData("reviewsinsert", post)
     End Sub
 
     Private _QueueCount As Integer = 0
