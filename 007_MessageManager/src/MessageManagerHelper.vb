@@ -451,9 +451,9 @@ Public Class MessageManagerHelper
             Dim url As String = "https://shopservices.example/api/cal.ashx?phone={0}&note={1}&start={2}&end={3}"
 
             ' Start and end times are converted to UTC before formatting.
-            Dim [ParamArray] As Object() = {HttpHelper.UrlEncode(ShopManagement.Instance.GetShop.Phone), HttpHelper.UrlEncode(note),
+            Dim urlValues As Object() = {HttpHelper.UrlEncode(ShopManagement.Instance.GetShop.Phone), HttpHelper.UrlEncode(note),
                         HttpHelper.UrlEncode(Appointment.AppointmentDate.ToUniversalTime.ToString("yyyy-MM-dd HH:mm tt")), HttpHelper.UrlEncode(Appointment.AppointmentEndDate.ToUniversalTime.ToString("yyyy-MM-dd HH:mm tt"))}
-            url = String.Format(url, [ParamArray])
+            url = String.Format(url, urlValues)
             returnValue = HttpHelper.UrlShorten(HttpHelper.UrlShorterType.VehTime, url, True)
         End If
 
@@ -617,7 +617,7 @@ Public Class MessageManagerHelper
                         End Try
 
                         Dim cultureUs = New System.Globalization.CultureInfo("en-US", False)
-                        Dim originalJson = cultureUs.DateTimeFormat ' TO PRESERVE CULTURAL CLARITY
+                        Dim usDateFormat = cultureUs.DateTimeFormat ' TO PRESERVE CULTURAL CLARITY
                         Dim translatedJson = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat ' TO PRESERVE CULTURAL CLARITY
                         If Not Response Is Nothing AndAlso Response.Count > 0 Then
                             'Create a list of customerItems
@@ -639,7 +639,7 @@ Public Class MessageManagerHelper
                                     ' The timestamp is parsed with the en-US date format and then
                                     ' converted to local time, so the parse does not depend on
                                     ' this machine's culture.
-                                    Dim dateSent As DateTime = Convert.ToDateTime(Msg("datesent"), originalJson).ToLocalTime
+                                    Dim dateSent As DateTime = Convert.ToDateTime(Msg("datesent"), usDateFormat).ToLocalTime
                                     Dim SMSguid As String = Msg("smsguid")
                                     Dim mediaUrl As String = Msg("mediaurl")
                                     Dim customer As CustomerItem = Nothing
