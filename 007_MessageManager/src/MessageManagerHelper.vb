@@ -83,7 +83,7 @@ Public Class MessageManagerHelper
                 ti.Customer = Customer
                 ti.ContactName = Customer.ToString
             End If
-            Dim s = .GetShop()
+            .GetShop()
 
             Dim listMessages As New List(Of String)
             listMessages.Add(ti.Message)
@@ -398,8 +398,6 @@ Public Class MessageManagerHelper
         Return Message
     End Function
     Public Shared Function GetReviewShortLink(Customer As CustomerItem, IsBypass As Boolean) As String
-        Dim customerId As String = String.Empty
-
         Dim url As String = "https://shopservices.example/api/ReviewRedirect.aspx?googleurl={0}&facebookurl={1}&shopphone={2}"
         If IsBypass = True Then url = url & "&bypass=true"
         If Customer IsNot Nothing Then url = url & "&CustomerID=" & HttpHelper.UrlEncode(Customer.CustomerID)
@@ -412,8 +410,6 @@ Public Class MessageManagerHelper
     End Function
 
     Public Shared Function GetStatusTrackerLink(WorkOrder As WorkOrderItem) As String
-        Dim uniqueID As String = String.Empty
-
         Dim url As String = "https://statustracker.example/statustracker.aspx?shopphone={0}&id={1}"
         url = String.Format(url, ShopManagement.Instance.GetShop.Phone, HttpHelper.UrlEncode(WorkOrder.GetUniqueID))
         Return HttpHelper.UrlShorten(HttpHelper.UrlShorterType.ToYouAndMe, url, True)
@@ -618,7 +614,6 @@ Public Class MessageManagerHelper
 
                         Dim cultureUs = New System.Globalization.CultureInfo("en-US", False)
                         Dim usDateFormat = cultureUs.DateTimeFormat ' TO PRESERVE CULTURAL CLARITY
-                        Dim translatedJson = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat ' TO PRESERVE CULTURAL CLARITY
                         If Not Response Is Nothing AndAlso Response.Count > 0 Then
                             'Create a list of customerItems
 
