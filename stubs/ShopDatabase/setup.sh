@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Shop database / ODBC stand-in (issue 7, issue 11): starts this machine's PostgreSQL, creates SytaTo's sample
+# Shop database / ODBC stand-in: starts this machine's PostgreSQL, creates SytaTo's sample
 # database and one database per shop backend with the users and passwords the backends' GetDatabaseConnectionSettings
 # give, writes their system DSNs to /etc/odbc.ini (unixODBC) and their names to Mono's registry (HKLM ODBC Data
 # Sources, where ConnectionForm and Utilities.GetODBCs list them), builds the kernel32 INI stand-in and maps it and

@@ -1,4 +1,4 @@
-' Stands in for the SQL Server hosts of the shop programs' SQL Server backends (issue 7): the DSNs of those backends
+' Stands in for the SQL Server hosts of the shop programs' SQL Server backends: the DSNs of those backends
 ' point here, and every query arrives in SQL Server's dialect over PostgreSQL's wire protocol from the ODBC driver.
 ' It is rewritten to PostgreSQL's dialect (TSqlTranslator) and sent on to this machine's PostgreSQL.
 ' Usage: SqlServerProxy.exe <listen port> <PostgreSQL port>
