@@ -501,10 +501,10 @@ Public Module TSqlTranslator
 
     Private Function TranslateStatement(Statement As List(Of Token), Names As Catalog) As String
         Dim Tokens As New List(Of Token)(Statement)
-        Dim i0 As Integer = If(Tokens.Count > 0 AndAlso Tokens(0).Kind = Kind.Space, NextIndex(Tokens, 0), 0)
-        Dim i1 As Integer = NextIndex(Tokens, i0)
-        If IsWord(TokenAt(Tokens, i0), "CREATE") AndAlso IsWord(TokenAt(Tokens, i1), "TABLE") Then
-            Dim Open As Integer = Tokens.FindIndex(i1, Function(t) IsSymbol(t, "("))
+        Dim iFirst As Integer = If(Tokens.Count > 0 AndAlso Tokens(0).Kind = Kind.Space, NextIndex(Tokens, 0), 0)
+        Dim iSecond As Integer = NextIndex(Tokens, iFirst)
+        If IsWord(TokenAt(Tokens, iFirst), "CREATE") AndAlso IsWord(TokenAt(Tokens, iSecond), "TABLE") Then
+            Dim Open As Integer = Tokens.FindIndex(iSecond, Function(t) IsSymbol(t, "("))
             If Open > 0 Then
                 Dim Close As Integer = CloseIndex(Tokens, Open)
                 Return Text(Tokens.GetRange(0, Open + 1), Names) &
@@ -512,8 +512,8 @@ Public Module TSqlTranslator
                     Text(Tokens.GetRange(Close, Tokens.Count - Close), Names)
             End If
         End If
-        If IsWord(TokenAt(Tokens, i0), "ALTER") AndAlso IsWord(TokenAt(Tokens, i1), "TABLE") Then
-            Dim iAdd As Integer = NextIndex(Tokens, NextIndex(Tokens, i1))
+        If IsWord(TokenAt(Tokens, iFirst), "ALTER") AndAlso IsWord(TokenAt(Tokens, iSecond), "TABLE") Then
+            Dim iAdd As Integer = NextIndex(Tokens, NextIndex(Tokens, iSecond))
             If IsWord(TokenAt(Tokens, iAdd), "ADD") Then
                 Dim Head As String = Text(Tokens.GetRange(0, iAdd), Names)
                 Dim Elements As List(Of List(Of Token)) = SplitList(Tokens.GetRange(iAdd + 1, Tokens.Count - iAdd - 1))
