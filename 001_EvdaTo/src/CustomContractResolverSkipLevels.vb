@@ -12,21 +12,21 @@ Public Class CustomContractResolverSkipLevels
     End Sub
 
     Protected Overrides Function CreateProperty(member As MemberInfo, memberSerialization As MemberSerialization) As JsonProperty
-        Dim property1 As JsonProperty = MyBase.CreateProperty(member, memberSerialization)
+        Dim prop As JsonProperty = MyBase.CreateProperty(member, memberSerialization)
 
-        Dim shouldSerialize__1 = property1.ShouldSerialize
-        property1.ShouldSerialize =
+        Dim defaultPredicate = prop.ShouldSerialize
+        prop.ShouldSerialize =
                 Function(obj)
                     If _
                             Not _includeProperty() OrElse
-                            Not (shouldSerialize__1 Is Nothing OrElse shouldSerialize__1(obj)) OrElse
-                            (property1.PropertyName = "UniqueID") Then Return False
+                            Not (defaultPredicate Is Nothing OrElse defaultPredicate(obj)) OrElse
+                            (prop.PropertyName = "UniqueID") Then Return False
 
                     Return True
                 End Function
 
-        Dim b As String = property1.PropertyName
+        Dim b As String = prop.PropertyName
 
-        Return property1
+        Return prop
     End Function
 End Class

@@ -12,19 +12,19 @@ Public Class CustomContractResolverSkipProperties
 
     End Sub
     Protected Overrides Function CreateProperty(member As MemberInfo, memberSerialization As MemberSerialization) As JsonProperty
-        Dim Property1 As JsonProperty = MyBase.CreateProperty(member, memberSerialization)
+        Dim prop As JsonProperty = MyBase.CreateProperty(member, memberSerialization)
 
-        Dim shouldSerialize__1 = Property1.ShouldSerialize
-        Property1.ShouldSerialize =
+        Dim defaultPredicate = prop.ShouldSerialize
+        prop.ShouldSerialize =
                 Function(obj)
-                    If (Not (shouldSerialize__1 Is Nothing OrElse shouldSerialize__1(obj))) OrElse
-                        (_SkipPropertyList.Contains(Property1.PropertyName)) Then Return False
+                    If (Not (defaultPredicate Is Nothing OrElse defaultPredicate(obj))) OrElse
+                        (_SkipPropertyList.Contains(prop.PropertyName)) Then Return False
 
                     Return True
                 End Function
 
-        Dim Temp As String = Property1.PropertyName
+        Dim Temp As String = prop.PropertyName
 
-        Return Property1
+        Return prop
     End Function
 End Class
