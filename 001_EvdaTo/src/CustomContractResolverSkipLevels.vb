@@ -25,8 +25,6 @@ Public Class CustomContractResolverSkipLevels
                     Return True
                 End Function
 
-        Dim b As String = prop.PropertyName
-
         Return prop
     End Function
 End Class

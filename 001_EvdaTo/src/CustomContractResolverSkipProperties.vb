@@ -23,8 +23,6 @@ Public Class CustomContractResolverSkipProperties
                     Return True
                 End Function
 
-        Dim Temp As String = prop.PropertyName
-
         Return prop
     End Function
 End Class
