@@ -505,7 +505,7 @@ Public Class DatabaseConnectionManager
         'format table and scheme
         If schemaTable IsNot Nothing Then
 
-            Dim includeschema1 As Boolean = False
+            Dim HasSchemaColumn As Boolean = False
             Dim typeCol As String = "TABLE_TYPE"
             Dim nameCol As String = "TABLE_NAME"
 
@@ -513,7 +513,7 @@ Public Class DatabaseConnectionManager
                 ' TABLE_SCHEM is the ODBC column name. Without it no schema prefix is added, even
                 ' when IncludeSchema is True.
                 If c.ColumnName = "TABLE_SCHEM" Then
-                    includeschema1 = True
+                    HasSchemaColumn = True
                 ElseIf c.ColumnName = "TYPENAME" Then
                     typeCol = "TYPENAME"
                 ElseIf c.ColumnName = "TABLENAME" Then
@@ -525,7 +525,7 @@ Public Class DatabaseConnectionManager
                 If dr(typeCol) = "TABLE" Then
                     Dim tbl As String = dr(nameCol)
                     If IncludeSchema Then
-                        If includeschema1 Then
+                        If HasSchemaColumn Then
                             If Not IsDBNull(dr.Item("TABLE_SCHEM")) Then
                                 ' Schema "dbo" with table "Orders" gives "dbo.Orders". A null or
                                 ' empty schema leaves just "Orders".
