@@ -177,9 +177,7 @@ Public Class AppointmentItem
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' The key is the appointment ID and the value is the date and time in the current
         ' culture's default format.
-        Dim kvp As New KeyValuePair(Of String, String)(AppointmentID, AppointmentDate.ToString())
-
-        Return kvp
+        Return New KeyValuePair(Of String, String)(AppointmentID, AppointmentDate.ToString())
     End Function
 #End Region
 End Class

@@ -54,9 +54,7 @@ Public Class CannedJobItem
    ''' or just Name. The overload with no argument includes the description.
    ''' </summary>
    Public Function ToKeyValuePair(ByVal IncludeDescription As Boolean) As KeyValuePair(Of String, String)
-      Dim kvp As New KeyValuePair(Of String, String)(CannedJobID, If(IncludeDescription, NameAndDescription, Name))
-
-      Return kvp
+      Return New KeyValuePair(Of String, String)(CannedJobID, If(IncludeDescription, NameAndDescription, Name))
    End Function
 
 End Class

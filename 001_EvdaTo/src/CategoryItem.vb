@@ -91,9 +91,7 @@ Public Class CategoryItem
     End Function
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
-        Dim kvp As New KeyValuePair(Of String, String)(CategoryID, Category)
-
-        Return kvp
+        Return New KeyValuePair(Of String, String)(CategoryID, Category)
     End Function
 #End Region
 

@@ -195,14 +195,12 @@ Public Class CustomerItem
     End Function
 
     Function toNameKeyValuePair() As KeyValuePair(Of String, String)
-        Dim NameKeyValue As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
-        Return NameKeyValue
+        Return New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
     End Function
 
     Function toNameAddressKeyValuePair() As KeyValuePair(Of String, String)
         ' The space between name and address is always added, even when either part is empty.
-        Dim NameKeyValue As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany & " " & GetFullAddress)
-        Return NameKeyValue
+        Return New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany & " " & GetFullAddress)
     End Function
 
     ''' <summary>
@@ -283,8 +281,7 @@ Public Class CustomerItem
 
     'keyvaluepair
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
-        Dim NameKeyValue As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
-        Return NameKeyValue
+        Return New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
     End Function
 
 End Class

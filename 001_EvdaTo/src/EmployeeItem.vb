@@ -144,8 +144,7 @@ Public Class EmployeeItem
     Function toKeyValuePair() As KeyValuePair(Of String, String)
         ' The key is the raw EmployeeID, not the upper-cased, location-qualified ID used in the
         ' combo box Tag.
-        Dim NameKeyValue As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(EmployeeID, Name)
-        Return NameKeyValue
+        Return New KeyValuePair(Of String, String)(EmployeeID, Name)
     End Function
 
 

@@ -96,8 +96,7 @@ Public Class EngineItem
     End Function
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' Key and value are both the id as text, e.g. 42 gives ("42", "42").
-        Dim KVP As New KeyValuePair(Of String, String)(EngineId, EngineId)
-        Return KVP
+        Return New KeyValuePair(Of String, String)(EngineId, EngineId)
     End Function
 
     Public Property EngineId As Integer

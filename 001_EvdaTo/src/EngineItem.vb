@@ -97,7 +97,6 @@ Public Class EngineItem
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' Key and value are both the id as text.
-        Dim Pair = New KeyValuePair(Of String, String)(EngineId, EngineId)
-        Return Pair
+        Return New KeyValuePair(Of String, String)(EngineId, EngineId)
     End Function
 End Class
