@@ -66,8 +66,7 @@ Public Class AppointmentItem
     Public Function AppointmentEndDate() As Date
         ' Hours is converted to minutes, so 1.5 hours adds 90 minutes. Zero hours returns the
         ' start time.
-        Dim AppointmentEnd As Date = DateAdd(DateInterval.Minute, Convert.ToDouble(Me.Hours * 60), Me.AppointmentDate)
-        Return AppointmentEnd
+        Return DateAdd(DateInterval.Minute, Convert.ToDouble(Me.Hours * 60), Me.AppointmentDate)
     End Function
     Public ReadOnly Property ServiceHistoryObjectType() As ShopManagement.ServiceHistoryObjectType Implements IServiceHistory.ServiceHistoryObjectType
         Get

@@ -90,8 +90,7 @@ Public Class AppointmentItem
     Public Function AppointmentEndDate() As Date
         ' Hours becomes minutes after the start, so 1.5 hours ends 90 minutes after
         ' AppointmentDate.
-        Dim dtEndTime As Date = DateAdd(DateInterval.Minute, Hours * 60, AppointmentDate)
-        Return dtEndTime
+        Return DateAdd(DateInterval.Minute, Hours * 60, AppointmentDate)
 
     End Function
 #Region "IServiceHistory"
