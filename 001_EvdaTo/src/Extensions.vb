@@ -65,8 +65,7 @@ Public Module Extensions
     .MissingMemberHandling = MissingMemberHandling.Ignore
 }
         Dim JsonStr = JsonConvert.SerializeObject(source, Formatting.None, settings)
-        Dim RetVal = JsonConvert.DeserializeObject(Of T)(JsonStr, settings)
-        Return RetVal
+        Return JsonConvert.DeserializeObject(Of T)(JsonStr, settings)
     End Function
 
 
