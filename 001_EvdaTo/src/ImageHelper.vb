@@ -16,23 +16,19 @@ Public Class ImageHelper
     Public Const ImageUrl As String = "http://dorveza.com/images/"
 
     Public Shared Function GetMobileImageUrl(ImageUnique As String) As String
-        Dim Result As String = Nothing
-
         If Guid.TryParse(ImageUnique, New Guid) Then
             Return String.Format("https://mediastore.example/images/{0}.png", ImageUnique)
         End If
 
-        Return Result
+        Return Nothing
     End Function
 
     Public Shared Function GetMobileVideoUrl(ImageUnique As String) As String
-        Dim Result As String = Nothing
-
         If Guid.TryParse(ImageUnique, New Guid) Then
             Return String.Format("https://mediastore.example/videos/{0}.mp4", ImageUnique)
         End If
 
-        Return Result
+        Return Nothing
     End Function
 
     Public Shared Function GetMobileImage(ImageUnique As String) As Bitmap
@@ -280,8 +276,7 @@ Public Class ImageHelper
             Dim ms As New MemoryStream()
             fs.CopyTo(ms)
             ms.Position = 0
-            Dim img As Image = Image.FromStream(ms)
-            Return img
+            Return Image.FromStream(ms)
         End Using
     End Function
 
