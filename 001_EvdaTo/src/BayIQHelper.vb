@@ -559,8 +559,7 @@ Public Class BayIQHelper
 
     Public Function RegisterCustomer(CustomerData As CustomerData) As Response
 
-        Dim Response = ProcessResponse(MakeRequest(CustomerData, Actions.register))
-        Return Response
+        Return ProcessResponse(MakeRequest(CustomerData, Actions.register))
 
     End Function
 
@@ -601,15 +600,13 @@ Public Class BayIQHelper
 
     Public Function RegisterTransaction(TransactionData As TransactionData) As Response
 
-        Dim Response = ProcessResponse(MakeRequest(TransactionData, Actions.processTransaction))
-        Return Response
+        Return ProcessResponse(MakeRequest(TransactionData, Actions.processTransaction))
 
     End Function
 
     Public Function RegisterGiftCard(GiftCard As GiftCard) As Response
 
-        Dim Response = ProcessResponse(MakeRequest(GiftCard, Actions.redeemGiftCard))
-        Return Response
+        Return ProcessResponse(MakeRequest(GiftCard, Actions.redeemGiftCard))
 
     End Function
 
@@ -763,9 +760,7 @@ Public Class BayIQHelper
             ServerURL = URL_SANDBOX
         End If
 
-        Dim Response As String = HttpHelper.HttpPost(ServerURL, PostData, "application/x-www-form-urlencoded", Nothing)
-
-        Return Response
+        Return HttpHelper.HttpPost(ServerURL, PostData, "application/x-www-form-urlencoded", Nothing)
 
     End Function
 
