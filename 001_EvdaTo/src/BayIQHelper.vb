@@ -691,16 +691,16 @@ Public Class BayIQHelper
 
                             For Each obj As KeyValuePair(Of String, JToken) In CType(VehiclesToken, JObject)
 
-                                Dim MyObject As JObject = CType(obj.Value, JObject)
+                                Dim VehicleObject As JObject = CType(obj.Value, JObject)
 
                                 Dim NewVehicle As New VehicleResponse
-                                NewVehicle.id = CInt(MyObject("id"))
-                                NewVehicle.name = CStr(MyObject("name"))
-                                NewVehicle.year = CInt(MyObject("year"))
-                                NewVehicle.make = MyObject("make")
-                                NewVehicle.model = MyObject("model")
-                                NewVehicle.vin = MyObject("vin")
-                                NewVehicle.plate_number = MyObject("plate_number")
+                                NewVehicle.id = CInt(VehicleObject("id"))
+                                NewVehicle.name = CStr(VehicleObject("name"))
+                                NewVehicle.year = CInt(VehicleObject("year"))
+                                NewVehicle.make = VehicleObject("make")
+                                NewVehicle.model = VehicleObject("model")
+                                NewVehicle.vin = VehicleObject("vin")
+                                NewVehicle.plate_number = VehicleObject("plate_number")
 
                                 CustomerResponse.vehicles.Add(NewVehicle)
 
