@@ -61,7 +61,7 @@ Public Class ErrorHandlerHelper
             End If
             ' The server log is sent before the action runs, so it is recorded even when the
             ' program restarts.
-            Dim x = HttpHelper.ExecuteRalroVexApi(New HttpHelper.RalroVexApiParameters With {.RequestType = "errorlog", .PostData = ErrorStack, .AdditionalParametersList = New List(Of KeyValuePair(Of String, String)) From {
+            HttpHelper.ExecuteRalroVexApi(New HttpHelper.RalroVexApiParameters With {.RequestType = "errorlog", .PostData = ErrorStack, .AdditionalParametersList = New List(Of KeyValuePair(Of String, String)) From {
                             New KeyValuePair(Of String, String)("message", ErrorMessage),
                             New KeyValuePair(Of String, String)("shopmanagementtypeid", ShopManagement.Instance.GetManagementType()),
                             New KeyValuePair(Of String, String)("productid", _Parameters.UnifiedProductId),
