@@ -32,8 +32,6 @@ Public Class DataBackupHelper
                 Dim Filename = DateTime.Today.DayOfWeek.ToString() + ".txt"
                 If File.Exists(Folder & Filename) Then File.Delete(Folder & Filename)
 
-                Dim sb As New StringBuilder
-
                 Dim Server As New Server(New ServerConnection(Connection.GetServerAndInstanceName, Connection.UserName, Connection.Password))
                 Dim Database As Database = Server.Databases(Connection.GetDatabaseName)
                 Dim Scripter As New ScriptingOptions()
