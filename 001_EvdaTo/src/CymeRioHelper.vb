@@ -1027,7 +1027,7 @@ Public Class CymeRioHelper
                 .AllowUnsafeHeaderParsing = True
             }
 
-        Dim retdat = MakeRequest(RequestParameters)
+        MakeRequest(RequestParameters)
 
         ' Cleared whatever the logout response was.
         _IsLoggedIn = False
@@ -1352,8 +1352,6 @@ Public Class CymeRioHelper
             Catch ex As Exception
                 ' Failures are swallowed. If one happens after deserialization, the partly
                 ' processed result is still returned.
-                Dim ExceptionString = ex.ToString
-                Dim temp = ExceptionString
             End Try
         End If
         Return SearchResult
@@ -1770,11 +1768,10 @@ Public Class CymeRioHelper
 
         If vSearchResult IsNot Nothing AndAlso vSearchResult._embedded IsNot Nothing AndAlso vSearchResult._embedded.data IsNot Nothing AndAlso vSearchResult._embedded.data.components IsNot Nothing Then
             Indicators = New List(Of CymeRioResult)
-            Dim SearchResult As CymeRioResult
             For Each itm In vSearchResult._embedded.data.components
                 ' Components with the same trimmed title merge into one node, which keeps the
                 ' first one's link.
-                SearchResult = CymeRioResult.AddCymeRioResultNode(Indicators, itm.title, itm._links.self.href)
+                CymeRioResult.AddCymeRioResultNode(Indicators, itm.title, itm._links.self.href)
             Next
         End If
         _ServiceReminderIndicators = Indicators
