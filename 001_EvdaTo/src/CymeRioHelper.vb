@@ -1388,7 +1388,7 @@ Public Class CymeRioHelper
         Dim strEnd As String = Chr(34)
 
         If Html.Contains(strLead) AndAlso Html.Contains(strLead) Then
-            Dim bln As Boolean = False
+            Dim EmptySrcFound As Boolean = False
             Dim position As Integer = 0
             ' The loop is capped at 200 passes so a page can never keep it running indefinitely.
             Dim MaxImages As Integer = 200
@@ -1432,10 +1432,10 @@ Public Class CymeRioHelper
                         End If
                     End If
                 Else
-                    bln = True
+                    EmptySrcFound = True
                 End If
 
-            Loop Until Html.IndexOf(strLead, position) = -1 Or bln Or total >= MaxImages
+            Loop Until Html.IndexOf(strLead, position) = -1 Or EmptySrcFound Or total >= MaxImages
         End If
         Return Html
 
