@@ -1320,9 +1320,9 @@ Public Class CymeRioHelper
         If _Vehicle Is Nothing Then Return Nothing
         ' Not raised when no vehicle is selected.
         RaiseEvent GetDataStarted()
-        Url = Url.ToString.Replace("{carid}", _Vehicle.carid)
+        Url = Url.Replace("{carid}", _Vehicle.carid)
         ' Links that arrive with the "about:/ADAG" prefix are rewritten onto the service base URL.
-        Url = Url.ToString.Replace("about:/ADAG", BaseURL)
+        Url = Url.Replace("about:/ADAG", BaseURL)
 
         Dim RequestParameters = New WebRequestHelper.RequestParameters With {.ContentType = WebRequestHelper.RequestContentType.Json, .Url = Url, .Method = WebRequestHelper.RequestMethod.HttpGet, .AllowRedirect = True, .Referer = Referrer, .Accept = Accept}
         Dim retdat = MakeRequest(RequestParameters)
@@ -1620,7 +1620,7 @@ Public Class CymeRioHelper
         If OilChangeReminderLamp IsNot Nothing Then
             ' The node's presence only decides whether to try this path. The fixed oil-lamp URL is
             ' loaded instead of the node's own link.
-            URL = OilChangeReminderLampURL.ToString.Replace("{carid}", _Vehicle.carid)
+            URL = OilChangeReminderLampURL.Replace("{carid}", _Vehicle.carid)
             intTotal = 0
             boolContinue = True
             While boolContinue
