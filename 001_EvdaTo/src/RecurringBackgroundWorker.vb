@@ -19,8 +19,8 @@ Public Class RecurringBackgroundWorker
     ''' </summary>
     Public Sub New()
         AddHandler _BackgroundWorker.DoWork, AddressOf BackgroundWorkerDoWork
-        AddHandler _BackgroundWorker.RunWorkerCompleted, AddressOf UpdateBackgroundWorkerRunWorkerCompleted
-        AddHandler _WorkerTimer.Tick, AddressOf UpdateTimer_Tick
+        AddHandler _BackgroundWorker.RunWorkerCompleted, AddressOf BackgroundWorkerRunWorkerCompleted
+        AddHandler _WorkerTimer.Tick, AddressOf WorkerTimer_Tick
     End Sub
 
     Public Sub StartRecurring(MillisecondsInterval As Integer)
@@ -62,11 +62,11 @@ Public Class RecurringBackgroundWorker
         RaiseEvent DoWork(sender, e)
     End Sub
 
-    Private Sub UpdateBackgroundWorkerRunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub BackgroundWorkerRunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         RaiseEvent WorkComplete(sender, e)
     End Sub
 
-    Private Sub UpdateTimer_Tick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub WorkerTimer_Tick(ByVal sender As Object, ByVal e As EventArgs)
         RunWorker()
     End Sub
 
