@@ -10,15 +10,15 @@ Public Class ServiceHistoryAPI
     ''' keep their defaults.
     ''' </summary>
     Public Shared Function GetServiceHistoryAPI() As ServiceHistoryAPI
-        Dim lsh As New ServiceHistoryAPI()
+        Dim Result As New ServiceHistoryAPI()
         Try
             Dim json As String = HttpHelper.ExecuteRalroVexApi("shopgetservicehistory")
             If json <> String.Empty Then
-                lsh = Newtonsoft.Json.JsonConvert.DeserializeObject(Of ServiceHistoryAPI)(json)
+                Result = Newtonsoft.Json.JsonConvert.DeserializeObject(Of ServiceHistoryAPI)(json)
             End If
         Catch ex As Exception
         End Try
-        Return lsh
+        Return Result
     End Function
 
 End Class
