@@ -412,12 +412,12 @@ Public Class ServiceHistoryApiHelper
     Public Function MakeServiceHistoryInsertOrDeleteRequest(Of T As IServiceHistory)(Method As WebRequestHelper.RequestMethod, ServiceHistoryList As List(Of T), QueryStringParameters As List(Of KeyValuePair(Of String, String))) As WebRequestHelper.RequestResponse
         ' The instance is only used to read ServiceHistoryObjectType for the URL. T needs a
         ' parameterless constructor.
-        Dim ServiceHistoryObjectType As T = Activator.CreateInstance(GetType(T))
+        Dim EmptyItem As T = Activator.CreateInstance(GetType(T))
 
         'Build Request Object
         Dim requestData As New WebRequestHelper.RequestParameters With
                 {
-                   .Url = BASE_URL & INTERNAL_SHOP_URL & ServiceHistoryObjectType.ServiceHistoryObjectType.ToString(),
+                   .Url = BASE_URL & INTERNAL_SHOP_URL & EmptyItem.ServiceHistoryObjectType.ToString(),
                    .Method = Method,
                    .QueryStringParameters = QueryStringParameters,
                    .Data = ServiceHistoryUtilities.Serialize(ServiceHistoryList.ToArray())
@@ -427,12 +427,12 @@ Public Class ServiceHistoryApiHelper
     End Function
 
     Public Function MakeServiceHistoryGetRequest(Of T As IServiceHistory)(PostData As String, QueryStringParameters As List(Of KeyValuePair(Of String, String))) As IEnumerable(Of T)
-        Dim ServiceHistoryObjectType As T = Activator.CreateInstance(GetType(T))
+        Dim EmptyItem As T = Activator.CreateInstance(GetType(T))
 
         'Build Request Object
         Dim requestData As New WebRequestHelper.RequestParameters With
                 {
-                   .Url = BASE_URL & INTERNAL_SHOP_URL & ServiceHistoryObjectType.ServiceHistoryObjectType.ToString(),
+                   .Url = BASE_URL & INTERNAL_SHOP_URL & EmptyItem.ServiceHistoryObjectType.ToString(),
                    .Method = WebRequestHelper.RequestMethod.HttpGet,
                    .QueryStringParameters = QueryStringParameters,
                    .Data = ServiceHistoryUtilities.Serialize(PostData)
@@ -618,17 +618,17 @@ Public Class ServiceHistoryApiHelper
                         ' endpoint, named after that type's ServiceHistoryObjectType. Every loaded
                         ' assembly is scanned for non-interface types that implement
                         ' IServiceHistory.
-                        For Each d In AppDomain.CurrentDomain.GetAssemblies().SelectMany(Function(s) s.GetTypes()).Where(Function(typ) GetType(IServiceHistory).IsAssignableFrom(typ) And Not typ.IsInterface)
-                            ' dc is typed Object, so Add and Count below are bound at run time
+                        For Each ItemType In AppDomain.CurrentDomain.GetAssemblies().SelectMany(Function(s) s.GetTypes()).Where(Function(typ) GetType(IServiceHistory).IsAssignableFrom(typ) And Not typ.IsInterface)
+                            ' TypedDeleteList is typed Object, so Add and Count below are bound at run time
                             ' against a List of that concrete type.
-                            Dim dc = Activator.CreateInstance(GetType(List(Of )).MakeGenericType(New Type() {d}))
+                            Dim TypedDeleteList = Activator.CreateInstance(GetType(List(Of )).MakeGenericType(New Type() {ItemType}))
                             For Each DeleteObject In ServiceHistoryRealTimeDeleteList
-                                If DeleteObject.GetType() = d Then
-                                    dc.add(DeleteObject)
+                                If DeleteObject.GetType() = ItemType Then
+                                    TypedDeleteList.add(DeleteObject)
                                 End If
                             Next
-                            If dc.Count > 0 Then
-                                MakeServiceHistoryInsertOrDeleteRequest(WebRequestHelper.RequestMethod.HttpDelete, dc, Nothing)
+                            If TypedDeleteList.Count > 0 Then
+                                MakeServiceHistoryInsertOrDeleteRequest(WebRequestHelper.RequestMethod.HttpDelete, TypedDeleteList, Nothing)
                             End If
                         Next
                     End If
