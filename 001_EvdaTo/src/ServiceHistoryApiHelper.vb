@@ -514,7 +514,7 @@ Public Class ServiceHistoryApiHelper
                .Method = WebRequestHelper.RequestMethod.HttpPost,
                .Data = ServiceHistoryUtilities.Serialize(QueueList.ToArray())
             }
-        Dim requestResults As WebRequestHelper.RequestResponse = MakeApiRequest(requestData)
+        MakeApiRequest(requestData)
     End Sub
 
     Public Sub UploadHistory()
