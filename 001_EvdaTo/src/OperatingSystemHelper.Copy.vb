@@ -115,18 +115,18 @@ Public Class OperatingSystemHelper
         Try
             Dim CurrentProcess As Process = Process.GetCurrentProcess
 
-            For Each ProcessName As Process In Process.GetProcesses()
+            For Each RunningProcess As Process In Process.GetProcesses()
                 Try
-                If ProcessName.ProcessName = CurrentProcess.ProcessName Then
-                    If ProcessName.Id <> CurrentProcess.Id Then
-                        ProcessName.Kill()
+                If RunningProcess.ProcessName = CurrentProcess.ProcessName Then
+                    If RunningProcess.Id <> CurrentProcess.Id Then
+                        RunningProcess.Kill()
 
                         Dim Attempts As Integer = 0
 
                         Do
                             Attempts += 1
                             System.Threading.Thread.Sleep(10)
-                        Loop Until ProcessName.HasExited Or Attempts > 500
+                        Loop Until RunningProcess.HasExited Or Attempts > 500
 
                         Attempts += 0
                     End If
