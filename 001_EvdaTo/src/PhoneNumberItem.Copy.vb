@@ -192,13 +192,13 @@ End Class
             Return False
         End If
 
-        Dim cItem As PhoneNumberItem = TryCast(ServiceHistoryItem, PhoneNumberItem)
+        Dim Phone As PhoneNumberItem = TryCast(ServiceHistoryItem, PhoneNumberItem)
 
-        If cItem Is Nothing Then Return False
+        If Phone Is Nothing Then Return False
 
         ' The "|" keeps ids such as "1"+"23" and "12"+"3" from comparing equal. Two phones with
         ' the same PhoneID under different customers are not equal.
-        Return (cItem.Customer.GetServiceHistoryId & "|" & cItem.GetServiceHistoryId) = (Customer.GetServiceHistoryId & "|" & GetServiceHistoryId())
+        Return (Phone.Customer.GetServiceHistoryId & "|" & Phone.GetServiceHistoryId) = (Customer.GetServiceHistoryId & "|" & GetServiceHistoryId())
 
     End Function
     Public Overloads Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
