@@ -250,10 +250,10 @@ Public Class CustomerItem
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Me.GetType() IsNot ServiceHistoryItem.GetType Then Return False
 
-        Dim NoteJson1 As String = JsonHelper.Serialize(ServiceHistoryItem)
-        Dim NoteJson2 As String = JsonHelper.Serialize(Me)
+        Dim OtherJson As String = JsonHelper.Serialize(ServiceHistoryItem)
+        Dim ThisJson As String = JsonHelper.Serialize(Me)
 
-        Return NoteJson1 = NoteJson2
+        Return OtherJson = ThisJson
     End Function
 
     ''' <summary>
@@ -456,10 +456,10 @@ Public Class EmployeeItem
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
         If ServiceHistoryItem Is Nothing OrElse Me.GetType() IsNot ServiceHistoryItem.GetType Then Return False
 
-        Dim NoteJson1 As String = JsonHelper.Serialize(ServiceHistoryItem)
-        Dim NoteJson2 As String = JsonHelper.Serialize(Me)
+        Dim OtherJson As String = JsonHelper.Serialize(ServiceHistoryItem)
+        Dim ThisJson As String = JsonHelper.Serialize(Me)
 
-        Return NoteJson1 = NoteJson2
+        Return OtherJson = ThisJson
     End Function
 
     ''' <summary>
