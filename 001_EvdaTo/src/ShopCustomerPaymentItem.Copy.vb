@@ -76,9 +76,9 @@
         Else
             ' Compares the JSON text of both objects, so every serialized property must match, not
             ' just the id.
-            Dim b1 As String = JsonHelper.Serialize(ServiceHistoryItem)
-            Dim b2 As String = JsonHelper.Serialize(Me)
-            Return b1 = b2
+            Dim OtherJson As String = JsonHelper.Serialize(ServiceHistoryItem)
+            Dim ThisJson As String = JsonHelper.Serialize(Me)
+            Return OtherJson = ThisJson
         End If
     End Function
 
