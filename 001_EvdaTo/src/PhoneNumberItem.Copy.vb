@@ -220,8 +220,7 @@ End Class
     End Function
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
         ' Pairs the id with the bare digits, not the formatted number.
-        Dim outPair As New KeyValuePair(Of String, String)(PhoneID, PhoneNumber)
-        Return outPair
+        Return New KeyValuePair(Of String, String)(PhoneID, PhoneNumber)
     End Function
 End Class
 ''' <summary>
@@ -263,8 +262,7 @@ Public Class PhoneNumberLabelItem
         Return ServiceHistoryUtilities.CloneServiceHistory(Of PhoneNumberLabelItem)(Me, IsPopulated)
     End Function
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
-        Dim outPair As New KeyValuePair(Of String, String)(Description, Description)
-        Return outPair
+        Return New KeyValuePair(Of String, String)(Description, Description)
     End Function
     ''' <summary>
     ''' Implements the interface Equals without overriding Object.Equals.

@@ -92,8 +92,7 @@
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
         ' Key is the numeric id as text; value is the payment request Guid's string form.
-        Dim MyKeyValuePair As New KeyValuePair(Of String, String)(CStr(ShopCustomerPaymentId), PaymentRequestGuid.ToString)
-        Return MyKeyValuePair
+        Return New KeyValuePair(Of String, String)(CStr(ShopCustomerPaymentId), PaymentRequestGuid.ToString)
     End Function
 
     ''' <summary>

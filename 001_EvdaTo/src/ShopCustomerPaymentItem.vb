@@ -75,9 +75,7 @@ Public Class ShopCustomerPaymentItem
 
         ' Key is the numeric id as text and value is the payment request Guid, so an unsaved item
         ' gives key "0".
-        Dim KVP As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(Me.ShopCustomerPaymentId, Me.PaymentRequestGuid.ToString)
-
-        Return KVP
+        Return New KeyValuePair(Of String, String)(Me.ShopCustomerPaymentId, Me.PaymentRequestGuid.ToString)
     End Function
 
     Public Sub New()

@@ -195,15 +195,13 @@ Public Class CustomerItem
     End Function
 
     Public Function toNameKeyValuePair() As KeyValuePair(Of String, String)
-        Dim Output As New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
-        Return Output
+        Return New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany)
     End Function
 
     Public Function toNameAddressKeyValuePair() As KeyValuePair(Of String, String)
         ' The space is always inserted, so an empty name or address leaves a leading or
         ' trailing space.
-        Dim Output As New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany() & " " & GetFullAddress)
-        Return Output
+        Return New KeyValuePair(Of String, String)(CustomerID, GetCustomerCompany() & " " & GetFullAddress)
     End Function
 
     ''' <summary>

@@ -155,8 +155,7 @@
     ''' The key is VehicleID and the value is the year, make and model text.
     ''' </summary>
     Public Function toKeyValuePair() As KeyValuePair(Of String, String)
-        Dim RetVal As New KeyValuePair(Of String, String)(VehicleID, ToString)
-        Return RetVal
+        Return New KeyValuePair(Of String, String)(VehicleID, ToString)
     End Function
 End Class
 ''' <summary>

@@ -208,16 +208,14 @@ Public Class VehicleItem
         Return Output.Trim
     End Function
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
-        Dim Output = ServiceHistoryUtilities.CloneServiceHistory(Me, IsPopulated)
-        Return Output
+        Return ServiceHistoryUtilities.CloneServiceHistory(Me, IsPopulated)
     End Function
     ''' <summary>
     ''' Created specifically for vehicle multi-select local inventory search. Do generic elsewhere
     ''' </summary>
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' The key is VehicleID and the value is the short year, make and model text.
-        Dim Output = New KeyValuePair(Of String, String)(VehicleID, ToString)
-        Return Output
+        Return New KeyValuePair(Of String, String)(VehicleID, ToString)
 
     End Function
 End Class

@@ -230,8 +230,7 @@ Public Class WorkOrderItem
     ''' Key is the internal id and value is the order number shown to users.
     ''' </summary>
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
-        Dim Result As New KeyValuePair(Of String, String)(WorkOrderID, WorkOrderNumber)
-        Return Result
+        Return New KeyValuePair(Of String, String)(WorkOrderID, WorkOrderNumber)
     End Function
 
     ''' <summary>

@@ -289,8 +289,7 @@ Public Class WorkOrderItem
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' The key is the internal ID and the value is the number shown to users.
-        Dim kvp As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(Me.WorkOrderID, Me.WorkOrderNumber)
-        Return kvp
+        Return New KeyValuePair(Of String, String)(Me.WorkOrderID, Me.WorkOrderNumber)
     End Function
 End Class
 

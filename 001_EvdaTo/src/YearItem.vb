@@ -71,7 +71,6 @@ Public Class YearItem
 
     Public Function toKeyValuePair() As KeyValuePair(Of String, String) Implements IServiceHistory.toKeyValuePair
         ' The Integer year is converted to String for both the key and the value.
-        Dim kvp As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(Me.Year, Me.Year)
-        Return kvp
+        Return New KeyValuePair(Of String, String)(Me.Year, Me.Year)
     End Function
 End Class
