@@ -108,8 +108,7 @@ Public Class LineItemItem
     ''' No rules are checked, so the result is always an empty string.
     ''' </summary>
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim msg As String = String.Empty
-        Return msg.Trim
+        Return String.Empty
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone

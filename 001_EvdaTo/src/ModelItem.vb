@@ -80,9 +80,7 @@ Public Class ModelItem
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim message As String = String.Empty
-
-        Return message.Trim
+        Return String.Empty
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone

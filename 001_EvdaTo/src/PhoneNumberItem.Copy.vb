@@ -212,8 +212,7 @@ End Class
         Return Me
     End Function
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ErrMsg As String = String.Empty
-        Return ErrMsg.Trim()
+        Return String.Empty
     End Function
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
         Return ServiceHistoryUtilities.CloneServiceHistory(Of PhoneNumberItem)(Me, IsPopulated)

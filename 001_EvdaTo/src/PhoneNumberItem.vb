@@ -106,9 +106,7 @@ Public Class PhoneNumberItem
     ''' There are no rules here, so this always returns an empty string, meaning valid.
     ''' </summary>
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim Errors As String = String.Empty
-
-        Return Errors.Trim
+        Return String.Empty
     End Function
 	Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
 		Return ServiceHistoryUtilities.CloneServiceHistory(Me, IsPopulated)

@@ -63,10 +63,7 @@
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim Body As String = String.Empty
-
-
-        Return Body.Trim
+        Return String.Empty
     End Function
 
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals

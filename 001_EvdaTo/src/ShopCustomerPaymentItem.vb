@@ -50,8 +50,7 @@ Public Class ShopCustomerPaymentItem
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ErrorMsg As String = String.Empty
-        Return ErrorMsg.Trim
+        Return String.Empty
     End Function
 
     ''' <summary>

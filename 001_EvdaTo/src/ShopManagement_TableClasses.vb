@@ -471,8 +471,7 @@ Public Class EmployeeItem
     ''' Always returns an empty string, so every employee passes.
     ''' </summary>
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ErrorString As String = String.Empty
-        Return ErrorString.Trim
+        Return String.Empty
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone

@@ -217,9 +217,7 @@ Public Class WorkOrderItem
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim Result As String = String.Empty
-
-        Return Result.Trim
+        Return String.Empty
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone

@@ -276,8 +276,7 @@ Public Class WorkOrderItem
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ValidationMessage = String.Empty
-        Return ValidationMessage.Trim()
+        Return String.Empty
     End Function
 
     ''' <summary>

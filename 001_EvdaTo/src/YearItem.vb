@@ -61,8 +61,7 @@ Public Class YearItem
     End Function
 
     Public Function IsValid(IsPartner As Boolean) As String Implements IServiceHistory.IsValid
-        Dim ValidationMessage = String.Empty
-        Return ValidationMessage.Trim()
+        Return String.Empty
     End Function
 
     Public Function Clone(IsPopulated As Boolean) As IServiceHistory Implements IServiceHistory.Clone
