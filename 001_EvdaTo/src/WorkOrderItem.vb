@@ -149,22 +149,20 @@ Public Class WorkOrderItem
     ''' string.
     ''' </summary>
     Public Shared Function OrderTypeToDescription(Type As OrderType) As String
-        Dim Desc = String.Empty
         Select Case Type
             Case OrderType.Estimate : Return "Estimate"
             Case OrderType.Invoice : Return "Invoice"
             Case OrderType.RepairOrder : Return "Repair Order"
         End Select
-        Return Desc
+        Return String.Empty
     End Function
     Public Shared Function OrderTypeToShortDescription(Type As OrderType) As String
-        Dim Desc = String.Empty
         Select Case Type
             Case OrderType.Estimate : Return "EST"
             Case OrderType.Invoice : Return "INV"
             Case OrderType.RepairOrder : Return "RO"
         End Select
-        Return Desc
+        Return String.Empty
     End Function
     ''' <summary>
     ''' For example, a repair order numbered 1234 gives "RO #1234".
