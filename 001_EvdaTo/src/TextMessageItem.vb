@@ -66,14 +66,12 @@ Public Class TextMessageItem
     End Function
 
     Public Function IsValid() As Boolean
-        Dim Res As Boolean = True
-
         ' see if this message contains a disallowed image (inline image - contains src)
         If Message.Contains("img src") Then
             Return False
         End If
 
-        Return Res
+        Return True
     End Function
 
     Public Function IsAchievement() As Boolean
