@@ -33,7 +33,6 @@ Public Class XmlHelper
 
             Dim xDoc As System.Xml.Linq.XDocument = System.Xml.Linq.XDocument.Parse(xml)
             Dim RootElement As System.Xml.Linq.XElement = xDoc.Root
-            Dim RootAttributes = RootElement.Elements.Attributes
 
             For Each Element As System.Xml.Linq.XElement In RootElement.Elements
 
