@@ -141,7 +141,6 @@ Partial Public Class ShopManagementSoldemexFirebird
         'BOT_LSP_ADVSCHED
         'Changes for postgre included
         If Not lTables.Contains("BOT_LSP_ADVSCHED") Then
-            'ARV-3023: Issue in Text BSP Recurrence Lightspeed 
             testString = String.Empty
             testString += "              CREATE TABLE BOT_LSP_AdvSched ("
             testString += "              	AdvSchedId int ,"
