@@ -401,26 +401,26 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub PerformPostInstallSteps(InstallationInfo As InstallationInfoItem)
-        Dim Key1 As RegistryKey = Nothing
+        Dim RegKey As RegistryKey = Nothing
 
         Try
             ' The key is opened writable so SetValue can work. If any key in the path is
-            ' missing, Key1 stays Nothing and the toolbar step is skipped, but the shop record
+            ' missing, RegKey stays Nothing and the toolbar step is skipped, but the shop record
             ' is still updated.
-            Key1 = OpenRegistryPath(Registry.CurrentUser, True, "Software", "Progressive Automotive Systems", "R.O. Writer", "Toolbar")
+            RegKey = OpenRegistryPath(Registry.CurrentUser, True, "Software", "Progressive Automotive Systems", "R.O. Writer", "Toolbar")
         Catch ex1 As Exception
         End Try
 
-        If (Key1 IsNot Nothing) Then
+        If (RegKey IsNot Nothing) Then
             ' These values fill toolbar slot 1 and replace whatever button was there.
-            Key1.SetValue("AppWindowTitle1", "Pro Pack", RegistryValueKind.String)
-            Key1.SetValue("ButtonCaption1", "Pro Pack", RegistryValueKind.String)
-            Key1.SetValue("ButtonTooltip1", "Pro Pack", RegistryValueKind.String)
-            Key1.SetValue("ImageFile1", "", RegistryValueKind.String)
+            RegKey.SetValue("AppWindowTitle1", "Pro Pack", RegistryValueKind.String)
+            RegKey.SetValue("ButtonCaption1", "Pro Pack", RegistryValueKind.String)
+            RegKey.SetValue("ButtonTooltip1", "Pro Pack", RegistryValueKind.String)
+            RegKey.SetValue("ImageFile1", "", RegistryValueKind.String)
             ' AppPath() is concatenated directly, so it must end with a path separator.
-            Key1.SetValue("ProgToRun1", AppPath() + "bot_launcher.exe", RegistryValueKind.String)
-            Key1.SetValue("ShowButton1", "1", RegistryValueKind.String)
-            Key1.Close()
+            RegKey.SetValue("ProgToRun1", AppPath() + "bot_launcher.exe", RegistryValueKind.String)
+            RegKey.SetValue("ShowButton1", "1", RegistryValueKind.String)
+            RegKey.Close()
         End If
 
         UpdateShop(InstallationInfo.Shop)

@@ -433,19 +433,19 @@ Partial Public Class ShopManagementROWriterSQL
 
 
     Public Overrides Sub InsertWorkOrderRewardsPoints(ShopManagementWorkOrder As WorkOrderItem, RewardsTransaction As BayIQHelper.TransactionData)
-        Dim sql2 = String.Empty
-        sql2 &= " INSERT INTO {0} (RO_NO, LABOR_OP, DESC_LINES, Charge, ITEM_NO,  LICNO, REC_Status, ROWID)"
+        Dim sql = String.Empty
+        sql &= " INSERT INTO {0} (RO_NO, LABOR_OP, DESC_LINES, Charge, ITEM_NO,  LICNO, REC_Status, ROWID)"
         ' REC_Status 1 matches what GetLineItems reads for estimates and repair orders, while
         ' invoices are read with status 0.
-        sql2 &= " SELECT ?, 0, 'Rewards Points', ?, '99', ?, 1, NEWID()"
+        sql &= " SELECT ?, 0, 'Rewards Points', ?, '99', ?, 1, NEWID()"
         Dim WhichTable As String = "Labor"
         ' Only estimates go to ELabor; repair orders and invoices both use Labor.
         If ShopManagementWorkOrder.WorkOrderType = WorkOrderItem.OrderType.Estimate Then
             WhichTable = "ELabor"
         End If
-        sql2 = String.Format(sql2, WhichTable)
+        sql = String.Format(sql, WhichTable)
 
-        Dim cmd As Odbc.OdbcCommand = New Odbc.OdbcCommand(sql2)
+        Dim cmd As Odbc.OdbcCommand = New Odbc.OdbcCommand(sql)
         cmd.Parameters.AddWithValue("@RO_NO", CStr(ShopManagementWorkOrder.WorkOrderID))
         ' Negated so the rewards line lowers the order total. Example: point_dollar 5.00 is stored
         ' as Charge -5.00.

@@ -202,14 +202,14 @@ Partial Public Class ShopManagementSoldemexFirebird
     Public Overrides Function GetInspectionPointDetails(MPIPointID As Integer) As InspectionPointItem
         ' If no live point matches, the default item is returned unchanged. Both Category and
         ' CategoryID are taken from the CategoryID column.
-        Dim Return1 As New InspectionPointItem
+        Dim Point As New InspectionPointItem
         Dim SQL As String = String.Empty
         SQL += " SELECT BOT_MPI_Point.* "
         SQL += " FROM  BOT_MPI_Point "
         SQL += " WHERE MPIPointID = {0} AND IsDeleted <> 1 "
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, MPIPointID))
         For Each dr As DataRow In dt.Rows
-            With Return1
+            With Point
                 .MPIPointID = CInt(dr("MPIPointID"))
                 .Description = CStr(dr("Description"))
                 .MonthInterval = CInt(dr("MonthInterval"))
@@ -218,7 +218,7 @@ Partial Public Class ShopManagementSoldemexFirebird
                 .CategoryID = CStr(CheckDbNull(dr("CategoryID"), String.Empty))
             End With
         Next
-        Return Return1
+        Return Point
 
     End Function
 

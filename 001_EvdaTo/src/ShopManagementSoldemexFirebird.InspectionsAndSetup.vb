@@ -384,41 +384,41 @@ Partial Public Class ShopManagementSoldemexFirebird
 
             _DatabaseConnection.Execute(SQL)
 
-            Dim SB3 As New Text.StringBuilder
-            SB3.AppendLine("SELECT BOT_MPI_Group.MPIGroupID, BOT_MPI_Point.MPIPointID, 0 AS SequenceNo  ")
-            SB3.AppendLine("        FROM BOT_MPI_Point ")
+            Dim GroupPointQuery As New Text.StringBuilder
+            GroupPointQuery.AppendLine("SELECT BOT_MPI_Group.MPIGroupID, BOT_MPI_Point.MPIPointID, 0 AS SequenceNo  ")
+            GroupPointQuery.AppendLine("        FROM BOT_MPI_Point ")
             ' Points are tied back to their report category by Description, MonthInterval and
             ' MileInterval together.
-            SB3.AppendLine("        INNER JOIN BOT_Report_Category ON BOT_MPI_Point.Description = BOT_Report_Category.Description ")
-            SB3.AppendLine("                                      AND BOT_MPI_Point.MonthInterval = BOT_Report_Category.MonthInterval ")
-            SB3.AppendLine("                                      AND BOT_MPI_Point.MileInterval = BOT_Report_Category.MileInterval ")
-            SB3.AppendLine("        INNER JOIN BOT_MPI_Group ON BOT_Report_Category.GroupName = BOT_MPI_Group.GroupName ")
-            SB3.AppendLine("        ORDER BY BOT_MPI_Group.GroupName, BOT_MPI_Point.Description ")
+            GroupPointQuery.AppendLine("        INNER JOIN BOT_Report_Category ON BOT_MPI_Point.Description = BOT_Report_Category.Description ")
+            GroupPointQuery.AppendLine("                                      AND BOT_MPI_Point.MonthInterval = BOT_Report_Category.MonthInterval ")
+            GroupPointQuery.AppendLine("                                      AND BOT_MPI_Point.MileInterval = BOT_Report_Category.MileInterval ")
+            GroupPointQuery.AppendLine("        INNER JOIN BOT_MPI_Group ON BOT_Report_Category.GroupName = BOT_MPI_Group.GroupName ")
+            GroupPointQuery.AppendLine("        ORDER BY BOT_MPI_Group.GroupName, BOT_MPI_Point.Description ")
 
-            Dim DT2 As DataTable = _DatabaseConnection.FillDataTable(SB3.ToString)
-            If DT2.Rows.Count > 0 Then
+            Dim GroupPoints As DataTable = _DatabaseConnection.FillDataTable(GroupPointQuery.ToString)
+            If GroupPoints.Rows.Count > 0 Then
 
                 ' Numbering restarts at 0 whenever MPIGroupID changes. This relies on the
                 ' ORDER BY keeping each group's rows together, so rows for groups 7, 7, 8 get
                 ' 0, 1, 0.
-                Dim CurrentGroup As Integer = DT2.Rows(0).Item("MPIGroupID")
-                Dim Counter2 As Integer = 0
-                For Each Row As DataRow In DT2.Rows
+                Dim CurrentGroup As Integer = GroupPoints.Rows(0).Item("MPIGroupID")
+                Dim PointSequenceNo As Integer = 0
+                For Each Row As DataRow In GroupPoints.Rows
                     If CurrentGroup <> Row("MPIGroupID") Then
-                        Counter2 = 0
+                        PointSequenceNo = 0
                         CurrentGroup = Row("MPIGroupID")
                     End If
-                    Row("SequenceNo") = Counter2
-                    Counter2 += 1
+                    Row("SequenceNo") = PointSequenceNo
+                    PointSequenceNo += 1
                 Next
 
-                Dim SB2 As New Text.StringBuilder
-                For Each Row As DataRow In DT2.Rows
-                    SB2.Length = 0
-                    SB2.AppendLine("INSERT INTO BOT_MPI_GroupPoint (MPIGroupPointId, MPIGroupID, MPIPointID, SequenceNo) ")
-                    SB2.AppendLine("VALUES (NEXT VALUE FOR BOT_MPI_GroupPoint_GEN, ")
-                    SB2.AppendLine("     " & Row("MPIGroupID") & ", " & Row("MPIPointID") & ", " & Row("SequenceNo") & ");")
-                    _DatabaseConnection.Execute(SB2.ToString)
+                Dim GroupPointInsert As New Text.StringBuilder
+                For Each Row As DataRow In GroupPoints.Rows
+                    GroupPointInsert.Length = 0
+                    GroupPointInsert.AppendLine("INSERT INTO BOT_MPI_GroupPoint (MPIGroupPointId, MPIGroupID, MPIPointID, SequenceNo) ")
+                    GroupPointInsert.AppendLine("VALUES (NEXT VALUE FOR BOT_MPI_GroupPoint_GEN, ")
+                    GroupPointInsert.AppendLine("     " & Row("MPIGroupID") & ", " & Row("MPIPointID") & ", " & Row("SequenceNo") & ");")
+                    _DatabaseConnection.Execute(GroupPointInsert.ToString)
                 Next
             End If
         End If

@@ -17,13 +17,13 @@ Partial Public Class ShopManagementSoldemexFirebird
             Review.AverageRating = dr("AverageRating")
             Review.TotalRatings = dr("TotalRatings")
 
-            For Each dr2 As DataRow In ReviewDetails.Rows
-                If dr2("SourceID") = Review.Source Then
+            For Each drDetail As DataRow In ReviewDetails.Rows
+                If drDetail("SourceID") = Review.Source Then
                     Dim ReviewDetail As New ReviewItem.ReviewDetailItem(Review.Source)
-                    ReviewDetail.Person = dr2("Person")
-                    ReviewDetail.RatingValue = dr2("RatingValue")
-                    ReviewDetail.ReviewText = dr2("ReviewText")
-                    ReviewDetail.ReviewDate = dr2("ReviewDate")
+                    ReviewDetail.Person = drDetail("Person")
+                    ReviewDetail.RatingValue = drDetail("RatingValue")
+                    ReviewDetail.ReviewText = drDetail("ReviewText")
+                    ReviewDetail.ReviewDate = drDetail("ReviewDate")
 
                     Review.ReviewDetails.Add(ReviewDetail)
                 End If

@@ -34,9 +34,9 @@ Partial Public Class ShopManagementSoldemexFirebird
 #Region "Advanced Schedule"
 
     Public Overrides Sub DeleteAdvancedSchedule(AdvancedSchedule As AdvancedScheduleItem)
-        Dim objCommand1 As OdbcCommand = New OdbcCommand("DELETE FROM BOT_LSP_AdvSched WHERE AdvSchedID = ?")
-        objCommand1.Parameters.AddWithValue("@AdvSchedID", AdvancedSchedule.AdvancedScheduleID)
-        _DatabaseConnection.Execute(objCommand1)
+        Dim cmd As OdbcCommand = New OdbcCommand("DELETE FROM BOT_LSP_AdvSched WHERE AdvSchedID = ?")
+        cmd.Parameters.AddWithValue("@AdvSchedID", AdvancedSchedule.AdvancedScheduleID)
+        _DatabaseConnection.Execute(cmd)
     End Sub
 
     Public Overrides Function GetAdvancedSchedules() As List(Of AdvancedScheduleItem)
@@ -78,17 +78,17 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim SQL As String = String.Empty
         SQL &= " INSERT INTO BOT_LSP_AdvSched (AdvSchedId, Rank, CannedJobId,AutoAddRec,RecText,AutoAddAppt,ApptLaborHrs,OdoInterval,DaysInterval)"
         SQL &= " VALUES (GEN_ID(BOT_LSP_AdvSched_GEN, 1), 1, ?,?,?,?,?,?,?)"
-        Dim objCommand1 As OdbcCommand = New OdbcCommand(SQL)
+        Dim cmd As OdbcCommand = New OdbcCommand(SQL)
 
-        objCommand1.Parameters.AddWithValue("@CannedJobID", AdvancedSchedule.CannedJob.CannedJobID)
-        objCommand1.Parameters.AddWithValue("@AutoAddRec", If(AdvancedSchedule.AutoAddRecommendation, -1, 0))
-        objCommand1.Parameters.AddWithValue("@RecText", AdvancedSchedule.Recommendation)
-        objCommand1.Parameters.AddWithValue("@AutoAddAppt", If(AdvancedSchedule.AutoAddAppointment, -1, 0))
-        objCommand1.Parameters.AddWithValue("@ApptLaborHrs", AdvancedSchedule.LaborHours)
-        objCommand1.Parameters.AddWithValue("@OdoInterval", AdvancedSchedule.OdometerInterval)
-        objCommand1.Parameters.AddWithValue("@DaysInterval", AdvancedSchedule.DaysInterval)
+        cmd.Parameters.AddWithValue("@CannedJobID", AdvancedSchedule.CannedJob.CannedJobID)
+        cmd.Parameters.AddWithValue("@AutoAddRec", If(AdvancedSchedule.AutoAddRecommendation, -1, 0))
+        cmd.Parameters.AddWithValue("@RecText", AdvancedSchedule.Recommendation)
+        cmd.Parameters.AddWithValue("@AutoAddAppt", If(AdvancedSchedule.AutoAddAppointment, -1, 0))
+        cmd.Parameters.AddWithValue("@ApptLaborHrs", AdvancedSchedule.LaborHours)
+        cmd.Parameters.AddWithValue("@OdoInterval", AdvancedSchedule.OdometerInterval)
+        cmd.Parameters.AddWithValue("@DaysInterval", AdvancedSchedule.DaysInterval)
 
-        _DatabaseConnection.Execute(objCommand1)
+        _DatabaseConnection.Execute(cmd)
 
     End Sub
 
@@ -123,13 +123,13 @@ Partial Public Class ShopManagementSoldemexFirebird
             If Not LubeSticker.WorkOrder.Vehicle Is Nothing Then
                 If IsNumeric(LubeSticker.WorkOrder.Vehicle.VehicleID) Then
                     Dim SQL As String = "INSERT INTO BOT_LSP_Selection (SelectionID, VehicleID, AddOdom, AddDays, OilViscosity, OilType, DatePerformed) VALUES (GEN_ID(BOT_LSP_Selection_GEN, 1), ?, ?, ?, ?, ?, CURRENT_TIMESTAMP)"
-                    Dim objCommand1 As OdbcCommand = New OdbcCommand(SQL)
-                    objCommand1.Parameters.AddWithValue("@VehicleID", LubeSticker.WorkOrder.Vehicle.VehicleID)
-                    objCommand1.Parameters.AddWithValue("@AddOdom", LubeSticker.Interval.AddOdometer)
-                    objCommand1.Parameters.AddWithValue("@AddDays", LubeSticker.Interval.AddDays)
-                    objCommand1.Parameters.AddWithValue("@OilViscosity", LubeSticker.Viscosity)
-                    objCommand1.Parameters.AddWithValue("@OilType", LubeSticker.Interval.Description)
-                    _DatabaseConnection.Execute(objCommand1)
+                    Dim cmd As OdbcCommand = New OdbcCommand(SQL)
+                    cmd.Parameters.AddWithValue("@VehicleID", LubeSticker.WorkOrder.Vehicle.VehicleID)
+                    cmd.Parameters.AddWithValue("@AddOdom", LubeSticker.Interval.AddOdometer)
+                    cmd.Parameters.AddWithValue("@AddDays", LubeSticker.Interval.AddDays)
+                    cmd.Parameters.AddWithValue("@OilViscosity", LubeSticker.Viscosity)
+                    cmd.Parameters.AddWithValue("@OilType", LubeSticker.Interval.Description)
+                    _DatabaseConnection.Execute(cmd)
                 End If
             End If
         End If
@@ -254,9 +254,9 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
 
     Public Overrides Sub DeleteCoupon(Coupon As CouponItem)
-        Dim objCommand1 As OdbcCommand = New OdbcCommand("DELETE FROM BOT_Report_Coupons WHERE CouponID = ?")
-        objCommand1.Parameters.AddWithValue("@CouponID", Coupon.CouponID)
-        _DatabaseConnection.Execute(objCommand1)
+        Dim cmd As OdbcCommand = New OdbcCommand("DELETE FROM BOT_Report_Coupons WHERE CouponID = ?")
+        cmd.Parameters.AddWithValue("@CouponID", Coupon.CouponID)
+        _DatabaseConnection.Execute(cmd)
     End Sub
 
     Public Overrides Sub InsertCoupon(Coupon As CouponItem)
@@ -264,13 +264,13 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim SQL As String = String.Empty
         SQL &= "   INSERT INTO BOT_Report_Coupons (CouponID, CouponTitle, CouponDescription, CouponDisclaimer, CategoryID)"
         SQL &= "   VALUES ( NEXT VALUE FOR BOT_Report_Coupons_GEN, ?, ?, ?, ? )"
-        Dim objCommand1 As OdbcCommand = New OdbcCommand(SQL)
-        objCommand1.Parameters.AddWithValue("@CouponTitle", If(Coupon.Title, String.Empty))
-        objCommand1.Parameters.AddWithValue("@CouponDescription", If(Coupon.Description, String.Empty))
-        objCommand1.Parameters.AddWithValue("@CouponDisclaimer", If(Coupon.Disclaimer, String.Empty))
-        objCommand1.Parameters.AddWithValue("@CategoryID", If(Coupon.CategoryID, String.Empty))
+        Dim cmd As OdbcCommand = New OdbcCommand(SQL)
+        cmd.Parameters.AddWithValue("@CouponTitle", If(Coupon.Title, String.Empty))
+        cmd.Parameters.AddWithValue("@CouponDescription", If(Coupon.Description, String.Empty))
+        cmd.Parameters.AddWithValue("@CouponDisclaimer", If(Coupon.Disclaimer, String.Empty))
+        cmd.Parameters.AddWithValue("@CategoryID", If(Coupon.CategoryID, String.Empty))
 
-        _DatabaseConnection.Execute(objCommand1)
+        _DatabaseConnection.Execute(cmd)
 
     End Sub
 
@@ -388,11 +388,11 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
 
     Public Overrides Sub UpdateWorkOrderOdometer(WorkOrder As WorkOrderItem)
-        Dim objCommand1 As OdbcCommand = New OdbcCommand(" UPDATE ROH SET ODOMETERIN = ?, ODOMETEROUT = ? WHERE ROID = ? ")
-        objCommand1.Parameters.AddWithValue("@OdometerIn", WorkOrder.OdometerIn)
-        objCommand1.Parameters.AddWithValue("@OdometerOut", WorkOrder.OdometerOut)
-        objCommand1.Parameters.AddWithValue("@ROID", WorkOrder.WorkOrderID)
-        _DatabaseConnection.Execute(objCommand1)
+        Dim cmd As OdbcCommand = New OdbcCommand(" UPDATE ROH SET ODOMETERIN = ?, ODOMETEROUT = ? WHERE ROID = ? ")
+        cmd.Parameters.AddWithValue("@OdometerIn", WorkOrder.OdometerIn)
+        cmd.Parameters.AddWithValue("@OdometerOut", WorkOrder.OdometerOut)
+        cmd.Parameters.AddWithValue("@ROID", WorkOrder.WorkOrderID)
+        _DatabaseConnection.Execute(cmd)
     End Sub
 
     Public Overrides Function GetInspectionTemplates() As List(Of InspectionItem)

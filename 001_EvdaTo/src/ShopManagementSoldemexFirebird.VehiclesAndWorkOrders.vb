@@ -331,16 +331,16 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim hMain As IntPtr = Win32Helper.FindWindow("TFrmMain", vbNullString)
         Dim hMDIClient As IntPtr = Win32Helper.FindWindowEx(hMain, IntPtr.Zero, "MDIClient", vbNullString)
         Dim hFrmWO As IntPtr = Win32Helper.FindWindowEx(hMDIClient, IntPtr.Zero, "TFrmWO", vbNullString)
-        Dim hPanel1 As IntPtr = Win32Helper.FindWindowEx(hFrmWO, IntPtr.Zero, "TPanel", vbNullString)
-        Dim htabs As IntPtr = Win32Helper.FindWindowEx(hPanel1, IntPtr.Zero, "TExtTabControl", vbNullString)
+        Dim hPanel As IntPtr = Win32Helper.FindWindowEx(hFrmWO, IntPtr.Zero, "TPanel", vbNullString)
+        Dim htabs As IntPtr = Win32Helper.FindWindowEx(hPanel, IntPtr.Zero, "TExtTabControl", vbNullString)
         Dim hPageControl As IntPtr = Win32Helper.FindWindowEx(htabs, IntPtr.Zero, "TExtPageControl", vbNullString)
         Dim hSheet As IntPtr = Win32Helper.FindWindowEx(hPageControl, IntPtr.Zero, "TTabSheet", vbNullString)
         hSheet = Win32Helper.FindWindowEx(hPageControl, hSheet, "TTabSheet", vbNullString)
         hSheet = Win32Helper.FindWindowEx(hPageControl, hSheet, "TTabSheet", vbNullString)
-        hPanel1 = Win32Helper.FindWindowEx(hSheet, IntPtr.Zero, "TPanel", vbNullString)
-        hPanel1 = Win32Helper.FindWindowEx(hSheet, hPanel1, "TPanel", vbNullString)
-        hPanel1 = Win32Helper.FindWindowEx(hPanel1, IntPtr.Zero, "TPanel", vbNullString)
-        Dim hgroupBox As IntPtr = Win32Helper.FindWindowEx(hPanel1, IntPtr.Zero, "TGroupBox", vbNullString)
+        hPanel = Win32Helper.FindWindowEx(hSheet, IntPtr.Zero, "TPanel", vbNullString)
+        hPanel = Win32Helper.FindWindowEx(hSheet, hPanel, "TPanel", vbNullString)
+        hPanel = Win32Helper.FindWindowEx(hPanel, IntPtr.Zero, "TPanel", vbNullString)
+        Dim hgroupBox As IntPtr = Win32Helper.FindWindowEx(hPanel, IntPtr.Zero, "TGroupBox", vbNullString)
         Dim hDbEditIn As IntPtr = Win32Helper.FindWindowEx(hgroupBox, IntPtr.Zero, "TwwDBEdit", vbNullString)
         Dim hDbEditOut As IntPtr = Win32Helper.FindWindowEx(hgroupBox, hDbEditIn, "TwwDBEdit", vbNullString)
         Dim TextIn As String = Win32Helper.GetTextFromHandle(hDbEditIn)
@@ -388,7 +388,7 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Sub
 
     Private Function ParseCannedJobsDataTable(ByVal Results As DataTable) As List(Of CannedJobItem)
-        Dim results2 As New List(Of CannedJobItem)
+        Dim CannedJobs As New List(Of CannedJobItem)
         For Each row As DataRow In Results.Rows
             Dim cannedJob As New CannedJobItem()
             cannedJob.CannedJobID = CStr(row("CannedJobID"))
@@ -397,9 +397,9 @@ Partial Public Class ShopManagementSoldemexFirebird
             cannedJob.CategoryID = CheckDbNull(row("CategoryID"), String.Empty)
             cannedJob.Category = CheckDbNull(row("Category"), String.Empty)
             cannedJob.DisplayName = cannedJob.Name & " - " & cannedJob.Description
-            results2.Add(cannedJob)
+            CannedJobs.Add(cannedJob)
         Next
-        Return results2
+        Return CannedJobs
     End Function
 
 End Class
