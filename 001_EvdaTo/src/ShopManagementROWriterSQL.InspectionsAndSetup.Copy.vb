@@ -375,7 +375,7 @@ Partial Public Class ShopManagementROWriterSQL
                 ' The address of this computer is used because, in this branch, the
                 ' configuration is flagged as having to run on the database host.
                 MobileConfig.IPAddress = NetworkComputerHelper.GetLocalIPAddress()
-            Catch ex2 As Exception
+            Catch ex As Exception
             End Try
         End If
 
@@ -408,7 +408,7 @@ Partial Public Class ShopManagementROWriterSQL
             ' missing, RegKey stays Nothing and the toolbar step is skipped, but the shop record
             ' is still updated.
             RegKey = OpenRegistryPath(Registry.CurrentUser, True, "Software", "Progressive Automotive Systems", "R.O. Writer", "Toolbar")
-        Catch ex1 As Exception
+        Catch ex As Exception
         End Try
 
         If (RegKey IsNot Nothing) Then

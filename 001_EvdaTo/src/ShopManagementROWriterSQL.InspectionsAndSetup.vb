@@ -441,7 +441,7 @@ Partial Class ShopManagementROWriterSQL
                 MobileConfig.Port = CStr(Key.GetValue("TcpPort"))
 
                 Key.Close()
-            Catch ex1 As Exception
+            Catch ex As Exception
             End Try
 
             Try
