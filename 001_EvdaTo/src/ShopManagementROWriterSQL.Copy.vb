@@ -428,7 +428,7 @@ Partial Public Class ShopManagementROWriterSQL
             oEmployee.Name = oEmployee.LastName
 
             oEmployee.EmployeeID = Utilities.CheckDbNull(row("EmployeeID").ToString, String.Empty)
-            oEmployee.EmployeeType = Utilities.CheckDbNull(row("EmployeeType"), CInt(0))
+            oEmployee.EmployeeType = Utilities.CheckDbNull(row("EmployeeType"), 0)
 
             ' Rows lacking either a name or an ID are dropped.
             If oEmployee.Name <> String.Empty AndAlso oEmployee.EmployeeID <> String.Empty Then

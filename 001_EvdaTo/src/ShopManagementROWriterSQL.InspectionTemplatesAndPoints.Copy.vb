@@ -34,7 +34,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Sub
 
     Public Overrides Sub UpdateInspectionTemplate(Inspection As InspectionItem)
-        Dim SQL As String = String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = '{0}'", Parameter(CStr(Inspection.MPIHeaderID)), Parameter(Inspection.Title))
+        Dim SQL As String = String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = '{0}'", Parameter(Inspection.MPIHeaderID), Parameter(Inspection.Title))
         _DatabaseConnection.Execute(SQL)
 
     End Sub
@@ -63,7 +63,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Sub
 
     Public Overrides Sub DeleteInspectionPointCannedJob(MPIPointID As Integer, CannedJob As CannedJobItem)
-        Dim SQL As String = String.Format("DELETE FROM BOT_MPI_PointCannedJob WHERE CannedJobID = '{0}' AND MPIPointID = {1}", Parameter(CStr(CannedJob.CannedJobID)), MPIPointID)
+        Dim SQL As String = String.Format("DELETE FROM BOT_MPI_PointCannedJob WHERE CannedJobID = '{0}' AND MPIPointID = {1}", Parameter(CannedJob.CannedJobID), MPIPointID)
         _DatabaseConnection.Execute(SQL)
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub InsertInspectionPointCannedJob(MPIPointID As Integer, CannedJob As CannedJobItem)
-        Dim SQL As String = String.Format("INSERT INTO BOT_MPI_PointCannedJob(MPIPointID, CannedJobID) VALUES ({0}, '{1}')", MPIPointID, Parameter(CStr(CannedJob.CannedJobID)))
+        Dim SQL As String = String.Format("INSERT INTO BOT_MPI_PointCannedJob(MPIPointID, CannedJobID) VALUES ({0}, '{1}')", MPIPointID, Parameter(CannedJob.CannedJobID))
         _DatabaseConnection.Execute(SQL)
     End Sub
 
@@ -243,11 +243,11 @@ Partial Public Class ShopManagementROWriterSQL
 
     Public Overrides Sub DeleteWelcomeStationPopularJob(CannedJob As CannedJobItem)
         ' The ID is wrapped in braces here, so CannedJobID must arrive without them.
-        _DatabaseConnection.Execute("DELETE FROM BOT_Kiosk_Joblist WHERE CannedJobID = '{" & Parameter(CStr(CannedJob.CannedJobID)) & "}'")
+        _DatabaseConnection.Execute("DELETE FROM BOT_Kiosk_Joblist WHERE CannedJobID = '{" & Parameter(CannedJob.CannedJobID) & "}'")
     End Sub
 
     Public Overrides Sub DeleteWelcomeStationUpsell(Upsell As UpsellItem)
-        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_Kiosk_Upsell_Jobs WHERE ID = '{0}'", Parameter(CStr(Upsell.ID))))
+        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_Kiosk_Upsell_Jobs WHERE ID = '{0}'", Parameter(Upsell.ID)))
     End Sub
 
     ''' <summary>
@@ -275,7 +275,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Sub InsertWelcomeStationPopularJob(CannedJob As CannedJobItem)
-        _DatabaseConnection.Execute("INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ('{" & GuidText(CStr(CannedJob.CannedJobID)) & "}')")
+        _DatabaseConnection.Execute("INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ('{" & GuidText(CannedJob.CannedJobID) & "}')")
     End Sub
 
     Public Overrides Sub InsertWelcomeStationUpsell(Upsell As UpsellItem)
@@ -390,9 +390,9 @@ Partial Public Class ShopManagementROWriterSQL
             Inspection.DateTimeStamp = CDate(DR("InspectionDate"))
             Inspection.Status = CStr(DR("InspectionStatus"))
             ' NULL colour totals read as 0.
-            Inspection.GreenTotal = CInt(CheckDbNull(DR("GreenTotal"), CInt(0)))
-            Inspection.YellowTotal = CInt(CheckDbNull(DR("YellowTotal"), CInt(0)))
-            Inspection.RedTotal = CInt(CheckDbNull(DR("RedTotal"), CInt(0)))
+            Inspection.GreenTotal = CInt(CheckDbNull(DR("GreenTotal"), 0))
+            Inspection.YellowTotal = CInt(CheckDbNull(DR("YellowTotal"), 0))
+            Inspection.RedTotal = CInt(CheckDbNull(DR("RedTotal"), 0))
             Inspection.Technician = New EmployeeItem
             Inspection.Technician.Name = CStr(DR("Technician"))
 

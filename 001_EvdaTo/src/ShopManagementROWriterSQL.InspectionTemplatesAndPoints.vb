@@ -28,7 +28,7 @@ Partial Public Class ShopManagementROWriterSQL
         _DatabaseConnection.Execute(Sql)
     End Sub
     Public Overrides Sub UpdateInspectionTemplate(Inspection As InspectionItem)
-        _DatabaseConnection.Execute(String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = '{0}'", Parameter(CStr(Inspection.MPIHeaderID)), Parameter(Inspection.Title)))
+        _DatabaseConnection.Execute(String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = '{0}'", Parameter(Inspection.MPIHeaderID), Parameter(Inspection.Title)))
     End Sub
     Public Overrides Function GetInspectionPoints() As List(Of InspectionPointItem)
         Dim Points As New List(Of InspectionPointItem)
@@ -181,7 +181,7 @@ Partial Public Class ShopManagementROWriterSQL
     End Sub
 
     Public Overrides Sub DeleteWelcomeStationUpsell(Upsell As UpsellItem)
-        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_Kiosk_Upsell_Jobs WHERE ID = '{0}'", Parameter(CStr(Upsell.ID))))
+        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_Kiosk_Upsell_Jobs WHERE ID = '{0}'", Parameter(Upsell.ID)))
     End Sub
     Public Overrides Function GetWelcomeStationUpsells() As List(Of UpsellItem)
         Dim Upsells As New List(Of UpsellItem)

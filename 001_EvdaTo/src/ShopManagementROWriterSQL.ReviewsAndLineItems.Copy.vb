@@ -217,7 +217,7 @@ Partial Public Class ShopManagementROWriterSQL
         End Select
 
 
-        sql = String.Format(sql, StartOfTables & "Labor", StartOfTables & "Parts", Replace(CStr(WorkOrder.WorkOrderID), "'", "''"))
+        sql = String.Format(sql, StartOfTables & "Labor", StartOfTables & "Parts", Replace(WorkOrder.WorkOrderID, "'", "''"))
 
         Dim results As DataTable = _DatabaseConnection.FillDataTable(sql)
         Dim items As New List(Of LineItemItem)
@@ -328,7 +328,7 @@ Partial Public Class ShopManagementROWriterSQL
         End Select
 
 
-        sql = String.Format(sql, Replace(CStr(WorkOrder.WorkOrderID), "'", "''"), StartOfTables, EmpData, Done)
+        sql = String.Format(sql, Replace(WorkOrder.WorkOrderID, "'", "''"), StartOfTables, EmpData, Done)
 
         Dim results As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each row As DataRow In results.Rows
@@ -432,7 +432,7 @@ Partial Public Class ShopManagementROWriterSQL
         sql = String.Format(sql, String.Empty, TableName)
 
         Dim command As New OdbcCommand(sql)
-        command.Parameters.AddWithValue("@RO_NO", CStr(ShopManagementWorkOrder.WorkOrderID))
+        command.Parameters.AddWithValue("@RO_NO", ShopManagementWorkOrder.WorkOrderID)
         command.Parameters.AddWithValue("@Charge", RewardsTransaction.transaction.rewards.point_dollar)
         command.Parameters.AddWithValue("@LICNO", CStr(_LicenseNo))
         _DatabaseConnection.Execute(command)

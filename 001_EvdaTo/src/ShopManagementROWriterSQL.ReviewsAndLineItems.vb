@@ -249,7 +249,7 @@ Partial Public Class ShopManagementROWriterSQL
                 pl = "H"
         End Select
         ' Single quotes in the ID are doubled because the value sits inside a quoted SQL literal.
-        sql = String.Format(sql, pl & "Labor", pl & "Parts", Replace(CStr(WorkOrder.WorkOrderID), "'", "''"))
+        sql = String.Format(sql, pl & "Labor", pl & "Parts", Replace(WorkOrder.WorkOrderID, "'", "''"))
         Dim dt = ShopManagement._DatabaseConnection.FillDataTable(sql)
 
         Dim LineItems = New List(Of LineItemItem)
@@ -351,7 +351,7 @@ Partial Public Class ShopManagementROWriterSQL
                 strStatus = "0"
         End Select
 
-        sql = String.Format(sql, Replace(CStr(WorkOrder.WorkOrderID), "'", "''"), strLabor, strParts, strStatus)
+        sql = String.Format(sql, Replace(WorkOrder.WorkOrderID, "'", "''"), strLabor, strParts, strStatus)
         Dim dt = ShopManagement._DatabaseConnection.FillDataTable(sql)
 
         For Each dr As DataRow In dt.Rows
@@ -415,7 +415,7 @@ Partial Public Class ShopManagementROWriterSQL
                 INNER JOIN Tech AS T ON SL.TECH_NO = T.TECH) 
                 INNER JOIN Employee AS E ON T.TECH_NAME = E.BNAME
                 WHERE (SL.SubLabor = 1) AND (L.row_GUID='{0}') AND (SL.ITEM_NO='') "
-        sql = String.Format(sql, Replace(CStr(LineItem.LineItemID), "'", "''"))
+        sql = String.Format(sql, Replace(LineItem.LineItemID, "'", "''"))
         Dim dt = ShopManagement._DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In dt.Rows
             Dim emp = New LineItemEmployeeItem
@@ -446,7 +446,7 @@ Partial Public Class ShopManagementROWriterSQL
         sql = String.Format(sql, WhichTable)
 
         Dim cmd As Odbc.OdbcCommand = New Odbc.OdbcCommand(sql)
-        cmd.Parameters.AddWithValue("@RO_NO", CStr(ShopManagementWorkOrder.WorkOrderID))
+        cmd.Parameters.AddWithValue("@RO_NO", ShopManagementWorkOrder.WorkOrderID)
         ' Negated so the rewards line lowers the order total. Example: point_dollar 5.00 is stored
         ' as Charge -5.00.
         cmd.Parameters.AddWithValue("@Charge", -CDec(RewardsTransaction.transaction.rewards.point_dollar))

@@ -229,7 +229,7 @@ Partial Public Class ShopManagementSelratix
             If Guid.TryParse(Parameters.WorkOrder.WorkOrderID, Nothing) Then
                 WoIDText = "UniqueID"
             End If
-            SqlParameters += String.Format(" AND wo.{1} = {0} AND wo.LocationID =  '{2}' ", SqlDelimiter & Parameters.WorkOrder.WorkOrderID.Replace("'", "''") & SqlDelimiter, WoIDText, CStr(Parameters.WorkOrder.LocationID).Replace("'", "''"))
+            SqlParameters += String.Format(" AND wo.{1} = {0} AND wo.LocationID =  '{2}' ", SqlDelimiter & Parameters.WorkOrder.WorkOrderID.Replace("'", "''") & SqlDelimiter, WoIDText, Parameters.WorkOrder.LocationID.Replace("'", "''"))
             If SqlSort = String.Empty Then
                 SqlSort = " ORDER BY wo.srOrderID "
             End If

@@ -57,7 +57,7 @@ Partial Public Class ShopManagementTireMaster
         Dim CleanLocationID As Integer
         ' Only values that parse as integers are formatted into the SQL text. A non-numeric ID
         ' gives an empty list instead of a query.
-        If Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(CStr(Customer.LocationID), CleanLocationID) Then
+        If Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(Customer.LocationID, CleanLocationID) Then
             Dim sql As String = String.Empty
             sql &= " SELECT "
             sql &= " 		VEHICLE.VHNO AS VehicleID, VEHICLE.SITENO, "
@@ -104,7 +104,7 @@ Partial Public Class ShopManagementTireMaster
         Dim CleanLocationID As Integer
         ' A missing customer, or IDs that do not parse, return an empty stats item with default
         ' values.
-        If Customer Is Nothing = False AndAlso Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(CStr(Customer.LocationID), CleanLocationID) Then
+        If Customer Is Nothing = False AndAlso Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(Customer.LocationID, CleanLocationID) Then
             ' Literal braces must not be added to this text, because String.Format would treat
             ' them as placeholders. Each invoice table is aggregated without GROUP BY, so each
             ' yields exactly one row, all NULL when there are no invoices. The outer query folds
@@ -180,7 +180,7 @@ Partial Public Class ShopManagementTireMaster
         Dim CleanID As Integer
         Dim CleanLocationID As Integer
         ' Only integers that parse are formatted into the SQL.
-        If Customer Is Nothing = False AndAlso Customer.CustomerID <> String.Empty AndAlso Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(CStr(Customer.LocationID), CleanLocationID) Then
+        If Customer Is Nothing = False AndAlso Customer.CustomerID <> String.Empty AndAlso Integer.TryParse(Customer.CustomerID, CleanID) AndAlso Integer.TryParse(Customer.LocationID, CleanLocationID) Then
             Dim sql As String = String.Empty
 
             sql &= "              SELECT BOT_CallerID_Log.CallDate AS DateTimeStamp, 'Phone Call ' + CallType AS Title "
