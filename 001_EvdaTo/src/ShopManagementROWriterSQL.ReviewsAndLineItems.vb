@@ -118,7 +118,6 @@ Partial Public Class ShopManagementROWriterSQL
 
         Dim dt = ShopManagement._DatabaseConnection.FillDataTable(sql)
         If dt.Rows.Count > 0 Then
-            Dim Queue = New List(Of Collections.Queue)
             Dim ReviewMessageTemplate As String = CType(Settings("BOT.MessageManager.ReviewRequestMessage"), String)
             ' With an empty template setting nothing is queued, even when customers qualify.
             If ReviewMessageTemplate <> String.Empty Then

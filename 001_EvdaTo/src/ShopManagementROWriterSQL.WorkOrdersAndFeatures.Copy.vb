@@ -349,8 +349,6 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Function GetVehicles(Parameters As VehicleSearchParameters) As List(Of VehicleItem)
-        Dim vehicles As New List(Of VehicleItem)
-
 
         Dim sql As String = "SELECT Vehicle.VEH_NO AS VehicleID, 
                     COALESCE(RTRIM(LTRIM(VEHICLE.Year)), '') AS VehicleYear, 

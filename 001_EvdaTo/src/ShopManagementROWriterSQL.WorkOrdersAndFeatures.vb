@@ -202,8 +202,6 @@ Partial Public Class ShopManagementROWriterSQL
     End Function
 
     Public Overrides Function GetVehicles(Parameters As VehicleSearchParameters) As List(Of VehicleItem)
-        Dim Vehicles As New List(Of VehicleItem)
-
         Dim commandText As String = "SELECT Vehicle.VEH_NO AS VehicleID, 
                     COALESCE(RTRIM(LTRIM(VEHICLE.Year)), '') AS VehicleYear, 
  	                COALESCE(Vehicle.TMake, Vehicle.Make, '') AS VehicleMake, 

@@ -11,8 +11,6 @@ Partial Public Class ShopManagementSelratix
     ''' order.
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
-        Dim ReturnBool As Boolean = False
-
         ' The table list is read once, so every check below tests this snapshot. Only base tables
         ' are listed, not views. Names are not schema-qualified, so a same-named table in any
         ' schema counts as present. An existing table is never changed by these blocks, whatever

@@ -187,8 +187,6 @@ Partial Public Class ShopManagementSelratix
 
         Dim tbl As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID))
         If tbl.Rows.Count > 0 Then
-            Dim Queues As New List(Of Queue)
-
             Dim Body As String = Settings("BOT.MessageManager.ReviewRequestMessage")
             ' Nothing is queued while the review request message setting is empty.
             If Body <> String.Empty Then

@@ -155,7 +155,6 @@ Partial Public Class ShopManagementSelratix
         SQL &= "          	   dbo.BOT_Text_Queue.QueueID IS NULL AND SrHeader.DateCompleted  BETWEEN  DATEADD(day, -7, COALESCE(@MaxDate, getdate())) AND DATEDIFF(dd, 0, getdate())"
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, GetLocationID()))
         If dt.Rows.Count > 0 Then
-            Dim Queues As New List(Of Queue)
             ' When this setting is empty, nothing is queued even though matching customers were
             ' found.
             Dim Message As String = Settings("BOT.MessageManager.ReviewRequestMessage")

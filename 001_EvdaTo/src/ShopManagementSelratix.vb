@@ -20,7 +20,6 @@ Partial Public Class ShopManagementSelratix
     ''' </summary>
     Overrides Sub CheckDatabaseTables()
 
-        Dim Success As Boolean = False
         ' This list of existing tables is read once, before any table is created. Every check
         ' below tests this list, so a table created earlier in the same call is not seen. The
         ' query has no schema filter, so a table of the same name in any schema counts as present.

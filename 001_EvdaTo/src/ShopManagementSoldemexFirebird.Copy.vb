@@ -695,8 +695,6 @@ Partial Public Class ShopManagementSoldemexFirebird
 
 
     Public Overrides Function GetAppointments(Customer As CustomerItem, StartDate As Date) As List(Of AppointmentItem)
-        Dim strDate As String = StartDate.ToString("MM-dd-yyy")
-
         Dim customerIdValue As Integer
         ' Customer must not be Nothing. A CustomerID that does not parse as an Integer yields an
         ' empty list without querying.

@@ -77,7 +77,6 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim CustList As DataTable = _DatabaseConnection.FillDataTable(sql)
 
         If CustList.Rows.Count > 0 Then
-            Dim Queues As New List(Of Queue)
             Dim Message As String = Settings("BOT.MessageManager.ReviewRequestMessage")
 
             If Message = String.Empty Then

@@ -413,7 +413,6 @@ Partial Public Class ShopManagementSoldemexFirebird
         Dim WorkOrders As New List(Of WorkOrderItem)
         For Each row As DataRow In Results.Rows
             Dim WorkOrder As New WorkOrderItem
-            WorkOrder = New WorkOrderItem
             WorkOrder.WorkOrderID = row("OrderID")
             WorkOrder.WorkOrderNumber = row("OrderNumber")
             WorkOrder.OdometerIn = row("OdometerIn")

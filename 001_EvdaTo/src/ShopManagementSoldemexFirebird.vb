@@ -630,8 +630,6 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
 
     Public Overrides Function GetAppointments(ByVal Customer As CustomerItem, ByVal StartDate As DateTime) As List(Of AppointmentItem)
-        Dim FirebirdStartDate As String = StartDate.ToString("MM-dd-yyy")
-
         Dim Query As String = String.Empty
         Query += " SELECT distinct "
         Query += "     ROH.ROID AS AppointmentID, ROH.SCHEDDATE AS AppointmentDate, "

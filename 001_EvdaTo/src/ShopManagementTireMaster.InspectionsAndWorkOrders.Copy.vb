@@ -170,7 +170,6 @@ Partial Public Class ShopManagementTireMaster
         Dim WorkOrders As New List(Of WorkOrderItem)
         For Each Result As DataRow In Results.Rows
             Dim WorkOrder As New WorkOrderItem
-            WorkOrder = New WorkOrderItem
             WorkOrder.WorkOrderID = CStr(Result("OrderID"))
             WorkOrder.LocationID = CStr(Result("OrderLocationID"))
             WorkOrder.WorkOrderNumber = CStr(Result("OrderNumber"))

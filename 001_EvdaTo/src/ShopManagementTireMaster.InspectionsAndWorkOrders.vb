@@ -150,7 +150,6 @@ Partial Public Class ShopManagementTireMaster
         Dim ReturnList As New List(Of WorkOrderItem)
         For Each rowWorkOrder As DataRow In Results.Rows
             Dim WorkOrder As New WorkOrderItem
-            WorkOrder = New WorkOrderItem
             WorkOrder.WorkOrderID = rowWorkOrder("OrderID")
             WorkOrder.LocationID = rowWorkOrder("OrderLocationID")
             WorkOrder.WorkOrderNumber = rowWorkOrder("OrderNumber")

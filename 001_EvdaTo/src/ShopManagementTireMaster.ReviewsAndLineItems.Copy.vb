@@ -149,7 +149,6 @@ Partial Public Class ShopManagementTireMaster
         Dim NewQueues As DataTable = _DatabaseConnection.FillDataTable(String.Format(Sql, Me.GetLocationID()))
 
         If NewQueues.Rows.Count > 0 Then
-            Dim Queues As New List(Of Queue)
             'Get messages
             Dim ReviewMessage As String = Me.Settings("BOT.MessageManager.ReviewRequestMessage")
             ' When the message setting is empty, nothing is queued. Those invoices qualify again
