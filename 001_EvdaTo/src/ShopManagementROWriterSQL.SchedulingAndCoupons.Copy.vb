@@ -11,8 +11,6 @@ Partial Public Class ShopManagementROWriterSQL
     ''' Description, CategoryID and Category.
     ''' </summary>
     Private Function ParseCannedJobsDataTable(Results As DataTable) As List(Of CannedJobItem)
-        Dim Returner As New List(Of CannedJobItem)
-
         Dim CannedJobList As New List(Of CannedJobItem)
 
         For Each R As DataRow In Results.Rows
@@ -30,9 +28,7 @@ Partial Public Class ShopManagementROWriterSQL
             CannedJobList.Add(CannedJob)
         Next
 
-        Returner = CannedJobList
-
-        Return Returner
+        Return CannedJobList
     End Function
 
 
@@ -90,8 +86,6 @@ Partial Public Class ShopManagementROWriterSQL
 
 
     Public Overrides Function GetAdvancedSchedules() As System.Collections.Generic.List(Of AdvancedScheduleItem)
-        Dim Returner As New List(Of AdvancedScheduleItem)
-
         Dim AdvancedSchedList As New List(Of AdvancedScheduleItem)
 
         Dim SQL As String = String.Empty
@@ -125,9 +119,7 @@ Partial Public Class ShopManagementROWriterSQL
             AdvancedSchedList.Add(AdvancedSched)
         Next
 
-        Returner = AdvancedSchedList
-
-        Return Returner
+        Return AdvancedSchedList
     End Function
 
 

@@ -247,10 +247,7 @@ Partial Public Class ShopManagementSelratix
             CannedJobs.Add(CJ)
         Next
 
-        Dim SortedList As New List(Of CannedJobItem)
-        SortedList = CannedJobs
-
-        Return SortedList
+        Return CannedJobs
     End Function
 
     Public Overrides Function GetCategories() As List(Of KeyValuePair(Of String, String))

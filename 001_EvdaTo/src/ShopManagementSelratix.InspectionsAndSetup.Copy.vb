@@ -197,9 +197,7 @@ Partial Public Class ShopManagementSelratix
 
         UpdHeaderStatement = String.Format(UpdHeaderStatement, MPIID)
 
-        Dim Detail As DataTable = _DatabaseConnection.FillDataTable(UpdHeaderStatement)
-
-        Return Detail
+        Return _DatabaseConnection.FillDataTable(UpdHeaderStatement)
 
     End Function
 
@@ -229,9 +227,7 @@ Partial Public Class ShopManagementSelratix
 
         UpdHeaderStatement = String.Format(UpdHeaderStatement, MPIID, GetLocationID())
 
-        Dim Header As DataTable = _DatabaseConnection.FillDataTable(UpdHeaderStatement)
-
-        Return Header
+        Return _DatabaseConnection.FillDataTable(UpdHeaderStatement)
 
     End Function
 

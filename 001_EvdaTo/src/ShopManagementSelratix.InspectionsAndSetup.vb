@@ -158,8 +158,7 @@ Partial Public Class ShopManagementSelratix
         Command += "         FROM         BOT_Mobile_MPI_Detail"
         Command += "         WHERE MPIID = @MPIID"
         Command = String.Format(Command, MPIID)
-        Dim DT As DataTable = _DatabaseConnection.FillDataTable(Command)
-        Return DT
+        Return _DatabaseConnection.FillDataTable(Command)
     End Function
 
     Public Overrides Function GetInspectionHeaderForUpload(ByVal MPIID As Integer) As System.Data.DataTable
@@ -184,8 +183,7 @@ Partial Public Class ShopManagementSelratix
         Command += "             Customer ON CustomerMember.CustomerId = Customer.CustomerId INNER JOIN CustomerVehicle ON BOT_Mobile_MPI_Header.VehicleID = CustomerVehicle.UniqueId"
         Command += "         WHERE        (BOT_Mobile_MPI_Header.MPIID = @MPIID)"
         Command = String.Format(Command, MPIID, GetLocationID)
-        Dim DT As DataTable = _DatabaseConnection.FillDataTable(Command)
-        Return DT
+        Return _DatabaseConnection.FillDataTable(Command)
     End Function
 
     Public Overrides Function InsertInspectionToWorkOrder(ByVal MPIID As Integer, ByVal URL As String) As Boolean

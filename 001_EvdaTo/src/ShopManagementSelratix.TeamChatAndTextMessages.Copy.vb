@@ -113,9 +113,7 @@ Partial Public Class ShopManagementSelratix
         Return Result
     End Function
     Public Overrides Function GetPhoneDescriptions() As List(Of String)
-        Dim List As New List(Of String)
-        List = _DatabaseConnection.fillList("SELECT [PhoneType] FROM [PhoneType] ORDER BY [PhoneType]")
-        Return List
+        Return _DatabaseConnection.fillList("SELECT [PhoneType] FROM [PhoneType] ORDER BY [PhoneType]")
     End Function
     Public Overrides Function GetRecommendations(Vehicle As VehicleItem) As List(Of RecommendationItem)
         Dim List As New List(Of RecommendationItem)
@@ -241,8 +239,7 @@ Partial Public Class ShopManagementSelratix
             Dim ChatItem As New TeamChatItem(r)
             oStringBuilder.Append(ChatItem.CreateChatMessage)
         Next
-        Dim x As String = oStringBuilder.ToString()
-        Return x
+        Return oStringBuilder.ToString()
     End Function
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem
         ' When nothing matches, an empty TeamChatItem is returned. Callers can tell this case from

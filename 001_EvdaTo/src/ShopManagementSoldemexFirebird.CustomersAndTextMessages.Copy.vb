@@ -503,13 +503,11 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
 
     Public Overrides Function GetTextMessageTempate(ByRef TemplateID As String) As TitleDescriptionItem
-        Dim Item As TitleDescriptionItem
         ' A non-numeric TemplateID becomes 0. TemplateID is not modified despite ByRef.
         Dim selectCommand As String = "select * from BOT_Text_Template where templateid = " & CLng(Val(TemplateID))
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(selectCommand)
         If dt.Rows.Count > 0 Then
-            Item = New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateName"), dt.Rows(0)("TemplateMessage"))
-            Return Item
+            Return New TitleDescriptionItem(dt.Rows(0)("TemplateID"), dt.Rows(0)("TemplateName"), dt.Rows(0)("TemplateMessage"))
         End If
         ' A missing template returns Nothing.
         Return Nothing

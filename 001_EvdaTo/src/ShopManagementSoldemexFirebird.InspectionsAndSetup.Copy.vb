@@ -92,10 +92,9 @@ Partial Public Class ShopManagementSoldemexFirebird
                                 "         RecommendText, Note, Decision, CalculatedDecision, coalesce(SequenceNo, 0) AS SequenceNo" & _
                                 "   FROM BOT_Mobile_MPI_Detail WHERE MPIID = {0} ; "
         sql = String.Format(sql, MPIID)
-        Dim data As DataTable = _DatabaseConnection.FillDataTable(sql)
 
         'Post-Conditions and Return
-        Return data
+        Return _DatabaseConnection.FillDataTable(sql)
     End Function
 
     Public Overrides Function GetInspectionHeaderForUpload(MPIID As Integer) As DataTable
@@ -130,10 +129,9 @@ Partial Public Class ShopManagementSoldemexFirebird
                             " BOT_Mobile_MPI_Header.MPIID = {0}; "
 
         sql = String.Format(sql, MPIID)
-        Dim data As DataTable = _DatabaseConnection.FillDataTable(sql)
 
         'Post-Conditions and Return
-        Return data
+        Return _DatabaseConnection.FillDataTable(sql)
     End Function
 
     Public Overrides Function InsertInspectionToWorkOrder(MPIID As Integer, URL As String) As Boolean

@@ -232,8 +232,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' templates are always created with TemplateShow = 1.
         output &= " RETURNING TemplateID;"
         output = String.Format(output, TextTemplate.Title.Parameter, TextTemplate.Description.Parameter)
-        Dim TemplateID As Integer = _DatabaseConnection.Scalar(output)
-        Return TemplateID
+        Return _DatabaseConnection.Scalar(output)
     End Function
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
         Dim output As Boolean = False
@@ -488,7 +487,6 @@ Partial Public Class ShopManagementSoldemexFirebird
     End Function
     Private Function ParseCannedJobsDataTable(Results As DataTable) As List(Of CannedJobItem)
         Dim output As New List(Of CannedJobItem)
-        Dim CannedJobs As New List(Of CannedJobItem)
 
         For Each dr As DataRow In Results.Rows
             Dim itm As New CannedJobItem
@@ -503,9 +501,7 @@ Partial Public Class ShopManagementSoldemexFirebird
             output.Add(itm)
         Next
 
-        CannedJobs = output
-
-        Return CannedJobs
+        Return output
 
     End Function
 End Class

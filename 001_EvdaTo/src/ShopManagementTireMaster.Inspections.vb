@@ -380,9 +380,7 @@ Partial Public Class ShopManagementTireMaster
         ' literal.
         sql = String.Format(sql, Replace(GetShop.Phone, "'", "''"), CLng(MPIHeaderID))
 
-        Dim tbl = _DatabaseConnection.FillDataTable(sql)
-
-        Return tbl
+        Return _DatabaseConnection.FillDataTable(sql)
 
     End Function
 

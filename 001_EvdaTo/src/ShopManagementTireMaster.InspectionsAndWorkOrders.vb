@@ -231,8 +231,7 @@ Partial Public Class ShopManagementTireMaster
         SQL &= " INSERT INTO BOT_MPI_PointCannedItem (MPIPointID, CannedItemType, Title, Description, IsDefaultRed, IsDefaultYellow, IsDeleted, DateTimeStamp)"
         SQL &= " VALUES ({0}, {1}, '{2}', '{3}', {4}, {5}, 0, getdate())  SELECT @@identity  "
         SQL = String.Format(SQL, CannedItem.MPIPointID, CInt(CannedItem.CannedItemtype), Parameter(CannedItem.Title), Parameter(CannedItem.Description), Math.Abs(CInt(CannedItem.IsDefaultRed)), Math.Abs(CInt(CannedItem.IsDefaultYellow)))
-        Dim NewID As Integer = _DatabaseConnection.Scalar(SQL)
-        Return NewID
+        Return _DatabaseConnection.Scalar(SQL)
     End Function
 
 

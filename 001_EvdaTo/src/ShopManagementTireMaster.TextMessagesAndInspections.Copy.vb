@@ -310,8 +310,7 @@ Partial Public Class ShopManagementTireMaster : Inherits ShopManagement
         SQL &= "                 FROM         BOT_Mobile_MPI_Detail t"
         SQL &= "                  WHERE MPIID = {0}"
         SQL = String.Format(SQL, MPIID)
-        Dim Detail As DataTable = _DatabaseConnection.FillDataTable(SQL)
-        Return Detail
+        Return _DatabaseConnection.FillDataTable(SQL)
     End Function
 
     Public Overrides Function GetInspectionHeader(MPIID As Integer) As InspectionItem

@@ -125,8 +125,7 @@ Partial Public Class ShopManagementTireMaster
     End Function
     Public Overrides Function GetVehicleOdometerFromScreen() As Integer
         ' Always returns 0.
-        Dim Odometer As Integer = 0
-        Return Odometer
+        Return 0
     End Function
     Public Overrides Function GetVehicleOdometerPerDay(ByVal Vehicle As VehicleItem, ByVal CurrentOdometer As Integer) As Integer
         Dim OdometerPerDay As Integer = 0

@@ -103,8 +103,7 @@ Partial Public Class ShopManagementTireMaster
     End Function
 
     Public Overrides Function GetVehicleOdometerFromScreen() As Integer
-        Dim Odometer = 0
-        Return Odometer
+        Return 0
     End Function
 
     Public Overrides Function GetVehicleOdometerPerDay(Vehicle As VehicleItem, CurrentOdometer As Integer) As Integer

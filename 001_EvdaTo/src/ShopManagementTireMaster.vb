@@ -344,8 +344,7 @@ Partial Public Class ShopManagementTireMaster
             TeamChat.Append(ChatItem.CreateChatMessage)
         Next
 
-        Dim StrChat As String = TeamChat.ToString
-        Return StrChat
+        Return TeamChat.ToString
     End Function
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem
         Dim ChatItem As New TeamChatItem
