@@ -247,16 +247,16 @@ Partial Public Class ShopManagementMitchellSE
         'Mobile Line Item Image Table
         If Not lstTables.Contains("BOT_Mobile_LineItemImage") Then
 
-            Dim sqlVehicleImage As String = String.Empty
-            sqlVehicleImage &= " CREATE TABLE [SM].[BOT_Mobile_LineItemImage]("
-            sqlVehicleImage &= " 	[LineItemImageID] [int] IDENTITY(1,1) NOT NULL,"
-            sqlVehicleImage &= " 	[LineItemID] [int] NOT NULL,"
-            sqlVehicleImage &= " 	[LineItemImage] [nvarchar](max) NOT NULL,"
-            sqlVehicleImage &= "    ImageUnique uniqueidentifier, "
-            sqlVehicleImage &= " 	[DateTimeStamp] [datetime] NULL"
-            sqlVehicleImage &= " ) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]"
+            Dim sqlLineItemImage As String = String.Empty
+            sqlLineItemImage &= " CREATE TABLE [SM].[BOT_Mobile_LineItemImage]("
+            sqlLineItemImage &= " 	[LineItemImageID] [int] IDENTITY(1,1) NOT NULL,"
+            sqlLineItemImage &= " 	[LineItemID] [int] NOT NULL,"
+            sqlLineItemImage &= " 	[LineItemImage] [nvarchar](max) NOT NULL,"
+            sqlLineItemImage &= "    ImageUnique uniqueidentifier, "
+            sqlLineItemImage &= " 	[DateTimeStamp] [datetime] NULL"
+            sqlLineItemImage &= " ) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]"
 
-            _DatabaseConnection.Execute(sqlVehicleImage)
+            _DatabaseConnection.Execute(sqlLineItemImage)
 
             _DatabaseConnection.Execute("ALTER TABLE [SM].[BOT_Mobile_LineItemImage] ADD  CONSTRAINT [DF_BOT_Mobile_LineItemImage_DateTimeStamp]  DEFAULT (getdate()) FOR [DateTimeStamp]")
 
@@ -283,16 +283,16 @@ Partial Public Class ShopManagementMitchellSE
         'Mobile Signature Image Table
         If Not lstTables.Contains("BOT_Mobile_SignatureImage") Then
 
-            Dim sqlVehicleImage As String = String.Empty
-            sqlVehicleImage &= " CREATE TABLE [SM].[BOT_Mobile_SignatureImage]("
-            sqlVehicleImage &= " 	[SignatureImageID] [int] IDENTITY(1,1) NOT NULL,"
-            sqlVehicleImage &= " 	[RepairOrderID] [int] NOT NULL,"
-            sqlVehicleImage &= " 	[SignatureImage] [nvarchar](max) NOT NULL,"
-            sqlVehicleImage &= "    ImageUnique uniqueidentifier, "
-            sqlVehicleImage &= " 	[DateTimeStamp] [datetime] NULL"
-            sqlVehicleImage &= " ) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]"
+            Dim sqlSignatureImage As String = String.Empty
+            sqlSignatureImage &= " CREATE TABLE [SM].[BOT_Mobile_SignatureImage]("
+            sqlSignatureImage &= " 	[SignatureImageID] [int] IDENTITY(1,1) NOT NULL,"
+            sqlSignatureImage &= " 	[RepairOrderID] [int] NOT NULL,"
+            sqlSignatureImage &= " 	[SignatureImage] [nvarchar](max) NOT NULL,"
+            sqlSignatureImage &= "    ImageUnique uniqueidentifier, "
+            sqlSignatureImage &= " 	[DateTimeStamp] [datetime] NULL"
+            sqlSignatureImage &= " ) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]"
 
-            _DatabaseConnection.Execute(sqlVehicleImage)
+            _DatabaseConnection.Execute(sqlSignatureImage)
 
             _DatabaseConnection.Execute("ALTER TABLE [SM].[BOT_Mobile_SignatureImage] ADD  CONSTRAINT [DF_BOT_Mobile_SignatureImage_DateTimeStamp]  DEFAULT (getdate()) FOR [DateTimeStamp]")
 
