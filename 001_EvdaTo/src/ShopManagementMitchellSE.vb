@@ -1090,7 +1090,6 @@ Partial Public Class ShopManagementMitchellSE
 
         'Now run through patch scripts denoted by date for previous versions without a db version number
         Dim tblColumns As List(Of KeyValuePair(Of String, String)) = _DatabaseConnection.FillKeyValuePairList("SELECT TABLE_NAME, COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME LIKE 'BOT_%'")
-        Dim columnToFind As New KeyValuePair(Of String, String)
 
         'if the BOT_LSP_Selection table exists with OilType column then skip this
         If Not tblColumns.Exists(Function(f) f.Key = "BOT_LSP_Selection" AndAlso f.Value = "OilType") Then
