@@ -24,7 +24,7 @@ Partial Public Class ShopManagementMitchellSE
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
         'This should alter the database adding in tables and procedures for scheduling
-        Dim bOrderTotalFieldExists As Boolean
+        Dim boolUAMDelete As Boolean
         Dim bNewTextMessageDb As Boolean
 
         ' Table, trigger and function names are read once, here. Every existence check below tests
@@ -316,7 +316,7 @@ Partial Public Class ShopManagementMitchellSE
         ' flag, so the conversion at the end runs at most once per database.
         If Not colTableNames.Contains("BOT_MPI_Header") Then
             If colTableNames.Contains("BOT_Report_Category") Then
-                bOrderTotalFieldExists = True
+                boolUAMDelete = True
             End If
             Dim sqlTable As String = String.Empty
             sqlTable &= " CREATE TABLE [SM].[BOT_MPI_Header]("
@@ -656,8 +656,8 @@ Partial Public Class ShopManagementMitchellSE
         ' Runs after the version steps, so when the version table was also created in this run,
         ' the MediaUrl column from version 3 exists before the insert.
         If bNewTextMessageDb = True Then
-            Dim textMessageDb As New TextMessageItem("5555550100", "[RalroVex] Welcome to Message Manage Pro!", Date.Now(), Nothing, TextMessageItem.MessageDirection.Inbound, String.Empty, String.Empty)
-            InsertTextMessageTransaction(textMessageDb)
+            Dim SampleInboundItem As New TextMessageItem("5555550100", "[RalroVex] Welcome to Message Manage Pro!", Date.Now(), Nothing, TextMessageItem.MessageDirection.Inbound, String.Empty, String.Empty)
+            InsertTextMessageTransaction(SampleInboundItem)
         End If
 
         If Not colTableNames.Contains("BOT_RepairOrderStatus") Then
@@ -745,7 +745,7 @@ Partial Public Class ShopManagementMitchellSE
         ' quotes are escaped, so the backslash added before each quote is not doubled again; a"b\c
         ' becomes "a\"b\\c". Inside the VB literal, "" stands for one double quote in the SQL.
         If Not colFunctionNames.Contains("BOT_JsonEscape") Then
-            Dim cmdText1 As String = "
+            Dim sqlFunction As String = "
                     CREATE FUNCTION [SM].[BOT_JsonEscape](@value nvarchar(max) )
 	                    returns nvarchar(max)
 	                    as begin
@@ -771,7 +771,7 @@ Partial Public Class ShopManagementMitchellSE
                     end
             "
             Try
-                _DatabaseConnection.Execute(cmdText1)
+                _DatabaseConnection.Execute(sqlFunction)
 
             Catch ex As Exception
 
@@ -785,7 +785,7 @@ Partial Public Class ShopManagementMitchellSE
         ' example, <r><a>1</a><c><d>x</d></c></r> gives [ {"a":1,"c":[ {"d":"x"}]}]. It calls
         ' BOT_JsonEscape, which is created just above.
         If Not colFunctionNames.Contains("BOT_XmlToJson") Then
-            Dim cmdText1 As String = "
+            Dim sqlFunction As String = "
                     CREATE FUNCTION [SM].[BOT_XmlToJson](@XmlData xml)
                     RETURNS nvarchar(max)
                     AS
@@ -812,7 +812,7 @@ Partial Public Class ShopManagementMitchellSE
                     END
             "
             Try
-                _DatabaseConnection.Execute(cmdText1)
+                _DatabaseConnection.Execute(sqlFunction)
 
             Catch ex As Exception
 
@@ -821,7 +821,7 @@ Partial Public Class ShopManagementMitchellSE
 
 
         'Convert old BOT_Report* to BOT_MPI* tables 
-        If bOrderTotalFieldExists Then
+        If boolUAMDelete Then
             Dim sql As String = String.Empty
             sql &= " DECLARE @MPIHeaderID int"
             ' CREATE HEADER
