@@ -118,9 +118,9 @@ Partial Public Class ShopManagementMitchellSE
 
             End Try
         End If
-        Dim s0 As String = "windowsforms10.window.8.app.0."
-        Dim s0s As String = "windowsforms10.static.app.0."
-        Dim s0e As String = "windowsforms10.edit.app.0."
+        Dim WindowClassName As String = "windowsforms10.window.8.app.0."
+        Dim LabelClassName As String = "windowsforms10.static.app.0."
+        Dim EditClassName As String = "windowsforms10.edit.app.0."
 
         If Not h = IntPtr.Zero Then
             Dim OrderNumber As String = String.Empty
@@ -133,17 +133,17 @@ Partial Public Class ShopManagementMitchellSE
                 If OrderNumHandle = IntPtr.Zero Then
 
                     HandleText = Win32Helper.GetClassName(HesHandle).ToLower
-                    If HandleText.Contains(s0) Then
-                        Dim AddValue = HandleText.Replace(s0, String.Empty)
-                        s0 = s0 & AddValue
-                        s0s = s0s & AddValue
-                        HesHandle = Win32Helper.FindWindowEx(HesHandle, 0, s0, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, 0, s0s, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, s0s, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, s0s, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, s0s, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, s0s, Nothing)
-                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, s0s, Nothing)
+                    If HandleText.Contains(WindowClassName) Then
+                        Dim AddValue = HandleText.Replace(WindowClassName, String.Empty)
+                        WindowClassName = WindowClassName & AddValue
+                        LabelClassName = LabelClassName & AddValue
+                        HesHandle = Win32Helper.FindWindowEx(HesHandle, 0, WindowClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, 0, LabelClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, LabelClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, LabelClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, LabelClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, LabelClassName, Nothing)
+                        OrderNumHandle = Win32Helper.FindWindowEx(HesHandle, OrderNumHandle, LabelClassName, Nothing)
                     End If
 
                 End If
@@ -193,21 +193,21 @@ Partial Public Class ShopManagementMitchellSE
                         If Not Success Then 'Try again in the laziest workaround yet identified...
                             Dim batchPaymentClass As String = Win32Helper.GetClassName(batchPaymentHandle).ToLower
 
-                            If batchPaymentClass.Contains(s0) Then
-                                Dim AddValue = batchPaymentClass.Replace(s0, String.Empty)
-                                s0 = s0 & AddValue
-                                s0e = s0e & AddValue
-                                Dim textBoxHandle As IntPtr = Win32Helper.FindWindowEx(batchPaymentHandle, 0, s0e, Nothing)
+                            If batchPaymentClass.Contains(WindowClassName) Then
+                                Dim AddValue = batchPaymentClass.Replace(WindowClassName, String.Empty)
+                                WindowClassName = WindowClassName & AddValue
+                                EditClassName = EditClassName & AddValue
+                                Dim textBoxHandle As IntPtr = Win32Helper.FindWindowEx(batchPaymentHandle, 0, EditClassName, Nothing)
                                 DebugHelper.WriteLog(textBoxHandle)
                                 Dim custId As String = Win32Helper.GetTextFromHandle(textBoxHandle)
                                 DebugHelper.WriteLog("CustID:" & custId)
                                 If IsNumeric(custId) Then
                                     Success = True
                                     wo.Customer = GetCustomer(New CustomerItem(custId))
-                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, s0e, Nothing)
-                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, s0e, Nothing)
-                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, s0e, Nothing)
-                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, s0e, Nothing)
+                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, EditClassName, Nothing)
+                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, EditClassName, Nothing)
+                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, EditClassName, Nothing)
+                                    textBoxHandle = Win32Helper.FindWindowEx(batchPaymentHandle, textBoxHandle, EditClassName, Nothing)
                                     Dim amount As String = Win32Helper.GetTextFromHandle(textBoxHandle)
                                     If IsNumeric(amount) Then
                                         wo.BalanceDue = amount
@@ -233,29 +233,29 @@ Partial Public Class ShopManagementMitchellSE
                 ClassName = Win32Helper.GetClassName(h).ToLower
                 DebugHelper.WriteLog("Window Class Name:" & ClassName)
                 DebugHelper.WriteLog(Win32Helper.GetLastError)
-                If ClassName.Contains(s0) Then
-                    Dim AddValue = ClassName.Replace(s0, String.Empty)
-                    s0 = s0 & AddValue
-                    s0s = s0s & AddValue
+                If ClassName.Contains(WindowClassName) Then
+                    Dim AddValue = ClassName.Replace(WindowClassName, String.Empty)
+                    WindowClassName = WindowClassName & AddValue
+                    LabelClassName = LabelClassName & AddValue
 
 
                     IntermediateHandle1 = h
-                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
-                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
-                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
-                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
-                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
+                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
+                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
+                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
+                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
+                    IntermediateHandle1 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
 
 
-                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, s0, Nothing)
-                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, IntermediateHandle2, s0, Nothing)
-                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, IntermediateHandle2, s0, Nothing)
+                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, 0, WindowClassName, Nothing)
+                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, IntermediateHandle2, WindowClassName, Nothing)
+                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle1, IntermediateHandle2, WindowClassName, Nothing)
 
-                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle2, 0, s0, Nothing)
+                    IntermediateHandle2 = Win32Helper.FindWindowEx(IntermediateHandle2, 0, WindowClassName, Nothing)
 
-                    IntermediateHandle3 = Win32Helper.FindWindowEx(IntermediateHandle2, 0, s0s, Nothing)
-                    OrderNumHandle = Win32Helper.FindWindowEx(IntermediateHandle2, IntermediateHandle3, s0s, Nothing)
-                    IsEstimate = Win32Helper.FindWindowEx(IntermediateHandle2, 0, s0s, "Estimate # ") <> IntPtr.Zero
+                    IntermediateHandle3 = Win32Helper.FindWindowEx(IntermediateHandle2, 0, LabelClassName, Nothing)
+                    OrderNumHandle = Win32Helper.FindWindowEx(IntermediateHandle2, IntermediateHandle3, LabelClassName, Nothing)
+                    IsEstimate = Win32Helper.FindWindowEx(IntermediateHandle2, 0, LabelClassName, "Estimate # ") <> IntPtr.Zero
 
                 End If
 
@@ -328,7 +328,7 @@ Partial Public Class ShopManagementMitchellSE
 
     Private Function GetWorkOrderFromScreenOld() As WorkOrderItem
         Dim RC As WorkOrderItem = Nothing
-        Dim ism As Boolean = True
+        Dim IsOldScreen As Boolean = True
         Dim p As IntPtr = Win32Helper.FindWindow(Nothing, "History Detail")
 
         Dim s As IntPtr
@@ -337,7 +337,7 @@ Partial Public Class ShopManagementMitchellSE
             s = Win32Helper.FindWindowEx(p, 0, "Static", Nothing)
         End If
         If s = IntPtr.Zero Then
-            ism = False
+            IsOldScreen = False
             Dim h As IntPtr = Win32Helper.FindWindow(Nothing, "DemoForm")
             If h <> 0 Then
                 h = Win32Helper.FindWindowEx(0, h, "WindowsForms10.Window.8.app.0.34f5582", Nothing)
@@ -376,7 +376,7 @@ Partial Public Class ShopManagementMitchellSE
         Dim OrderNumber As String = Utilities.RemoveNonNumeric(Win32Helper.GetTextFromHandle(s))
         If OrderNumber <> String.Empty AndAlso IsNumeric(OrderNumber) Then
             Dim IsEstimate As Boolean = Win32Helper.FindWindowEx(i, 0, "Static", "Estimate # ") <> 0
-            If IsEstimate = False Or ism = True Then
+            If IsEstimate = False Or IsOldScreen = True Then
                 Dim Sql As String = "SELECT RepairOrderID FROM SM.RecordNumber WHERE RecordNumberID = " & OrderNumber
                 OrderNumber = _DatabaseConnection.Scalar(Sql)
             End If
