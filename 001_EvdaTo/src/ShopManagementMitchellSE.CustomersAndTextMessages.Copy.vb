@@ -114,7 +114,7 @@ Partial Public Class ShopManagementMitchellSE
 			End Try
 		End If
 
-		Dim TextBoxClassName As String = "windowsforms10.window.8.app.0."
+		Dim WindowClassName As String = "windowsforms10.window.8.app.0."
 		Dim LabelClassName As String = "windowsforms10.static.app.0."
 		Dim EditClassName As String = "windowsforms10.edit.app.0."
 
@@ -127,12 +127,12 @@ Partial Public Class ShopManagementMitchellSE
 				Dim hWndLabel As IntPtr = Win32Helper.FindWindowEx(OldHistoryWindow, 0, "Static", Nothing)
 				If (hWndLabel = IntPtr.Zero) Then
 					Dim ClassName As String = Win32Helper.GetClassName(OldHistoryWindow).ToLower
-					If (ClassName.Contains(TextBoxClassName) = True) Then
-						Dim Postfix As String = ClassName.Replace(TextBoxClassName, String.Empty)
-						TextBoxClassName += Postfix
+					If (ClassName.Contains(WindowClassName) = True) Then
+						Dim Postfix As String = ClassName.Replace(WindowClassName, String.Empty)
+						WindowClassName += Postfix
 						LabelClassName += Postfix
 
-						OldHistoryWindow = Win32Helper.FindWindowEx(OldHistoryWindow, 0, TextBoxClassName, Nothing)
+						OldHistoryWindow = Win32Helper.FindWindowEx(OldHistoryWindow, 0, WindowClassName, Nothing)
 						hWndLabel = Win32Helper.FindWindowEx(OldHistoryWindow, 0, LabelClassName, Nothing)
 						hWndLabel = Win32Helper.FindWindowEx(OldHistoryWindow, hWndLabel, LabelClassName, Nothing)
 						hWndLabel = Win32Helper.FindWindowEx(OldHistoryWindow, hWndLabel, LabelClassName, Nothing)
@@ -179,10 +179,10 @@ Partial Public Class ShopManagementMitchellSE
 					End Try
 
 					If WorkOrderFoundFromLookup = False Then
-						Dim TextBoxClassName2 As String = Win32Helper.GetClassName(OldBatchPayWindow).ToLower
-						If (TextBoxClassName2.Contains(TextBoxClassName) = True) Then
-							Dim Postfix As String = TextBoxClassName2.Replace(TextBoxClassName, String.Empty)
-							TextBoxClassName += Postfix
+						Dim BatchPayClassName As String = Win32Helper.GetClassName(OldBatchPayWindow).ToLower
+						If (BatchPayClassName.Contains(WindowClassName) = True) Then
+							Dim Postfix As String = BatchPayClassName.Replace(WindowClassName, String.Empty)
+							WindowClassName += Postfix
 							EditClassName += Postfix
 
 							Dim hWndTextBox As IntPtr = Win32Helper.FindWindowEx(OldBatchPayWindow, 0, EditClassName, Nothing)
@@ -220,23 +220,23 @@ Partial Public Class ShopManagementMitchellSE
 				Dim ClassName As String = Win32Helper.GetClassName(Mitchell1WindowHandle).ToLower
 				DebugHelper.WriteLog("Window Class Name:" & ClassName)
 				DebugHelper.WriteLog(Win32Helper.GetLastError())
-				If (ClassName.Contains(TextBoxClassName) = True) Then
-					Dim Postfix As String = ClassName.Replace(TextBoxClassName, String.Empty)
-					TextBoxClassName += Postfix
+				If (ClassName.Contains(WindowClassName) = True) Then
+					Dim Postfix As String = ClassName.Replace(WindowClassName, String.Empty)
+					WindowClassName += Postfix
 					LabelClassName += Postfix
 
 					hWnd = Mitchell1WindowHandle
-					hWnd = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
-					hWnd = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
-					hWnd = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
-					hWnd = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
-					hWnd = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
+					hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+					hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+					hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+					hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+					hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
 
-					Dim hWndGroups As IntPtr = Win32Helper.FindWindowEx(hWnd, 0, TextBoxClassName, Nothing)
-					hWndGroups = Win32Helper.FindWindowEx(hWnd, hWndGroups, TextBoxClassName, Nothing)
-					hWndGroups = Win32Helper.FindWindowEx(hWnd, hWndGroups, TextBoxClassName, Nothing)
+					Dim hWndGroups As IntPtr = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+					hWndGroups = Win32Helper.FindWindowEx(hWnd, hWndGroups, WindowClassName, Nothing)
+					hWndGroups = Win32Helper.FindWindowEx(hWnd, hWndGroups, WindowClassName, Nothing)
 
-					hWndGroups = Win32Helper.FindWindowEx(hWndGroups, 0, TextBoxClassName, Nothing)
+					hWndGroups = Win32Helper.FindWindowEx(hWndGroups, 0, WindowClassName, Nothing)
 
 					epHandle = Win32Helper.FindWindowEx(hWndGroups, 0, LabelClassName, Nothing)
 					LabelwHandle = Win32Helper.FindWindowEx(hWndGroups, epHandle, LabelClassName, Nothing)
@@ -350,11 +350,11 @@ Partial Public Class ShopManagementMitchellSE
 				End If
 				Dim sbClassName As New System.Text.StringBuilder("", 256)
 				Win32Helper.GetClassName(hWnd, sbClassName, 256)
-				Dim dwClassData As String = sbClassName.ToString
-				hWnd = Win32Helper.FindWindowEx(hWnd, 0, dwClassData, Nothing)
-				hWnd = Win32Helper.FindWindowEx(hWnd, 0, dwClassData, Nothing)
-				hWnd = Win32Helper.FindWindowEx(hWnd, 0, dwClassData, Nothing)
-				hWnd = Win32Helper.FindWindowEx(hWnd, 0, dwClassData, Nothing)
+				Dim WindowClassName As String = sbClassName.ToString
+				hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+				hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+				hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
+				hWnd = Win32Helper.FindWindowEx(hWnd, 0, WindowClassName, Nothing)
 			End If
 
 			hWndMainForm = Win32Helper.FindWindowEx(hWnd, 0, "AfxFrameOrView90", Nothing)
