@@ -327,8 +327,6 @@ Partial Public Class ShopManagementMitchellSE
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(ByVal TextMessage As TextMessageItem) As Boolean
-        Dim success As Boolean = False
-
         Dim SQL As String = String.Empty
         SQL &= " INSERT INTO SM.BOT_Text_Transaction (PhoneNum, TextMessage, TimeSent, Direction, CustID, msgGUID, CustName, MediaUrl)"
         SQL &= " VALUES(?, ?, ?, ?, ?, ?, ?, ?)"
@@ -355,8 +353,7 @@ Partial Public Class ShopManagementMitchellSE
 
         ' Returns True whenever Execute returns; a failure reaches the caller as an exception, not
         ' as False.
-        success = True
-        Return success
+        Return True
     End Function
 
     Public Overrides Sub UpdateAppointment(ByVal Appointment As AppointmentItem)

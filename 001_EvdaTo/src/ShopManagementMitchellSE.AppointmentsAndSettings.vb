@@ -387,7 +387,6 @@ Partial Public Class ShopManagementMitchellSE
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim Success As Boolean = False
         Dim SQL As String = String.Empty
 
         ' A missing customer or empty CustomerID is replaced by the "NULL" sentinel, so the insert
@@ -405,9 +404,8 @@ Partial Public Class ShopManagementMitchellSE
         SQL = String.Format(SQL, Utilities.Parameter(TextMessage.Phone), Utilities.Parameter(TextMessage.Message), TextMessage.TimeSent.ToString("s"), TextMessageItem.DirectionToString(TextMessage.Direction), If(TextMessage.Customer.CustomerID = "NULL", "NULL", QuoteSqlValue(TextMessage.Customer.CustomerID)), Convert.ToString(TextMessage.MessageGuid).Replace("'", "''"), Utilities.Parameter(TextMessage.ContactName), Utilities.Parameter(TextMessage.MediaUrl))
         _DatabaseConnection.Execute(SQL)
 
-        ' Set unconditionally once Execute returns, so this method never returns False.
-        Success = True
-        Return Success
+        ' Returned unconditionally once Execute returns, so this method never returns False.
+        Return True
     End Function
 
     Public Overrides Sub UpdateAppointment(Appointment As AppointmentItem)
