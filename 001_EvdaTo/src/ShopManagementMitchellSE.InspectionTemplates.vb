@@ -63,8 +63,7 @@ Partial Public Class ShopManagementMitchellSE
         SQL &= "          ORDER BY SM.BOT_MPI_Group.SequenceNo, SM.BOT_MPI_GroupPoint.SequenceNo"
 
         SQL = String.Format(SQL, GetShop().Phone, MPIHeaderID)
-        Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
-        Return dt
+        Return _DatabaseConnection.FillDataTable(SQL)
 
     End Function
 
