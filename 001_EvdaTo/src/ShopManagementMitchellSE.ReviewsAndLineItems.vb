@@ -212,7 +212,7 @@ Partial Public Class ShopManagementMitchellSE
 
         Dim retVal As New List(Of WorkOrderStatusItem)
 
-        Dim D As Date = Settings("BOT.MessageManager.StatusTrackerLastDate")
+        Dim LastDateTime As Date = Settings("BOT.MessageManager.StatusTrackerLastDate")
         Dim ShopPhone As String = GetShop().Phone
 
         Dim SqlCmd As String = String.Empty
@@ -230,7 +230,7 @@ Partial Public Class ShopManagementMitchellSE
         SqlCmd &= " 			SM.BOT_RepairOrderStatus.DateTimeStamp > DATEADD(day, -2, getdate())"
         SqlCmd &= " ORDER BY DateTimeStamp DESC"
 
-        SqlCmd = String.Format(SqlCmd, D.ToString("yyyy-MM-dd HH:mm:ss.fff"))
+        SqlCmd = String.Format(SqlCmd, LastDateTime.ToString("yyyy-MM-dd HH:mm:ss.fff"))
 
         Dim dtStatusItems As DataTable = ShopManagement._DatabaseConnection.FillDataTable(SqlCmd)
         If dtStatusItems.Rows.Count > 0 Then
@@ -375,9 +375,9 @@ Partial Public Class ShopManagementMitchellSE
         cmdText = String.Format(cmdText, FormatIdLiteral(LineItem.LineItemID))
         Dim dt As DataTable = ShopManagement._DatabaseConnection.FillDataTable(cmdText)
         For Each r As DataRow In dt.Rows
-            Dim v As New LineItemEmployeeItem
+            Dim item As New LineItemEmployeeItem
 
-            With v
+            With item
                 .LineItemEmployeeID = CType(r("LineItemTechsID"), String)
                 .Employee = New EmployeeItem With {
                     .EmployeeID = CType(r("EmployeeId"), String),
@@ -389,7 +389,7 @@ Partial Public Class ShopManagementMitchellSE
                 .LaborCost = CType(Utilities.CheckDBNull(r("LaborCost"), 0), Decimal)
             End With
 
-            retVal.Add(v)
+            retVal.Add(item)
         Next
 
         Return retVal
