@@ -119,7 +119,6 @@ Partial Public Class ShopManagementMitchellSE
 
         Dim dt As DataTable = ShopManagement._DatabaseConnection.FillDataTable(cmdText)
         If dt.Rows.Count > 0 Then
-            Dim queueList As New List(Of Queue)
             Dim messageText As String = Settings("BOT.MessageManager.ReviewRequestMessage")
             ' If the message setting is empty, nothing is queued even when customers qualify.
             If messageText <> String.Empty Then
@@ -446,8 +445,6 @@ Partial Public Class ShopManagementMitchellSE
         cmd.Parameters.AddWithValue("@Amount", RewardsTransaction.transaction.rewards.point_dollar)
 
         ShopManagement._DatabaseConnection.Execute(cmd)
-
-        Dim SmId As String = String.Empty
 
         cmdText = " DECLARE @LineItemID int"
         cmdText &= " 										INSERT INTO [SM].[LineItem] ([AcctClassId], [CategoryId], [Description], [Cost], [Sale], [TaxExempt], [NoCommission], [FixedCommission], [CannedJobId], [OrderRevisionId])"

@@ -382,7 +382,6 @@ Partial Public Class ShopManagementMitchellSE
         strSQL &= "      RepairOrder.DatePosted BETWEEN  COALESCE(@MaxDate, DATEADD(day, -7, getdate())) AND DATEADD(dd, 0, DATEDIFF(dd, 0, GETDATE()))"
         Dim Tbl As DataTable = _DatabaseConnection.FillDataTable(strSQL)
         If Tbl.Rows.Count > 0 Then
-            Dim Results As New List(Of Queue)
             Dim TextTemplate As String = Me.Settings("BOT.MessageManager.ReviewRequestMessage")
             If TextTemplate <> String.Empty Then
                 For Each R As DataRow In Tbl.Rows
