@@ -42,7 +42,7 @@ Partial Public Class ShopManagementMitchellSE
         Dim hWnd As IntPtr = Win32Helper.FindWindowByCaption(IntPtr.Zero, "Batch Payments")
 
         If hWnd <> IntPtr.Zero Then
-            Dim sucess As Boolean = False
+            Dim TotalSet As Boolean = False
             Dim window As AutomationElement = AutomationElement.FromHandle(hWnd)
             Dim ctrls As AutomationElementCollection = window.FindAll(TreeScope.Children, New PropertyCondition(AutomationElement.IsEnabledProperty, True))
             If ctrls.Count > 0 Then
@@ -54,7 +54,7 @@ Partial Public Class ShopManagementMitchellSE
                             Case "textBoxIDC_PAYMENTAMT"
                                 ' Set only when the amount box is found by AutomationId. If it is
                                 ' not found, the class-name search below runs instead.
-                                sucess = True
+                                TotalSet = True
                                 Win32Helper.SetText(ctrl, CStr(Payment.Amount))
                             Case "textBoxIDC_REFNO"
                                 Win32Helper.SetText(ctrl, Payment.TransactionId)
@@ -69,50 +69,50 @@ Partial Public Class ShopManagementMitchellSE
                         End Select
                     Next
                 Catch ex As Exception
-                    sucess = False
+                    TotalSet = False
                 End Try
             End If
 
-            If Not sucess Then ' Try the old way
-                Dim wndclass As String = "windowsforms10.edit.app.0."
+            If Not TotalSet Then ' Try the old way
+                Dim editClass As String = "windowsforms10.edit.app.0."
                 Dim buttonclass As String = "windowsforms10.static.app.0."
-                Dim wndcombobox As String = "windowsforms10.window.8.app.0."
-                Dim wndbutclass As String = "windowsforms10.window.b.app.0."
+                Dim baseClass As String = "windowsforms10.window.8.app.0."
+                Dim comboClass As String = "windowsforms10.window.b.app.0."
                 Dim clsName As String = Win32Helper.GetClassName(hWnd)
                 clsName = clsName.ToLower
                 ' The class-name suffix is taken from the window's own class. For example, a
                 ' window class "windowsforms10.window.8.app.0.x1" gives the suffix "x1", so edit
                 ' boxes are searched as "windowsforms10.edit.app.0.x1".
-                If clsName.Contains(wndcombobox) Then
-                    Dim apptype As String = clsName.Replace(wndcombobox, String.Empty)
-                    wndcombobox += apptype
-                    wndclass += apptype
-                    wndbutclass += apptype
+                If clsName.Contains(baseClass) Then
+                    Dim apptype As String = clsName.Replace(baseClass, String.Empty)
+                    baseClass += apptype
+                    editClass += apptype
+                    comboClass += apptype
 
                     ' Edit boxes are found in child-window order. The first four are skipped, then
                     ' the 5th gets the amount, the 6th the transaction id and the 7th the
                     ' authorization code. Any change to the field order in the window breaks this
                     ' mapping.
-                    Dim fld As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, wndclass, Nothing)
-                    fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
-                    fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
-                    fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
+                    Dim fld As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, editClass, Nothing)
+                    fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
+                    fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
+                    fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
                     Try
-                        fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
+                        fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
                         Win32Helper.SetText(fld, CStr(Payment.Amount))
                         ' Text is set both through the window handle and through UI Automation on
                         ' the same control.
                         Win32Helper.SetText(AutomationElement.FromHandle(fld), CStr(Payment.Amount))
-                        fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
+                        fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
                         Win32Helper.SetText(fld, Payment.TransactionId)
                         Win32Helper.SetText(AutomationElement.FromHandle(fld), Payment.TransactionId)
-                        fld = Win32Helper.FindWindowEx(hWnd, fld, wndclass, Nothing)
+                        fld = Win32Helper.FindWindowEx(hWnd, fld, editClass, Nothing)
                         Win32Helper.SetText(fld, Payment.AuthorizationCode)
                         Win32Helper.SetText(AutomationElement.FromHandle(fld), Payment.AuthorizationCode)
 
                         ' The payment type combo box is the first child of the "window.b" class,
                         ' searched from the start rather than after the edit boxes.
-                        Dim cbo As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, wndbutclass, Nothing)
+                        Dim cbo As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, comboClass, Nothing)
                         Win32Helper.SelectComboboxItem(AutomationElement.FromHandle(cbo), Payment.PaymentType.Description)
                     Catch ex As Exception
                         Throw
