@@ -312,7 +312,6 @@ Partial Public Class ShopManagementMitchellSE
             ' enabled top-level children.
             If Not TotalSet Then
                 Dim baseClass = "windowsforms10.window.8.app.0."
-                Dim subBaseClass1 = "windowsforms10.static.app.0."
                 Dim subBaseClass2 = "windowsforms10.edit.app.0."
                 Dim comboClass = "windowsforms10.window.b.app.0."
 

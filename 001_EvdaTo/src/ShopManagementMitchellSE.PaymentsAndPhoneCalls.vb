@@ -75,7 +75,6 @@ Partial Public Class ShopManagementMitchellSE
 
             If Not TotalSet Then ' Try the old way
                 Dim editClass As String = "windowsforms10.edit.app.0."
-                Dim buttonclass As String = "windowsforms10.static.app.0."
                 Dim baseClass As String = "windowsforms10.window.8.app.0."
                 Dim comboClass As String = "windowsforms10.window.b.app.0."
                 Dim clsName As String = Win32Helper.GetClassName(hWnd)
