@@ -312,7 +312,7 @@ Partial Public Class ShopManagementMitchellSE
             ' enabled top-level children.
             If Not TotalSet Then
                 Dim baseClass = "windowsforms10.window.8.app.0."
-                Dim subBaseClass2 = "windowsforms10.edit.app.0."
+                Dim editClass = "windowsforms10.edit.app.0."
                 Dim comboClass = "windowsforms10.window.b.app.0."
 
                 Dim currentWindow = Win32Helper.GetClassName(hWnd).ToLower
@@ -323,33 +323,33 @@ Partial Public Class ShopManagementMitchellSE
                     ' taken from the window's own class and added to the control class names. For
                     ' "windowsforms10.window.8.app.0.x", the edit class becomes
                     ' "windowsforms10.edit.app.0.x".
-                    subBaseClass2 = subBaseClass2 & toReplace
+                    editClass = editClass & toReplace
                     comboClass = comboClass & toReplace
                     ' Edit boxes are found by their order among the window's children. The first
                     ' four are passed over. The fifth gets the amount, the sixth the reference and
                     ' the seventh the authorization. A change in the form's control order puts
                     ' values in the wrong boxes.
-                    Dim elementAmount As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, subBaseClass2, Nothing)
-                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
-                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
-                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
+                    Dim elementAmount As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, editClass, Nothing)
+                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
+                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
+                    elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
                     Try
-                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
+                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
                         ' Text is set twice, once by window message and once through UI
                         ' Automation.
                         Win32Helper.SetText(elementAmount, Payment.Amount)
                         Win32Helper.SetText(AutomationElement.FromHandle(elementAmount), Payment.Amount)
 
-                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
+                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
                         Win32Helper.SetText(elementAmount, Payment.TransactionId)
                         Win32Helper.SetText(AutomationElement.FromHandle(elementAmount), Payment.TransactionId)
 
-                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, subBaseClass2, Nothing)
+                        elementAmount = Win32Helper.FindWindowEx(hWnd, elementAmount, editClass, Nothing)
                         Win32Helper.SetText(elementAmount, Payment.AuthorizationCode)
                         Win32Helper.SetText(AutomationElement.FromHandle(elementAmount), Payment.AuthorizationCode)
 
-                        Dim element1 As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, comboClass, Nothing)
-                        Win32Helper.SelectComboboxItem(AutomationElement.FromHandle(element1), Payment.PaymentType.Description)
+                        Dim cbo As IntPtr = Win32Helper.FindWindowEx(hWnd, IntPtr.Zero, comboClass, Nothing)
+                        Win32Helper.SelectComboboxItem(AutomationElement.FromHandle(cbo), Payment.PaymentType.Description)
 
                     Catch ex As Exception
                         Throw
