@@ -137,19 +137,19 @@ Partial Public Class ShopManagementMitchellSE
     Private Function ParseCannedJobsDataTable(ByVal Results As DataTable) As List(Of CannedJobItem)
 
         Dim CannedJobList As New List(Of CannedJobItem)
-        Dim Category As CannedJobItem
+        Dim CannedJob As CannedJobItem
 
         For Each Row As DataRow In Results.Rows
 
-            Category = New CannedJobItem
-            Category.CannedJobID = Row.Item("CannedJobID")
-            Category.Name = Row.Item("Name")
-            Category.Description = Row.Item("Description")
-            Category.CategoryID = CheckDbNull(Row.Item("CategoryID"), String.Empty)
-            Category.Category = CheckDbNull(Row.Item("Category"), String.Empty)
-            Category.DisplayName = Category.Name & " - " & Category.Description
+            CannedJob = New CannedJobItem
+            CannedJob.CannedJobID = Row.Item("CannedJobID")
+            CannedJob.Name = Row.Item("Name")
+            CannedJob.Description = Row.Item("Description")
+            CannedJob.CategoryID = CheckDbNull(Row.Item("CategoryID"), String.Empty)
+            CannedJob.Category = CheckDbNull(Row.Item("Category"), String.Empty)
+            CannedJob.DisplayName = CannedJob.Name & " - " & CannedJob.Description
 
-            CannedJobList.Add(Category)
+            CannedJobList.Add(CannedJob)
 
         Next
 
