@@ -209,27 +209,27 @@ Partial Public Class ShopManagementMitchellSE
 
     Public Overrides Function CreateDatabaseConnection() As String
         Dim DSN As String = String.Empty
-        Using Add As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "ShopMgt")
-            Add.ShowDialog()
-            If Add.IsCancelled = False Then
+        Using dialog As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "ShopMgt")
+            dialog.ShowDialog()
+            If dialog.IsCancelled = False Then
                 DSN = "BOT_M1SK"
-                OdbcHelper.CreateSQLServerODBC(DSN, Add.ServerName, Add.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
+                OdbcHelper.CreateSQLServerODBC(DSN, dialog.ServerName, dialog.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
             End If
         End Using
         Return DSN
     End Function
 
     Public Overrides Sub PerformPostInstallSteps(InstallationInfo As InstallationInfoItem)
-        Dim ProgramName As String = Utilities.FormatPath(My.Computer.FileSystem.SpecialDirectories.ProgramFiles) & "\M1-SK\Teamworks\"
+        Dim M1InstallDir As String = Utilities.FormatPath(My.Computer.FileSystem.SpecialDirectories.ProgramFiles) & "\M1-SK\Teamworks\"
         If IO.File.Exists(Utilities.AppPath & "bot_launcher.exe") = True Then
             Try
-                IO.File.Copy(Utilities.AppPath & "bot_launcher.exe", ProgramName & "bot_launcher.exe", True)
+                IO.File.Copy(Utilities.AppPath & "bot_launcher.exe", M1InstallDir & "bot_launcher.exe", True)
             Catch ex As Exception
             End Try
         End If
         If IO.File.Exists(Utilities.AppPath & "Install\ProPack.dll") = True Then
             Try
-                IO.File.Copy(Utilities.AppPath & "Install\ProPack.dll", ProgramName & "VendorPlugins\ProPack.dll", True)
+                IO.File.Copy(Utilities.AppPath & "Install\ProPack.dll", M1InstallDir & "VendorPlugins\ProPack.dll", True)
             Catch ex As Exception
             End Try
         End If
@@ -263,8 +263,8 @@ Partial Public Class ShopManagementMitchellSE
         strSQL &= " WHERE        (SM.BOT_Mobile_MPI_Header.OrderTotalBeforeInspection IS NOT NULL) AND (ISNULL(SM.RecordNumber.RecordNumberId, - 1) <> - 1)"
         Dim Tbl As DataTable = _DatabaseConnection.FillDataTable(strSQL)
         If Tbl.Rows.Count = 1 Then
-            Dim Results As DataRow = Tbl.Rows(0)
-            Dim urlParams As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", UrlValue(GetShop.Phone), UrlValue(Results.Item("TotalBeforeInspection")), UrlValue(Results.Item("TotalAfterInspection")), UrlValue(Results.Item("TotalDifference")), UrlValue(Results.Item("AverageBeforeInspection")), UrlValue(Results.Item("AverageAfterInspection")), UrlValue(Results.Item("AverageDifference")), UrlValue(Results.Item("TotalCount")), UrlValue(Results.Item("StartDate")), UrlValue(Results.Item("AverageBeforeStart")), UrlValue(Results.Item("AverageAfterStart")))
+            Dim Row As DataRow = Tbl.Rows(0)
+            Dim urlParams As String = String.Format("?ShopPhone={0}&TotalBeforeInspection={1}&TotalAfterInspection={2}&TotalDifference={3}&AverageBeforeInspection={4}&AverageAfterInspection={5}&AverageDifference={6}&TotalCount={7}&StartDate={8}&AverageBeforeStart={9}&AverageAfterStart={10}", UrlValue(GetShop.Phone), UrlValue(Row.Item("TotalBeforeInspection")), UrlValue(Row.Item("TotalAfterInspection")), UrlValue(Row.Item("TotalDifference")), UrlValue(Row.Item("AverageBeforeInspection")), UrlValue(Row.Item("AverageAfterInspection")), UrlValue(Row.Item("AverageDifference")), UrlValue(Row.Item("TotalCount")), UrlValue(Row.Item("StartDate")), UrlValue(Row.Item("AverageBeforeStart")), UrlValue(Row.Item("AverageAfterStart")))
             HttpHelper.ExecuteUrlAsync("https://stats.example/bot/web/inbound/reportmpistats.asp" & urlParams)
         End If
     End Sub
