@@ -285,13 +285,13 @@ Partial Public Class ShopManagementMitchellSE
                         ' Each canned job is stored with Time 0 and shares the new ScheduleID.
                         SQL = "INSERT INTO SM.ScheduleCannedJob (ScheduleID, CannedJobID, CategoryId, [Name], [Description], [Time]) VALUES (?, ?, ?, ?, ?, 0)"
 
-                        Dim cmd2 As New OdbcCommand(SQL)
-                        cmd2.Parameters.AddWithValue("@ScheduleID", Appointment.AppointmentID)
-                        cmd2.Parameters.AddWithValue("@CannedJobID", CannedJob.CannedJobID)
-                        cmd2.Parameters.AddWithValue("@CategoryId", Utilities.MakeDbNull(CannedJob.CategoryID, String.Empty))
-                        cmd2.Parameters.AddWithValue("@Name", CannedJob.Name)
-                        cmd2.Parameters.AddWithValue("@Description", CannedJob.Description)
-                        _DatabaseConnection.Execute(cmd2)
+                        Dim jobCmd As New OdbcCommand(SQL)
+                        jobCmd.Parameters.AddWithValue("@ScheduleID", Appointment.AppointmentID)
+                        jobCmd.Parameters.AddWithValue("@CannedJobID", CannedJob.CannedJobID)
+                        jobCmd.Parameters.AddWithValue("@CategoryId", Utilities.MakeDbNull(CannedJob.CategoryID, String.Empty))
+                        jobCmd.Parameters.AddWithValue("@Name", CannedJob.Name)
+                        jobCmd.Parameters.AddWithValue("@Description", CannedJob.Description)
+                        _DatabaseConnection.Execute(jobCmd)
                     Next
                 End If
 
