@@ -470,12 +470,12 @@ Partial Public Class ShopManagementMitchellSE
             Dim sb = New Text.StringBuilder("", 256)
             ' The buffer holds 256 characters, including the terminating null.
             Win32Helper.GetClassName(hwnd, sb, 256)
-            Dim cn As String = sb.ToString()
+            Dim sClass As String = sb.ToString()
             'Found
-            hwnd = Win32Helper.FindWindowEx(hwnd, 0, cn, Nothing)
-            hwnd = Win32Helper.FindWindowEx(hwnd, 0, cn, Nothing)
-            hwnd = Win32Helper.FindWindowEx(hwnd, 0, cn, Nothing)
-            hwnd = Win32Helper.FindWindowEx(hwnd, 0, cn, Nothing)
+            hwnd = Win32Helper.FindWindowEx(hwnd, 0, sClass, Nothing)
+            hwnd = Win32Helper.FindWindowEx(hwnd, 0, sClass, Nothing)
+            hwnd = Win32Helper.FindWindowEx(hwnd, 0, sClass, Nothing)
+            hwnd = Win32Helper.FindWindowEx(hwnd, 0, sClass, Nothing)
 
 
         End If
@@ -484,44 +484,44 @@ Partial Public Class ShopManagementMitchellSE
         If hwnd <> IntPtr.Zero Then
 
 
-            Dim Edit2T As IntPtr
-            Dim WindowsFormsParkingWindow As IntPtr
+            Dim hwndDialog As IntPtr
+            Dim hwndView As IntPtr
 
             ' Inside the found window: this child, then the second #32770 dialog under it, then
             ' that dialog's first #32770 child. That last child holds the two Edit boxes.
-            WindowsFormsParkingWindow = Win32Helper.FindWindowEx(hwnd, 0, "AfxFrameOrView90", Nothing)
+            hwndView = Win32Helper.FindWindowEx(hwnd, 0, "AfxFrameOrView90", Nothing)
 
-            Edit2T = Win32Helper.FindWindowEx(WindowsFormsParkingWindow, 0, "#32770", Nothing)
-            Edit2T = Win32Helper.FindWindowEx(WindowsFormsParkingWindow, Edit2T, "#32770", Nothing)
-            Edit2T = Win32Helper.FindWindowEx(Edit2T, 0, "#32770", Nothing)
+            hwndDialog = Win32Helper.FindWindowEx(hwndView, 0, "#32770", Nothing)
+            hwndDialog = Win32Helper.FindWindowEx(hwndView, hwndDialog, "#32770", Nothing)
+            hwndDialog = Win32Helper.FindWindowEx(hwndDialog, 0, "#32770", Nothing)
 
-            Dim OutSourceEditT As IntPtr
-            Dim OutSourceEdit2T As IntPtr
+            Dim Odo1 As IntPtr
+            Dim Odo2 As IntPtr
 
-            OutSourceEditT = Win32Helper.FindWindowEx(Edit2T, 0, "Edit", Nothing)
+            Odo1 = Win32Helper.FindWindowEx(hwndDialog, 0, "Edit", Nothing)
             ' Passing the first box as the child-after handle returns the next Edit sibling.
-            OutSourceEdit2T = Win32Helper.FindWindowEx(Edit2T, OutSourceEditT, "Edit", Nothing)
+            Odo2 = Win32Helper.FindWindowEx(hwndDialog, Odo1, "Edit", Nothing)
 
-            Dim ODO1 As String
-            Dim ODO2 As String
+            Dim sOdo1 As String
+            Dim sOdo2 As String
 
             Try
-                ODO1 = Win32Helper.GetTextFromHandle(OutSourceEditT)
-                ODO2 = Win32Helper.GetTextFromHandle(OutSourceEdit2T)
+                sOdo1 = Win32Helper.GetTextFromHandle(Odo1)
+                sOdo2 = Win32Helper.GetTextFromHandle(Odo2)
 
                 ' Non-numeric text in a box is ignored. When both boxes hold numbers the larger is
                 ' returned; for example, "123456" and "123400" give 123456.
-                If IsNumeric(ODO1) = False And IsNumeric(ODO2) = False Then
+                If IsNumeric(sOdo1) = False And IsNumeric(sOdo2) = False Then
                     Return 0
-                ElseIf IsNumeric(ODO1) = False Then
-                    Return CInt(ODO2)
-                ElseIf IsNumeric(ODO2) = False Then
-                    Return CInt(ODO1)
+                ElseIf IsNumeric(sOdo1) = False Then
+                    Return CInt(sOdo2)
+                ElseIf IsNumeric(sOdo2) = False Then
+                    Return CInt(sOdo1)
                 Else
-                    If CDbl(ODO1) >= CDbl(ODO2) Then
-                        Return CInt(ODO1)
-                    ElseIf CDbl(ODO1) < CDbl(ODO2) Then
-                        Return CInt(ODO2)
+                    If CDbl(sOdo1) >= CDbl(sOdo2) Then
+                        Return CInt(sOdo1)
+                    ElseIf CDbl(sOdo1) < CDbl(sOdo2) Then
+                        Return CInt(sOdo2)
                     End If
                 End If
 
