@@ -7,7 +7,7 @@ Partial Public Class ShopManagementMitchellSE
     ''' </summary>
     Public Overrides Function GetCustomerTimeLine(Customer As CustomerItem) As List(Of TimeLineItem)
 
-        Dim re As New List(Of TimeLineItem)
+        Dim TimelineEvents As New List(Of TimeLineItem)
 
         If Customer IsNot Nothing AndAlso Customer.CustomerID <> String.Empty Then
 
@@ -15,7 +15,7 @@ Partial Public Class ShopManagementMitchellSE
             ' Only a parsed Integer is written into the SQL text below, so a non-numeric ID ends
             ' the call here with the empty list. TryParse also accepts surrounding spaces and a
             ' sign, so " 042" becomes 42.
-            If Not Integer.TryParse(Customer.CustomerID, customerNumber) Then Return re
+            If Not Integer.TryParse(Customer.CustomerID, customerNumber) Then Return TimelineEvents
 
             Dim SQL As String
             ' Each INSERT adds one kind of event, and its TypeID literal (1 to 18) is the only
@@ -192,39 +192,39 @@ Partial Public Class ShopManagementMitchellSE
                 ' A row whose values fail to convert is dropped, and the remaining rows are still
                 ' read.
                 Try
-                    Dim nItem As New TimeLineItem
+                    Dim EventItem As New TimeLineItem
 
                     ' Every INSERT supplies a literal TypeID, so this column is never NULL.
-                    nItem.TypeID = CInt(Row("TypeID"))
+                    EventItem.TypeID = CInt(Row("TypeID"))
                     ' Types 4 and 13 have no ItemID and get an empty string.
-                    nItem.ItemID = Utilities.CheckDbNull(Row("ItemID"), String.Empty)
-                    nItem.DateTimeStamp = Row("DateTimeStamp")
-                    nItem.Title = Row("Title")
-                    nItem.Description = Utilities.CheckDbNull(Row("Description"), String.Empty)
+                    EventItem.ItemID = Utilities.CheckDbNull(Row("ItemID"), String.Empty)
+                    EventItem.DateTimeStamp = Row("DateTimeStamp")
+                    EventItem.Title = Row("Title")
+                    EventItem.Description = Utilities.CheckDbNull(Row("Description"), String.Empty)
                     ' Most event types insert NULL for Dollars. Only inspections started or
                     ' completed, posted work orders, revisions, completed line items, payments and
                     ' line item images carry an amount.
-                    nItem.Dollars = Utilities.CheckDbNull(Row("Dollars"), Nothing)
+                    EventItem.Dollars = Utilities.CheckDbNull(Row("Dollars"), Nothing)
                     ' ImageGuid is left unset for every type except 5, 6 and 18.
-                    If IsDBNull(Row("ImageGuid")) = False Then nItem.ImageGuid = Row("ImageGuid").ToString
+                    If IsDBNull(Row("ImageGuid")) = False Then EventItem.ImageGuid = Row("ImageGuid").ToString
 
                     ' Vehicle fields stay unset when VehicleID is NULL, which is always the case
                     ' for types 4 and 13. Year, make and model come from the outer join and become
                     ' empty strings when no matching vehicle row exists.
                     If IsDBNull(Row("VehicleID")) = False Then
-                        nItem.Vehicle.VehicleID = Row("VehicleID")
-                        nItem.Vehicle.Year = Utilities.CheckDbNull(Row("VehicleYear"), String.Empty)
-                        nItem.Vehicle.Make = Utilities.CheckDbNull(Row("VehicleMake"), String.Empty)
-                        nItem.Vehicle.Model = Utilities.CheckDbNull(Row("VehicleModel"), String.Empty)
+                        EventItem.Vehicle.VehicleID = Row("VehicleID")
+                        EventItem.Vehicle.Year = Utilities.CheckDbNull(Row("VehicleYear"), String.Empty)
+                        EventItem.Vehicle.Make = Utilities.CheckDbNull(Row("VehicleMake"), String.Empty)
+                        EventItem.Vehicle.Model = Utilities.CheckDbNull(Row("VehicleModel"), String.Empty)
                     End If
 
                     ' Only the inspection types (1, 2, 3) read a Technician column. Every other
                     ' type inserts an empty string, so Nothing appears only when the inspection
                     ' row holds NULL.
-                    nItem.Technician.Name = Utilities.CheckDbNull(Row("Technician"), Nothing)
+                    EventItem.Technician.Name = Utilities.CheckDbNull(Row("Technician"), Nothing)
 
 
-                    re.Add(nItem)
+                    TimelineEvents.Add(EventItem)
 
                 Catch ex As Exception
 
@@ -235,7 +235,7 @@ Partial Public Class ShopManagementMitchellSE
 
         End If
 
-        Return re
+        Return TimelineEvents
     End Function
 
 End Class
