@@ -78,8 +78,8 @@ Partial Public Class ShopManagementMitchellSE
         Dim SqlSort As String = String.Empty
 
         If Parameters.IsStatusTracker Then
-            Dim Value As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
-            SqlParams &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp >= DateAdd(Second, 1, '{0}') ", Value.ToString("yyyy-MM-dd HH:mm:ss"))
+            Dim LastStatusDate As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
+            SqlParams &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp >= DateAdd(Second, 1, '{0}') ", LastStatusDate.ToString("yyyy-MM-dd HH:mm:ss"))
             If SqlSort = String.Empty Then SqlSort = " ORDER BY BOT_RepairOrderPhase.DateTimeStamp DESC "
         End If
 
