@@ -184,7 +184,6 @@ Partial Public Class ShopManagementVast
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(ByVal TextMessage As TextMessageItem) As Boolean
-        Dim WasInserted As Boolean = False
         Dim CustomerID As String = "NULL"
 
         If TextMessage.Customer IsNot Nothing AndAlso TextMessage.Customer.CustomerID <> String.Empty Then
@@ -207,9 +206,7 @@ Partial Public Class ShopManagementVast
 
         _DatabaseConnection.Execute(InsertQuery)
 
-        WasInserted = True
-
-        Return WasInserted
+        Return True
     End Function
 
     Public Overrides Function IsMultiLocation() As Boolean

@@ -195,7 +195,6 @@ Partial Public Class ShopManagementVast
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim _IsSent As Boolean = False
         Dim _CustID As String = "NULL"
         If TextMessage.Customer IsNot Nothing AndAlso TextMessage.Customer.CustomerID <> String.Empty Then
             _CustID = "'" & Utilities.Parameter(TextMessage.Customer.CustomerID) & "'"
@@ -206,9 +205,8 @@ Partial Public Class ShopManagementVast
         _SQL = String.Format(_SQL, Utilities.Parameter(TextMessage.Phone), Utilities.Parameter(TextMessage.Message), TextMessage.TimeSent.ToString("s"), TextMessageItem.DirectionToString(TextMessage.Direction), _CustID, TextMessage.MessageGuid, Utilities.Parameter(TextMessage.ContactName), GetLocationID, Utilities.Parameter(TextMessage.MediaUrl))
 
         _DatabaseConnection.Execute(_SQL)
-        _IsSent = True
 
-        Return _IsSent
+        Return True
     End Function
 
     Public Overrides Function IsMultiLocation() As Boolean
