@@ -267,14 +267,12 @@ Partial Public Class ShopManagementVast
     End Sub
 
     Public Overrides Function GetReportProFileNames() As ReportProFileNameItem
-        Dim _Item As New ReportProFileNameItem With {
+        Return New ReportProFileNameItem With {
             .Data = "DATAVAST.BOT",
             .Est = "ESTVAST.BOT",
             .Options = "OPTIONSVAST.BOT",
             .Reports = "REPORTSVAST.XML"
         }
-
-        Return _Item
     End Function
 
     Public Overrides Function GetDatabaseConnectionSettings() As DatabaseConnectionSettings
