@@ -267,7 +267,6 @@ Partial Public Class ShopManagementVast
     Private Function ParseCannedJobsDataTable(ByVal Results As DataTable) As List(Of CannedJobItem)
 
         Dim CannedJobs As New List(Of CannedJobItem)
-        Dim CannedJobsWithComments As New List(Of CannedJobItem)
 
         For Each dr As DataRow In Results.Rows
 

@@ -362,7 +362,6 @@ Partial Public Class ShopManagementVast
     End Sub
 
 	Public Overrides Function GetWorkOrders(ByVal Customer As CustomerItem) As List(Of WorkOrderItem)
-		Dim WorkOrderItems As New List(Of WorkOrderItem)
 		Dim Query As String = String.Empty
 
         Query += "                   SELECT        HISTHDR.ESTIMATE_NUMBER AS OrderID, HISTHDR.INVOICE_NUMBER AS OrderNumber, ISNULL([CUSTOMER_NUMBER], 0) AS CustomerID, "
