@@ -589,9 +589,7 @@ Partial Public Class ShopManagementVast
 
     Public Overrides Function GetRecommendations(ByVal Vehicle As VehicleItem) As List(Of RecommendationItem)
 
-        Dim Results As New List(Of RecommendationItem)
-
-        Return Results
+        Return New List(Of RecommendationItem)
 
     End Function
 
