@@ -163,15 +163,15 @@ Partial Public Class ShopManagementVast
         Query += "                  WHERE        (BOT_MPI_Header.MPIHeaderID = '{0}') AND (BOT_MPI_Group.IsDeleted = 0) AND (ISNULL(BOT_MPI_Point.IsDeleted, 0) = 0)"
         Query += "                  ORDER BY BOT_MPI_Group.SequenceNo, BOT_MPI_Group.MPIGroupID, BOT_MPI_GroupPoint.SequenceNo"
 
-        Dim Row As InspectionGroupItem = New InspectionGroupItem
+        Dim CurrentGroup As InspectionGroupItem = New InspectionGroupItem
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(String.Format(Query, Utilities.Parameter(MPIHeaderID)))
         For Each dr As DataRow In Data.Rows
-            If Not Row.MPIGroupID = CDbl(dr("MPIGroupID").ToString) Then
-                Row = New InspectionGroupItem(dr("MPIGroupID"), dr("GroupName"), dr("GroupSequence"))
-                Groups.Add(Row)
+            If Not CurrentGroup.MPIGroupID = CDbl(dr("MPIGroupID").ToString) Then
+                CurrentGroup = New InspectionGroupItem(dr("MPIGroupID"), dr("GroupName"), dr("GroupSequence"))
+                Groups.Add(CurrentGroup)
             End If
             If dr("Description") <> String.Empty Then
-                Row.Points.Add(New InspectionPointItem(dr("MPIPointID"), Row.MPIGroupID, dr("Description"), dr("PointSequence")))
+                CurrentGroup.Points.Add(New InspectionPointItem(dr("MPIPointID"), CurrentGroup.MPIGroupID, dr("Description"), dr("PointSequence")))
             End If
         Next
         Return Groups
