@@ -132,8 +132,7 @@ Partial Public Class ShopManagementVast
         Query += "               WHERE        (dbo.BOT_MPI_Group.IsDeleted = 0) AND dbo.BOT_MPI_Header.MPIHeaderID = '{1}'"
         Query += "               ORDER BY dbo.BOT_MPI_Group.SequenceNo, dbo.BOT_MPI_GroupPoint.SequenceNo "
         Query = String.Format(Query, Utilities.Parameter(GetShop.Phone), Utilities.Parameter(MPIHeaderID))
-        Dim Data As DataTable = _DatabaseConnection.FillDataTable(Query)
-        Return Data
+        Return _DatabaseConnection.FillDataTable(Query)
     End Function
 
     Public Overrides Sub DeleteInspectionTemplate(ByVal MPIHeaderID As String)
