@@ -189,7 +189,6 @@ Partial Public Class ShopManagementVast
         Dim dtCustomers As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, ShopManagement.GetLocationID))
 
         If dtCustomers.Rows.Count > 0 Then
-            Dim Queue As New List(Of System.Collections.Queue)
             Dim DefaultMessage As String = Settings.Item("BOT.MessageManager.ReviewRequestMessage")
 
             If DefaultMessage <> String.Empty Then

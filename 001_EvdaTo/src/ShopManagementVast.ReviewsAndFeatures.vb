@@ -218,8 +218,6 @@ Partial Class ShopManagementVast
 
         If dt.Rows.Count > 0 Then
 
-            Dim Queue As New List(Of Queue)
-
             Dim Message As String = Settings.Item("BOT.MessageManager.ReviewRequestMessage")
 
             ' An empty message setting means nothing is queued.
