@@ -627,7 +627,6 @@ Partial Class ShopManagementVast
         Try
             HostComputer = CStr(_DatabaseConnection.Scalar(" SELECT SERVERPROPERTY('MachineName') AS [ServerName] "))
         Catch ex As Exception
-            Dim Temp As Exception = ex
         End Try
 
         Return HostComputer
