@@ -12,16 +12,16 @@ Partial Class ShopManagementVast
     Public Overrides Function CreateDatabaseConnection() As String
 
         Dim ODBCName As String = String.Empty
-        Dim Connection As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "VastOffice")
-        Connection.ShowDialog()
+        Dim connDialog As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "VastOffice")
+        connDialog.ShowDialog()
 
         ' Cancelling creates nothing and returns an empty string, so callers must treat an empty
         ' name as no connection.
-        If Not Connection.IsCancelled Then
+        If Not connDialog.IsCancelled Then
             ODBCName = "BOT_VAST"
             OdbcHelper.CreateSQLServerODBC(ODBCName,
-                                           Connection.ServerName,
-                                           Connection.Database,
+                                           connDialog.ServerName,
+                                           connDialog.Database,
                                            GetDatabaseConnectionSettings.UserName,
                                            GetDatabaseConnectionSettings.Password)
         End If
