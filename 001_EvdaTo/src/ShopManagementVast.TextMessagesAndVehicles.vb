@@ -203,20 +203,20 @@ Partial Public Class ShopManagementVast
     ''' CustID, msgGuid, CustName and MediaUrl turn NULL into an empty string.
     ''' </summary>
     Private Function ParseTextMessageDataTable(ByVal Results As DataTable) As List(Of TextMessageItem)
-        Dim nList As New List(Of TextMessageItem)
+        Dim ReturnList As New List(Of TextMessageItem)
         For Each R As DataRow In Results.Rows
-            Dim T As New TextMessageItem
-            T.Direction = TextMessageItem.DirectionFromString(R("direction"))
-            T.Phone = R("phonenum")
-            T.Message = R("textmessage")
-            T.TimeSent = R("TimeSent")
-            T.Customer = New CustomerItem(If(IsDBNull(R("CustID")), "", R("CustID").ToString()))
-            T.MessageGuid = If(IsDBNull(R("msgGuid")), "", R("msgGuid").ToString())
-            T.ContactName = If(IsDBNull(R("CustName")), "", R("CustName").ToString())
-            T.MediaUrl = If(IsDBNull(R("MediaUrl")), "", R("MediaUrl").ToString())
-            nList.Add(T)
+            Dim TextMessage As New TextMessageItem
+            TextMessage.Direction = TextMessageItem.DirectionFromString(R("direction"))
+            TextMessage.Phone = R("phonenum")
+            TextMessage.Message = R("textmessage")
+            TextMessage.TimeSent = R("TimeSent")
+            TextMessage.Customer = New CustomerItem(If(IsDBNull(R("CustID")), "", R("CustID").ToString()))
+            TextMessage.MessageGuid = If(IsDBNull(R("msgGuid")), "", R("msgGuid").ToString())
+            TextMessage.ContactName = If(IsDBNull(R("CustName")), "", R("CustName").ToString())
+            TextMessage.MediaUrl = If(IsDBNull(R("MediaUrl")), "", R("MediaUrl").ToString())
+            ReturnList.Add(TextMessage)
         Next
-        Return nList
+        Return ReturnList
     End Function
 
     ''' <summary>
@@ -303,13 +303,13 @@ Partial Public Class ShopManagementVast
         SqlQuery = String.Format(SqlQuery, Replace(Vehicle.VehicleID, "'", "''"))
         Dim ResultsDataTable As DataTable = _DatabaseConnection.FillDataTable(SqlQuery)
         If ResultsDataTable.Rows.Count > 0 Then
-            Dim OD As Integer = ResultsDataTable.Rows(0)("Odom")
-            Dim Dt As Date = ResultsDataTable.Rows(0)("DatePosted")
+            Dim LastOdometerReading As Integer = ResultsDataTable.Rows(0)("Odom")
+            Dim LastDate As Date = ResultsDataTable.Rows(0)("DatePosted")
             Dim nOD As Integer = CurrentOdometer
             Dim nDt As Date = DateTime.Today
 
-            Dim TotalDays As Integer = DateDiff(DateInterval.Day, Dt, nDt)
-            Dim TotalMiles As Integer = nOD - OD
+            Dim TotalDays As Integer = DateDiff(DateInterval.Day, LastDate, nDt)
+            Dim TotalMiles As Integer = nOD - LastOdometerReading
 
             If TotalDays > 0 Then
                 ' Example: a reading of 40000 posted 100 days ago and CurrentOdometer 43000 give
