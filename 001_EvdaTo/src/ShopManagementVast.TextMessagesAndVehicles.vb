@@ -305,11 +305,9 @@ Partial Public Class ShopManagementVast
         If ResultsDataTable.Rows.Count > 0 Then
             Dim LastOdometerReading As Integer = ResultsDataTable.Rows(0)("Odom")
             Dim LastDate As Date = ResultsDataTable.Rows(0)("DatePosted")
-            Dim nOD As Integer = CurrentOdometer
-            Dim nDt As Date = DateTime.Today
 
-            Dim TotalDays As Integer = DateDiff(DateInterval.Day, LastDate, nDt)
-            Dim TotalMiles As Integer = nOD - LastOdometerReading
+            Dim TotalDays As Integer = DateDiff(DateInterval.Day, LastDate, DateTime.Today)
+            Dim TotalMiles As Integer = CurrentOdometer - LastOdometerReading
 
             If TotalDays > 0 Then
                 ' Example: a reading of 40000 posted 100 days ago and CurrentOdometer 43000 give
