@@ -5,9 +5,7 @@ Partial Public Class ShopManagementVast
     Inherits ShopManagement
 
     Public Overrides Function GetRecommendations(ByVal StartDate As Date, ByVal EndDate As Date) As List(Of RecommendationItem)
-        Dim NewList As New List(Of RecommendationItem)
-
-        Return NewList
+        Return New List(Of RecommendationItem)
     End Function
 
     ''' <summary>
@@ -133,8 +131,7 @@ Partial Public Class ShopManagementVast
         Next
 
 
-        Dim Message As String = ReturnableHtml.ToString()
-        Return Message
+        Return ReturnableHtml.ToString()
     End Function
 
     ''' <summary>
