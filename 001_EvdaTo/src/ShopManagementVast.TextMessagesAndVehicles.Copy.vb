@@ -108,8 +108,8 @@ Partial Public Class ShopManagementVast
 
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In DT.Rows
-            Dim mctm As New TeamChatItem(dr)
-            MySB.Append(mctm.CreateChatMessage)
+            Dim NewTeamChat As New TeamChatItem(dr)
+            MySB.Append(NewTeamChat.CreateChatMessage)
         Next
         Return MySB.ToString
     End Function
@@ -166,16 +166,16 @@ Partial Public Class ShopManagementVast
     Private Function ParseTextMessageDataTable(ByVal Results As DataTable) As System.Collections.Generic.List(Of TextMessageItem)
         Dim ReturnList As New List(Of TextMessageItem)
         For Each dr As DataRow In Results.Rows
-            Dim myTmi As New TextMessageItem
-            myTmi.Direction = TextMessageItem.DirectionFromString(dr("direction"))
-            myTmi.Phone = dr("phonenum")
-            myTmi.Message = dr("textmessage")
-            myTmi.TimeSent = dr("TimeSent")
-            myTmi.Customer = New CustomerItem(If(IsDBNull(dr("CustID")), "", dr("CustID").ToString))
-            myTmi.MessageGuid = If(IsDBNull(dr("msgGuid")), "", dr("msgGuid").ToString)
-            myTmi.ContactName = If(IsDBNull(dr("CustName")), "", dr("CustName").ToString)
-            myTmi.MediaUrl = If(IsDBNull(dr("MediaUrl")), "", dr("MediaUrl").ToString)
-            ReturnList.Add(myTmi)
+            Dim TextMessage As New TextMessageItem
+            TextMessage.Direction = TextMessageItem.DirectionFromString(dr("direction"))
+            TextMessage.Phone = dr("phonenum")
+            TextMessage.Message = dr("textmessage")
+            TextMessage.TimeSent = dr("TimeSent")
+            TextMessage.Customer = New CustomerItem(If(IsDBNull(dr("CustID")), "", dr("CustID").ToString))
+            TextMessage.MessageGuid = If(IsDBNull(dr("msgGuid")), "", dr("msgGuid").ToString)
+            TextMessage.ContactName = If(IsDBNull(dr("CustName")), "", dr("CustName").ToString)
+            TextMessage.MediaUrl = If(IsDBNull(dr("MediaUrl")), "", dr("MediaUrl").ToString)
+            ReturnList.Add(TextMessage)
         Next
 
         Return ReturnList
@@ -197,8 +197,8 @@ Partial Public Class ShopManagementVast
         Dim sql As String = "SELECT * FROM BOT_Text_Template  "
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In dt.Rows
-            Dim myTmi As New TitleDescriptionItem(dr("TemplateID").ToString, dr("TemplateName"), dr("TemplateMessage"))
-            ReturnList.Add(myTmi)
+            Dim NewItem As New TitleDescriptionItem(dr("TemplateID").ToString, dr("TemplateName"), dr("TemplateMessage"))
+            ReturnList.Add(NewItem)
         Next
 
         Return ReturnList
@@ -287,18 +287,18 @@ Partial Public Class ShopManagementVast
         sql = String.Format(sql, GetLocationID())
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In dt.Rows
-            Dim myO As New WorkOrderItem
-            myO.WorkOrderID = dr("OrderID")
-            myO.WorkOrderNumber = dr("OrderNumber")
-            myO.OdometerIn = dr("OdometerIn")
-            myO.OdometerOut = dr("OdometerOut")
+            Dim NewItem As New WorkOrderItem
+            NewItem.WorkOrderID = dr("OrderID")
+            NewItem.WorkOrderNumber = dr("OrderNumber")
+            NewItem.OdometerIn = dr("OdometerIn")
+            NewItem.OdometerOut = dr("OdometerOut")
             Select Case dr("OrderType")
                 Case "Estimate"
-                    myO.WorkOrderType = WorkOrderItem.OrderType.Estimate
+                    NewItem.WorkOrderType = WorkOrderItem.OrderType.Estimate
                 Case "Repair Order"
-                    myO.WorkOrderType = WorkOrderItem.OrderType.RepairOrder
+                    NewItem.WorkOrderType = WorkOrderItem.OrderType.RepairOrder
                 Case "Invoice"
-                    myO.WorkOrderType = WorkOrderItem.OrderType.Invoice
+                    NewItem.WorkOrderType = WorkOrderItem.OrderType.Invoice
             End Select
             If Not (String.IsNullOrWhiteSpace(dr("CustomerID"))) Then
                 Dim c As New CustomerItem
@@ -306,7 +306,7 @@ Partial Public Class ShopManagementVast
                 c.Company = dr("Company")
                 c.FirstName = dr("FirstName")
                 c.LastName = dr("LastName")
-                myO.Customer = c
+                NewItem.Customer = c
             End If
 
             If Not (String.IsNullOrWhiteSpace(dr("VehicleID"))) Then
@@ -315,9 +315,9 @@ Partial Public Class ShopManagementVast
                 v.Year = dr("VehicleYear")
                 v.Make = dr("VehicleMake")
                 v.Model = dr("VehicleModel")
-                myO.Vehicle = v
+                NewItem.Vehicle = v
             End If
-            ListOfWorkOrders.Add(myO)
+            ListOfWorkOrders.Add(NewItem)
         Next
 
         Return ListOfWorkOrders
