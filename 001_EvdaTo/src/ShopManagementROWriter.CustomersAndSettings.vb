@@ -241,9 +241,6 @@ Partial Public Class ShopManagementROWriter
             Table = _DatabaseConnection.FillDataTable(SQL)
         End Try
 
-        Dim InactiveCol As Boolean = False
-        If Table.Columns.Contains("Inactive") Then InactiveCol = True
-
         For Each r As DataRow In Table.Rows
             Dim e As New EmployeeItem
             e.LastName = Utilities.CheckDbNull(r("Employee"), String.Empty)
