@@ -326,7 +326,7 @@ Partial Public Class ShopManagementROWriter
     ''' Each row with a customer or a vehicle costs one more query for each.
     ''' </summary>
     Private Function ParseRecommendationsDataTable(Results As DataTable) As List(Of RecommendationItem)
-        Dim r As New List(Of RecommendationItem)
+        Dim Recommendations As New List(Of RecommendationItem)
 
         For Each row As DataRow In Results.Rows
             Dim rec As New RecommendationItem
@@ -345,10 +345,10 @@ Partial Public Class ShopManagementROWriter
                 Dim v As VehicleItem = GetVehicle(New VehicleItem(row("VEH")))
                 rec.Vehicle = v
             End If
-            r.Add(rec)
+            Recommendations.Add(rec)
         Next
 
-        Return r
+        Return Recommendations
     End Function
 
     Public Overrides Function GetRecommendations(Vehicle As VehicleItem) As List(Of RecommendationItem)
