@@ -338,12 +338,10 @@ Partial Public Class ShopManagementROWriter
             ' "Cust" finds the CUST column because DataRow lookup falls back to a case-insensitive
             ' match. AndAlso keeps DBNull from reaching IsNullOrWhiteSpace.
             If Not IsDBNull(row("Cust")) AndAlso Not String.IsNullOrWhiteSpace(row("Cust")) Then
-                Dim c As CustomerItem = GetCustomer(New CustomerItem(row("Cust")))
-                rec.Customer = c
+                rec.Customer = GetCustomer(New CustomerItem(row("Cust")))
             End If
             If Not IsDBNull(row("VEH")) AndAlso Not String.IsNullOrWhiteSpace(row("VEH")) Then
-                Dim v As VehicleItem = GetVehicle(New VehicleItem(row("VEH")))
-                rec.Vehicle = v
+                rec.Vehicle = GetVehicle(New VehicleItem(row("VEH")))
             End If
             Recommendations.Add(rec)
         Next
