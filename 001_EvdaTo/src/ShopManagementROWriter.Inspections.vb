@@ -7,16 +7,16 @@ Public Partial Class ShopManagementROWriter
 #Region "Serivce Calls"
 
     Public Overrides Sub UpdateCustomer(Customer As CustomerItem)
-        Dim tmpName As String
+        Dim Company As String
 
         If Not Customer Is Nothing Then
             If IsNumeric(Customer.CustomerID) Then
-                tmpName = Customer.LastName
-                If tmpName <> String.Empty AndAlso Customer.FirstName <> String.Empty Then tmpName = tmpName & ", "
-                tmpName = tmpName & Customer.FirstName
+                Company = Customer.LastName
+                If Company <> String.Empty AndAlso Customer.FirstName <> String.Empty Then Company = Company & ", "
+                Company = Company & Customer.FirstName
 
-                If tmpName <> Customer.Company AndAlso Customer.Company <> String.Empty Then
-                    tmpName = Customer.Company
+                If Company <> Customer.Company AndAlso Customer.Company <> String.Empty Then
+                    Company = Customer.Company
                 End If
 
                 Dim strSQL As String
@@ -27,7 +27,7 @@ Public Partial Class ShopManagementROWriter
                 strSQL = strSQL & "                  City = '{6}', [State] = '{7}', Zip = '{8}'   "
                 strSQL = strSQL & " 		WHERE CUST_NO = '{0}' "
                 strSQL = String.Format(strSQL, Customer.CustomerID, Parameter(Customer.FirstName), Parameter(Customer.LastName), Parameter(Customer.Email), _
-                                       Parameter(tmpName), Parameter(Customer.Address), Parameter(Customer.City), Parameter(Customer.State), Parameter(Customer.Zip))
+                                       Parameter(Company), Parameter(Customer.Address), Parameter(Customer.City), Parameter(Customer.State), Parameter(Customer.Zip))
                 _DatabaseConnection.Execute(strSQL)
             End If
         End If
