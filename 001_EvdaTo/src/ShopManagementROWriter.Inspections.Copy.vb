@@ -235,8 +235,7 @@ Partial Public Class ShopManagementROWriter
         SQL &= "         WHERE MPIID = {0}"
         SQL = String.Format(SQL, MPIID)
 
-        Dim Table As DataTable = _DatabaseConnection.FillDataTable(SQL)
-        Return Table
+        Return _DatabaseConnection.FillDataTable(SQL)
     End Function
 
     Public Overrides Function GetInspectionHeaderForUpload(MPIID As Integer) As DataTable
@@ -268,8 +267,7 @@ Partial Public Class ShopManagementROWriter
         SQL &= "           WHERE BOT_Mobile_MPI_Header.MPIID = {0}"
         SQL = String.Format(SQL, MPIID, GetShop.Phone)
 
-        Dim Table As DataTable = _DatabaseConnection.FillDataTable(SQL)
-        Return Table
+        Return _DatabaseConnection.FillDataTable(SQL)
     End Function
 
     Public Overrides Function InsertInspectionToWorkOrder(MPIID As Integer, URL As String) As Boolean

@@ -33,7 +33,6 @@ Public Partial Class ShopManagementROWriter
         End If
     End Sub
     Public Overrides Function GetWelcomeStationPopularJobs() As List(Of CannedJobItem)
-        Dim CannedJobs As List(Of CannedJobItem)
         Dim strSQL As String = String.Empty
 
         strSQL &= "          SELECT Labor_Op.row_GUID AS CannedJobID, IIF(Catagory.CATAGORY IS NULL, '', Catagory.CATAGORY) + Labor_Op.LABOR_OP AS Name, Labor_Op.DESC_LINES AS Description, Catagory.CATAGORY AS CategoryID, Catagory.DESCRIPT AS Category"
@@ -43,9 +42,7 @@ Public Partial Class ShopManagementROWriter
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(strSQL)
 
-        CannedJobs = ParseCannedJobsDataTable(dt)
-
-        Return CannedJobs
+        Return ParseCannedJobsDataTable(dt)
     End Function
     Public Overrides Sub DeleteWelcomeStationPopularJob(CannedJob As CannedJobItem)
         ' Update Welcome Joblist table to decide whether to show them in the kiosk
