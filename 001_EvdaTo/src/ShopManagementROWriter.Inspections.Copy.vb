@@ -47,7 +47,7 @@ Partial Public Class ShopManagementROWriter
                 SQL &= " 			SET FNAME = '{1}', LNAME = '{2}', EMAIL = '{3}', BName = '{4}', [ADDRESS] = '{5}', "
                 SQL &= "                  City = '{6}', [State] = '{7}', Zip = '{8}'   "
                 SQL &= " 		WHERE CUST_NO = '{0}' "
-                SQL = String.Format(SQL, Parameter(Customer.CustomerID.ToString()), Parameter(Customer.FirstName), Parameter(Customer.LastName), Parameter(Customer.Email), Parameter(Company), Parameter(Customer.Address), Parameter(Customer.City), Parameter(Customer.State), Parameter(Customer.Zip))
+                SQL = String.Format(SQL, Parameter(Customer.CustomerID), Parameter(Customer.FirstName), Parameter(Customer.LastName), Parameter(Customer.Email), Parameter(Company), Parameter(Customer.Address), Parameter(Customer.City), Parameter(Customer.State), Parameter(Customer.Zip))
                 _DatabaseConnection.Execute(SQL)
             End If
         End If
@@ -67,7 +67,7 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Sub DeleteWelcomeStationPopularJob(CannedJob As CannedJobItem)
-        Dim SQL As String = "DELETE FROM BOT_Kiosk_Joblist WHERE CSTR(CannedJobID) = '{" & Parameter(CannedJob.CannedJobID.ToString()) & "}'"
+        Dim SQL As String = "DELETE FROM BOT_Kiosk_Joblist WHERE CSTR(CannedJobID) = '{" & Parameter(CannedJob.CannedJobID) & "}'"
         _DatabaseConnection.Execute(SQL)
     End Sub
 
@@ -91,7 +91,7 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Sub InsertWelcomeStationPopularJob(CannedJob As CannedJobItem)
-        Dim SQL As String = "INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ('{" & Parameter(CannedJob.CannedJobID.ToString()) & "}')"
+        Dim SQL As String = "INSERT INTO BOT_Kiosk_Joblist (CannedJobID) VALUES ('{" & Parameter(CannedJob.CannedJobID) & "}')"
         _DatabaseConnection.Execute(SQL)
     End Sub
 

@@ -176,7 +176,7 @@ Partial Public Class ShopManagementROWriter
 			szSQL &= "   Iif(SepDisclaimer IS NULL, 0 ,SepDisclaimer) AS SepDisclaimFlag "
 			szSQL &= "    FROM System "
 
-			szSQL = String.Format(szSQL, Utilities.Parameter(CStr(WorkOrder.WorkOrderID)))
+			szSQL = String.Format(szSQL, Utilities.Parameter(WorkOrder.WorkOrderID))
 
 
 			Dim drTemp As DataRow = _DatabaseConnection.FillDataRow(szSQL)
