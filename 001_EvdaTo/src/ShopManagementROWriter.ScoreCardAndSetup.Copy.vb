@@ -14,7 +14,7 @@ Partial Public Class ShopManagementROWriter
 	''' the shop's rule settings alongside them.
 	''' </summary>
 	Public Overrides Function GetInspectionScoreCard(ByVal MPIID As Integer) As ScoreCardItem
-		Dim sReturn As New ScoreCardItem()
+		Dim result As New ScoreCardItem()
 
 		Dim szSQL As String = String.Empty
 
@@ -72,35 +72,35 @@ Partial Public Class ShopManagementROWriter
 
 		' When there is not exactly one row, the empty ScoreCardItem created above is returned.
 		If dt.Rows.Count = 1 Then
-			sReturn = New ScoreCardItem()
+			result = New ScoreCardItem()
 
 			Dim dr As DataRow = dt.Rows(0)
 
-			sReturn.isPassedRuleCheckRequired = CBool(dr("IsPassedRuleCheckRequired"))
-			sReturn.totalRed = CInt(Utilities.CheckDbNull(dr("TotalRed"), 0))
-			sReturn.totalRedWithRecs = CInt(Utilities.CheckDbNull(dr("TotalRedWithRecs"), 0))
-			sReturn.totalRedWithNotes = CInt(Utilities.CheckDbNull(dr("TotalRedWithNote"), 0))
-			sReturn.totalRedPictures = CInt(Utilities.CheckDbNull(dr("TotalRedPictures"), 0))
-			sReturn.totalYellow = CInt(Utilities.CheckDbNull(dr("TotalYellow"), 0))
-			sReturn.totalYellowWithRecs = CInt(Utilities.CheckDbNull(dr("TotalYellowWithRecs"), 0))
-			sReturn.totalYellowWithNotes = CInt(Utilities.CheckDbNull(dr("TotalYellowWithNote"), 0))
-			sReturn.totalYellowPictures = CInt(Utilities.CheckDbNull(dr("TotalYellowPictures"), 0))
-			sReturn.totalGreen = CInt(Utilities.CheckDbNull(dr("TotalGreen"), 0))
-			sReturn.totalGreenPictures = CInt(Utilities.CheckDbNull(dr("TotalGreenPictures"), 0))
+			result.isPassedRuleCheckRequired = CBool(dr("IsPassedRuleCheckRequired"))
+			result.totalRed = CInt(Utilities.CheckDbNull(dr("TotalRed"), 0))
+			result.totalRedWithRecs = CInt(Utilities.CheckDbNull(dr("TotalRedWithRecs"), 0))
+			result.totalRedWithNotes = CInt(Utilities.CheckDbNull(dr("TotalRedWithNote"), 0))
+			result.totalRedPictures = CInt(Utilities.CheckDbNull(dr("TotalRedPictures"), 0))
+			result.totalYellow = CInt(Utilities.CheckDbNull(dr("TotalYellow"), 0))
+			result.totalYellowWithRecs = CInt(Utilities.CheckDbNull(dr("TotalYellowWithRecs"), 0))
+			result.totalYellowWithNotes = CInt(Utilities.CheckDbNull(dr("TotalYellowWithNote"), 0))
+			result.totalYellowPictures = CInt(Utilities.CheckDbNull(dr("TotalYellowPictures"), 0))
+			result.totalGreen = CInt(Utilities.CheckDbNull(dr("TotalGreen"), 0))
+			result.totalGreenPictures = CInt(Utilities.CheckDbNull(dr("TotalGreenPictures"), 0))
 
-			sReturn.ruleRedNote = CBool(dr("IsRedNoteRequired"))
-			sReturn.ruleRedRec = CBool(dr("IsRedRecRequired"))
-			sReturn.ruleYellowNote = CBool(dr("IsYellowNoteRequired"))
-			sReturn.ruleYellowRec = CBool(dr("IsYellowRecRequired"))
-			sReturn.ruleRedPicturesRequired = CInt(Utilities.CheckDbNull(dr("RedPicturesRequired"), 0))
-			sReturn.ruleYellowPicturesRequired = CInt(Utilities.CheckDbNull(dr("YellowPicturesRequired"), 0))
-			sReturn.ruleGreenPicturesRequired = CInt(Utilities.CheckDbNull(dr("GreenPicturesRequired"), 0))
-			sReturn.isVehicleImageRequired = CBool(Utilities.CheckDbNull(dr("IsVehicleImageRequired"), True))
-			sReturn.isVehicleImage = CBool(Utilities.CheckDbNull(dr("IsVehicleImage"), False))
-			sReturn.Technician = CStr(Utilities.CheckDbNull(dr("Technician"), String.Empty))
+			result.ruleRedNote = CBool(dr("IsRedNoteRequired"))
+			result.ruleRedRec = CBool(dr("IsRedRecRequired"))
+			result.ruleYellowNote = CBool(dr("IsYellowNoteRequired"))
+			result.ruleYellowRec = CBool(dr("IsYellowRecRequired"))
+			result.ruleRedPicturesRequired = CInt(Utilities.CheckDbNull(dr("RedPicturesRequired"), 0))
+			result.ruleYellowPicturesRequired = CInt(Utilities.CheckDbNull(dr("YellowPicturesRequired"), 0))
+			result.ruleGreenPicturesRequired = CInt(Utilities.CheckDbNull(dr("GreenPicturesRequired"), 0))
+			result.isVehicleImageRequired = CBool(Utilities.CheckDbNull(dr("IsVehicleImageRequired"), True))
+			result.isVehicleImage = CBool(Utilities.CheckDbNull(dr("IsVehicleImage"), False))
+			result.Technician = CStr(Utilities.CheckDbNull(dr("Technician"), String.Empty))
 		End If
 
-		Return sReturn
+		Return result
 	End Function
 #End Region
 
@@ -365,7 +365,7 @@ Partial Public Class ShopManagementROWriter
 		' update.
 		If phone.Length = 10 Then
 
-			Dim ac1 As String = phone.Substring(0, 3)
+			Dim areaCode As String = phone.Substring(0, 3)
 			Dim number As String = phone.Substring(3, 3) & "-" & phone.Substring(6, 4)
 
 			Dim szSQL As String = String.Empty
@@ -381,7 +381,7 @@ Partial Public Class ShopManagementROWriter
 			End If
 
 			szSQL = String.Format(szSQL,
-				Utilities.Parameter(ac1),
+				Utilities.Parameter(areaCode),
 				Utilities.Parameter(number),
 				Utilities.Parameter(Shop.Name),
 				Utilities.Parameter(Shop.Address),
@@ -500,7 +500,7 @@ Partial Public Class ShopManagementROWriter
 
 #Region "BOT_LSP_AutoPrint AKA Cloud Print"
 	Public Overrides Function GetCloudPrint(ByVal LastDate As Date, ByVal ComputerName As String) As List(Of CloudPrintItem)
-		Dim sReturn As New List(Of CloudPrintItem)
+		Dim result As New List(Of CloudPrintItem)
 
 		' we'll want to check the database for any cloud print stuff, then construct them from that
 		Dim szSQL As String = "SELECT * FROM BOT_LSP_AutoPrint WHERE DateTimeStamp > #{0}# AND UCASE(ComputerName) = '{1}' ORDER BY DateTimeStamp DESC"
@@ -523,10 +523,10 @@ Partial Public Class ShopManagementROWriter
 			' StickerData is the only column here that tolerates NULL.
 			cpiNew.StickerData = CStr(Utilities.CheckDbNull(dr("StickerData"), String.Empty))
 
-			sReturn.Add(cpiNew)
+			result.Add(cpiNew)
 		Next
 
-		Return sReturn
+		Return result
 	End Function
 #End Region
 
