@@ -130,7 +130,6 @@ Partial Public Class ShopManagementROWriter
         If dt.Rows.Count > 0 Then
 
             Dim queued As New List(Of String)
-            Dim queues As New List(Of Queue)
             Dim message As String
             Dim queue As TextMessageQueueItem
             message = Settings("BOT.MessageManager.ReviewRequestMessage")

@@ -93,7 +93,6 @@ Partial Public Class ShopManagementROWriter
 
         If WorkOrders.Rows.Count > 0 Then
             Dim CustomersProcessed As New List(Of String)
-            Dim messageQueueItems As New List(Of Collections.Queue)
 
             Dim Message As String = CType(Settings("BOT.MessageManager.ReviewRequestMessage"), String)
             If Message = String.Empty Then
