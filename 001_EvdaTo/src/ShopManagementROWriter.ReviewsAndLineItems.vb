@@ -101,17 +101,17 @@ Partial Public Class ShopManagementROWriter
 
             For Each DR As DataRow In WorkOrders.Rows
 
-                Dim newITem As New TextMessageQueueItem()
-                newITem.QueueTypeID = 1
-                newITem.Customer = New CustomerItem(CType(DR("CustID"), String))
-                newITem.Customer.FullName = CType(DR("CustName"), String)
-                newITem.Message = Message
-                newITem.IsSent = False
-                newITem.IsDeleted = False
+                Dim newItem As New TextMessageQueueItem()
+                newItem.QueueTypeID = 1
+                newItem.Customer = New CustomerItem(CType(DR("CustID"), String))
+                newItem.Customer.FullName = CType(DR("CustName"), String)
+                newItem.Message = Message
+                newItem.IsSent = False
+                newItem.IsDeleted = False
 
-                If Not CustomersProcessed.Contains(newITem.Customer.CustomerID) Then
-                    InsertTextMessageQueueItem(newITem)
-                    CustomersProcessed.Add(newITem.Customer.CustomerID)
+                If Not CustomersProcessed.Contains(newItem.Customer.CustomerID) Then
+                    InsertTextMessageQueueItem(newItem)
+                    CustomersProcessed.Add(newItem.Customer.CustomerID)
                 End If
 
             Next
