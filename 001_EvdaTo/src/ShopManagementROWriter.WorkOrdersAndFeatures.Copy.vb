@@ -176,8 +176,6 @@ Partial Public Class ShopManagementROWriter
 
 
     Public Overrides Function GetVehicles(Parameters As VehicleSearchParameters) As List(Of VehicleItem)
-        Dim RetVal As New List(Of VehicleItem)
-
         Dim SQL As String = "SELECT Vehicle.VEH_NO AS VehicleID, 
                     IIF(Vehicle.Year Is Null,'',IIf(Len(LTrim(RTrim(Vehicle.Year)))<>4,'',VEHICLE.Year)) AS VehicleYear, 
                     IIF(Vehicle.TMake IS NULL, iif(Vehicle.Make IS NULL, '', Vehicle.Make) ,Vehicle.TMake) AS VehicleMake, 

@@ -175,8 +175,6 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Function GetVehicles(Parameters As VehicleSearchParameters) As List(Of VehicleItem)
-        Dim Vehicles As New List(Of VehicleItem)
-
         Dim querystring = "SELECT Vehicle.VEH_NO AS VehicleID, 
                     IIF(Vehicle.Year Is Null,'',IIf(Len(LTrim(RTrim(Vehicle.Year)))<>4,'',VEHICLE.Year)) AS VehicleYear, 
                     IIF(Vehicle.TMake IS NULL, iif(Vehicle.Make IS NULL, '', Vehicle.Make) ,Vehicle.TMake) AS VehicleMake, 
