@@ -208,11 +208,11 @@ Partial Public Class ShopManagementROWriter
         querystring = querystring & whereString & orderString
         Dim dt As DataTable = ShopManagement._DatabaseConnection.FillDataTable(querystring)
 
-        Dim conditions = New List(Of VehicleItem)
+        Dim Vehicles = New List(Of VehicleItem)
 
         For Each dr As DataRow In dt.Rows
-            Dim cItem = New VehicleItem
-            With cItem
+            Dim Vehicle = New VehicleItem
+            With Vehicle
                 .VehicleID = dr("VehicleID")
                 .Year = dr("VehicleYear")
                 .Make = dr("VehicleMake")
@@ -228,11 +228,11 @@ Partial Public Class ShopManagementROWriter
                 .ImageUnique = dr("VehicleImage").ToString.Replace("{", "").Replace("}", "")
 
             End With
-            conditions.Add(cItem)
+            Vehicles.Add(Vehicle)
         Next
 
 
-        Return conditions
+        Return Vehicles
     End Function
 
     Public Overrides Sub UpdateImage(Image As ImageItem)
