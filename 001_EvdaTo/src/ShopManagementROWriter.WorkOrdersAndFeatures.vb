@@ -236,10 +236,10 @@ Partial Public Class ShopManagementROWriter
     End Function
 
     Public Overrides Sub UpdateImage(Image As ImageItem)
-        Dim ql = String.Empty
+        Dim sql = String.Empty
         Select Case Image.Type
             Case ImageItem.ImageType.MPIDetail
-                ql =
+                sql =
                 "
                     UPDATE BOT_Mobile_MPIImage
 	                    SET MPIDetailID = {1},
@@ -247,7 +247,7 @@ Partial Public Class ShopManagementROWriter
                     WHERE MPIImageID = {0}
                 "
             Case ImageItem.ImageType.LineItem
-                ql =
+                sql =
                 "
                     UPDATE  BOT_Mobile_LineItemImage
                     SET  LineItemID = {1},
@@ -255,7 +255,7 @@ Partial Public Class ShopManagementROWriter
                     WHERE LineItemImageID = {0}
                 "
             Case ImageItem.ImageType.Vehicle
-                ql =
+                sql =
                 "
                     UPDATE  BOT_Mobile_VehicleImage
                     SET  VehicleID = {1},
@@ -263,51 +263,51 @@ Partial Public Class ShopManagementROWriter
                     WHERE VehicleImageID = {0}
                 "
         End Select
-        If ql <> String.Empty Then
-            ql = String.Format(ql,
+        If sql <> String.Empty Then
+            sql = String.Format(sql,
                            Image.ImageID,
                            Image.ItemID,
                            Image.ImageUnique.ToUpper.toParam)
-            _DatabaseConnection.Execute(ql)
+            _DatabaseConnection.Execute(sql)
         End If
 
     End Sub
 
     Public Overrides Sub DeleteImage(Image As ImageItem)
-        Dim ql = String.Empty
+        Dim sql = String.Empty
         Select Case Image.Type
             Case ImageItem.ImageType.MPIDetail
-                ql = " DELETE FROM BOT_Mobile_MPIImage WHERE MPIImageID = {0}"
+                sql = " DELETE FROM BOT_Mobile_MPIImage WHERE MPIImageID = {0}"
             Case ImageItem.ImageType.LineItem
-                ql = " DELETE FROM BOT_Mobile_LineItemImage WHERE LineItemImageID = {0}"
+                sql = " DELETE FROM BOT_Mobile_LineItemImage WHERE LineItemImageID = {0}"
             Case ImageItem.ImageType.Vehicle
-                ql = " DELETE FROM BOT_Mobile_VehicleImage WHERE VehicleImageID = {0}"
+                sql = " DELETE FROM BOT_Mobile_VehicleImage WHERE VehicleImageID = {0}"
         End Select
-        If ql <> String.Empty Then
-            ql = String.Format(ql,
+        If sql <> String.Empty Then
+            sql = String.Format(sql,
                                Image.ImageID)
-            _DatabaseConnection.Execute(ql)
+            _DatabaseConnection.Execute(sql)
         End If
     End Sub
 
     Public Overrides Function InsertCustomer(Customer As CustomerItem) As CustomerItem
 
         If Customer IsNot Nothing Then
-            Dim ql As String = "SELECT TOP 1 CNO AS [id] FROM [Counters]"
-            Customer.CustomerID = _DatabaseConnection.Scalar(ql)
-            ql = "
+            Dim sql As String = "SELECT TOP 1 CNO AS [id] FROM [Counters]"
+            Customer.CustomerID = _DatabaseConnection.Scalar(sql)
+            sql = "
                 UPDATE [Counters]
                     SET CNO = RIGHT(Space(11) + CSTR(VAL(CNO) + 1), 11)
            "
-            _DatabaseConnection.Execute(ql)
-            ql = "
+            _DatabaseConnection.Execute(sql)
+            sql = "
                 INSERT INTO CUSTOMER (CUST_NO, BNAME, FNAME, LNAME, ADDRESS, CITY, STATE, ZIP, CNOTES, row_GUID)
                 VALUES ( '{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}' )
             "
             Dim row_GUID As String
             row_GUID = "{" & Guid.NewGuid.ToString & "}"
 
-            ql = String.Format(ql,
+            sql = String.Format(sql,
                             Customer.CustomerID,
                             Utilities.Truncate(Customer.ToString.Trim, 61).toParam,
                             Utilities.Truncate(Customer.FirstName.Trim, 40).toParam,
@@ -320,7 +320,7 @@ Partial Public Class ShopManagementROWriter
                             row_GUID
                            )
 
-            _DatabaseConnection.Execute(ql)
+            _DatabaseConnection.Execute(sql)
 
             If Customer.CustomerID IsNot Nothing AndAlso Customer.Phones IsNot Nothing AndAlso Customer.Phones.Count > 0 Then
                 Dim phoneDescriptions = GetPhoneDescriptions()
@@ -341,13 +341,13 @@ Partial Public Class ShopManagementROWriter
                         For Each pd As String In phoneDescriptions
                             phoneCount += 1
                             If p.PhoneType = pd Then
-                                ql = String.Format(phoneUpdate,
+                                sql = String.Format(phoneUpdate,
                                                    Customer.CustomerID,
                                                    phoneCount,
                                                    p.GetAreaCode(),
                                                    p.GetLast7(True)
                                                   )
-                                _DatabaseConnection.Execute(ql)
+                                _DatabaseConnection.Execute(sql)
                                 foundOne = True
                             End If
                         Next
@@ -367,13 +367,13 @@ Partial Public Class ShopManagementROWriter
                     Next
                     If Not foundOne Then phoneCount = 1
 
-                    ql = String.Format(phoneUpdate,
+                    sql = String.Format(phoneUpdate,
                                        Customer.CustomerID,
                                        phoneCount,
                                        Customer.Phones(0).GetAreaCode(),
                                        Customer.Phones(0).GetLast7(True)
                                       )
-                    _DatabaseConnection.Execute(ql)
+                    _DatabaseConnection.Execute(sql)
                 End If
 
             End If
@@ -390,15 +390,15 @@ Partial Public Class ShopManagementROWriter
             Vehicle.Note = Vehicle.ToString & " " & Vehicle.Note
 
 
-            Dim ql As String = "SELECT TOP 1 VNO AS [id] FROM [Counters]"
-            Vehicle.VehicleID = _DatabaseConnection.Scalar(ql)
-            ql = "
+            Dim sql As String = "SELECT TOP 1 VNO AS [id] FROM [Counters]"
+            Vehicle.VehicleID = _DatabaseConnection.Scalar(sql)
+            sql = "
                     UPDATE [Counters]
                         SET VNO = RIGHT(Space(7) + CSTR(VAL(VNO) + 1), 7)
            "
-            _DatabaseConnection.Execute(ql)
+            _DatabaseConnection.Execute(sql)
 
-            ql = "
+            sql = "
                 INSERT INTO [VEHICLE] (VEH_NO, CUST_NO, row_GUID, [STATE], Year, TMAKE, MAKE, TMODEL, VIN, LICENSE, FLEETUNITNO, VNOTES)
                 SELECT TOP 1 '{1}', '{2}', '{0}', UCASE([State]), '{3}', '{4}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}'
                 FROM Customer
@@ -411,7 +411,7 @@ Partial Public Class ShopManagementROWriter
             Dim row_GUID As String
             row_GUID = "{" & Guid.NewGuid.ToString & "}"
 
-            ql = String.Format(ql,
+            sql = String.Format(sql,
                                       row_GUID,
                                       Vehicle.VehicleID,
                                       Vehicle.Customer.CustomerID.toParam,
@@ -423,7 +423,7 @@ Partial Public Class ShopManagementROWriter
                                       Utilities.Truncate(Vehicle.UnitNumber.Trim, 20).toParam,
                                       Utilities.Truncate(Vehicle.Note.Trim, 2000).toParam
                                       )
-            _DatabaseConnection.Execute(ql)
+            _DatabaseConnection.Execute(sql)
 
         End If
 
