@@ -118,11 +118,11 @@ Partial Public Class ShopManagementROWriter
                 With Order
                     .WorkOrderID = dr("RO_NO")
                     .WorkOrderNumber = dr("RO_NO")
-                    Dim tmp As String
-                    tmp = Utilities.RemoveNonNumeric(dr("OdometerIn"))
-                    .OdometerIn = If(IsNumeric(tmp), tmp, 0)
-                    tmp = Utilities.RemoveNonNumeric(dr("OdometerOut"))
-                    .OdometerOut = If(IsNumeric(tmp), tmp, 0)
+                    Dim Odometer As String
+                    Odometer = Utilities.RemoveNonNumeric(dr("OdometerIn"))
+                    .OdometerIn = If(IsNumeric(Odometer), Odometer, 0)
+                    Odometer = Utilities.RemoveNonNumeric(dr("OdometerOut"))
+                    .OdometerOut = If(IsNumeric(Odometer), Odometer, 0)
                     .Notes = Utilities.CheckDbNull(dr("Notes"), "")
                     .HatNumber = dr("HatNumber")
                     If Not IsDBNull(dr("OrderDate")) Then .OrderDate = dr("OrderDate")
