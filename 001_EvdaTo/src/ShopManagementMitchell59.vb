@@ -2006,18 +2006,18 @@ Class ShopManagementMitchell59
 
             ' With no ini file or no lastused.dat, the path is empty and this constructor throws
             ' before anything is read.
-            Dim handle1 As New IO.FileStream(_LastUsedFileAndPath, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim MyByteArray1(CInt(handle1.Length - 1)) As Byte
-            handle1.Read(MyByteArray1, 0, MyByteArray1.Length)
-            handle1.Close()
-            handle1.Dispose()
+            Dim handle As New IO.FileStream(_LastUsedFileAndPath, IO.FileMode.Open, IO.FileAccess.Read)
+            Dim MyByteArray(CInt(handle.Length - 1)) As Byte
+            handle.Read(MyByteArray, 0, MyByteArray.Length)
+            handle.Close()
+            handle.Dispose()
             ' There is one string per 4-byte slot. A 40-byte file gives 10 slots, indexed 0 to 9.
-            Dim sStrings1(CInt(MyByteArray1.Length / 4 - 1)) As String
+            Dim sValues(CInt(MyByteArray.Length / 4 - 1)) As String
             Dim i, j, ii As Short
-            For i = 0 To MyByteArray1.Length - 1
+            For i = 0 To MyByteArray.Length - 1
                 ' Each byte is put in front of the bits already gathered, so later bytes become
                 ' the higher-order bits. This is what makes the slot little-endian.
-                sStrings1(ii) = ConvertLongToBinary(MyByteArray1(i), 8) & sStrings1(ii)
+                sValues(ii) = ConvertLongToBinary(MyByteArray(i), 8) & sValues(ii)
                 j = j + 1
                 If j = 4 Then
                     j = 0
@@ -2025,7 +2025,7 @@ Class ShopManagementMitchell59
                 End If
             Next
             ' iType picks the slot by index. A slot past the end of the file has no entry here.
-            Return ConvertBinaryToLong(sStrings1(iType))
+            Return ConvertBinaryToLong(sValues(iType))
         End Function
 
         ''' <summary>
