@@ -301,13 +301,13 @@ Class ShopManagementMitchell59
             'do a search for that phone row in the db
             'first build shopkey search sql string
             ' the length check is to ensure that xxxxxxxxxx or xxx-xxx-xxxx or (xxx) xxx-xxxx are searched properly
-            Dim sSearch1 As String = PhoneNumber.PhoneNumber.Substring(0, 3) & "-" & PhoneNumber.PhoneNumber.Substring(3, 3) & "-" & PhoneNumber.PhoneNumber.Substring(6, 4)
+            Dim sPhone As String = PhoneNumber.PhoneNumber.Substring(0, 3) & "-" & PhoneNumber.PhoneNumber.Substring(3, 3) & "-" & PhoneNumber.PhoneNumber.Substring(6, 4)
 
             Dim sSQL As String = String.Empty
             sSQL += " SELECT  Customers.cust_id as CustID "
             sSQL += "  FROM PhoneNum INNER JOIN Customers ON PhoneNum.Cust_ID = Customers.cust_ID "
             sSQL += "  WHERE [PhoneNum].[Phone_No] = '{0}' "
-            Dim dtPhones As DataTable = _DatabaseConnection.FillDataTable(String.Format(sSQL, sSearch1.toParam()))
+            Dim dtPhones As DataTable = _DatabaseConnection.FillDataTable(String.Format(sSQL, sPhone.toParam()))
 
             For Each dRow As DataRow In dtPhones.Rows
                 ' Each match is loaded in full through GetCustomer. LimitToFirstFound stops after
@@ -365,7 +365,7 @@ Class ShopManagementMitchell59
         Dim oReturn As New List(Of CustomerItem)
 
         '5.2 search syntax
-        Dim sSearch1 As String
+        Dim sSearch As String
 
         Dim sSQL As String = String.Empty
         sSQL += " SELECT Customers.cust_ID, Customers.company, Customers.firstname, Customers.lastname, "
@@ -377,9 +377,9 @@ Class ShopManagementMitchell59
         ' part can only be found by company.
         sSQL += " WHERE (Customers.lastname + ', ' + Customers.firstname) LIKE '{0}%' OR Customers.Company LIKE '{0}%' "
 
-        sSearch1 = String.Format(sSQL, Utilities.Parameter(SearchText))
+        sSearch = String.Format(sSQL, Utilities.Parameter(SearchText))
 
-        Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSearch1)
+        Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSearch)
         For Each dRow As DataRow In dt.Rows
             Dim item As New CustomerItem
             item.CustomerID = dRow.Item("cust_ID")
@@ -837,47 +837,47 @@ Class ShopManagementMitchell59
         Dim oReturn As WorkOrderItem = Nothing
 
         'first see if in v5
-        Dim whnd As IntPtr = Win32Helper.FindWindow("Afx:400000:b:10003:6:6e750233", Nothing)
-        If whnd = 0 Then
+        Dim WorkOrderHandle As IntPtr = Win32Helper.FindWindow("Afx:400000:b:10003:6:6e750233", Nothing)
+        If WorkOrderHandle = 0 Then
             'see if we are on ShopKey5 Shop Management
-            whnd = Win32Helper.FindWindow(Nothing, "ShopKey5 Shop Management")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ShopKey5 Shop Management")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'see if we are on ShopKey5 Service Writer
-            whnd = Win32Helper.FindWindow(Nothing, "ShopKey5 Service Writer")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ShopKey5 Service Writer")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'we are not on ShopKey5, see if we are on ManagerPlus
-            whnd = Win32Helper.FindWindow(Nothing, "ManagerPlus")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ManagerPlus")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'we are not on ManagerPlus either, see if we are on Manager
-            whnd = Win32Helper.FindWindow(Nothing, "Manager")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "Manager")
         End If
 
-        If whnd <> 0 Then
+        If WorkOrderHandle <> 0 Then
             'grab the frame that contains the work order number
-            Dim chnd As IntPtr = Win32Helper.FindWindowEx(whnd, CType(0, IntPtr), "#32770", Nothing)
-            chnd = Win32Helper.FindWindowEx(whnd, chnd, "#32770", Nothing)
+            Dim ShopKeyTabContainer As IntPtr = Win32Helper.FindWindowEx(WorkOrderHandle, CType(0, IntPtr), "#32770", Nothing)
+            ShopKeyTabContainer = Win32Helper.FindWindowEx(WorkOrderHandle, ShopKeyTabContainer, "#32770", Nothing)
 
             'grab the estimate number from the RO/Est screen
             'grab the next handle, which is an edit window
-            Dim ehnd As IntPtr = Win32Helper.FindWindowEx(chnd, CType(0, IntPtr), "Edit", Nothing)
-            Dim sOrderNumber As String = Win32Helper.GetTextFromHandle(ehnd)
+            Dim OrderNumberHandle As IntPtr = Win32Helper.FindWindowEx(ShopKeyTabContainer, CType(0, IntPtr), "Edit", Nothing)
+            Dim sOrderNumber As String = Win32Helper.GetTextFromHandle(OrderNumberHandle)
             'take some steps to determine if the estimate label is on the screen
             If sOrderNumber <> String.Empty AndAlso IsNumeric(sOrderNumber) Then
                 'now look for the estimate label
-                Dim b As Boolean
+                Dim IsEstimate As Boolean
                 ' With the Estimate # label present, the number on screen is already the Status
                 ' line number. Otherwise it is a Recno and is translated to the line number
                 ' through Status below.
-                If Win32Helper.FindWindowEx(chnd, CType(0, IntPtr), "Static", "Estimate # ") <> 0 Then
-                    b = True
+                If Win32Helper.FindWindowEx(ShopKeyTabContainer, CType(0, IntPtr), "Static", "Estimate # ") <> 0 Then
+                    IsEstimate = True
                 Else
-                    b = False
+                    IsEstimate = False
                 End If
 
-                If Not b Then
+                If Not IsEstimate Then
                     'this is an invoice
                     Dim sSQL As String = "SELECT lineno from [Status] where Recno = " & sOrderNumber
                     sOrderNumber = _DatabaseConnection.Scalar(sSQL)
@@ -1170,41 +1170,41 @@ Class ShopManagementMitchell59
 
 
         'first see if in v5
-        Dim whnd As IntPtr = Win32Helper.FindWindow("Afx:400000:b:10003:6:6e750233", Nothing)
-        If whnd = 0 Then
+        Dim WorkOrderHandle As IntPtr = Win32Helper.FindWindow("Afx:400000:b:10003:6:6e750233", Nothing)
+        If WorkOrderHandle = 0 Then
             'see if we are on ShopKey5 Shop Management
-            whnd = Win32Helper.FindWindow(Nothing, "ShopKey5 Shop Management")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ShopKey5 Shop Management")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'see if we are on ShopKey5 Service Writer
-            whnd = Win32Helper.FindWindow(Nothing, "ShopKey5 Service Writer")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ShopKey5 Service Writer")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'we are not on ShopKey5, see if we are on ManagerPlus
-            whnd = Win32Helper.FindWindow(Nothing, "ManagerPlus")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "ManagerPlus")
         End If
-        If whnd = 0 Then
+        If WorkOrderHandle = 0 Then
             'we are not on ManagerPlus either, see if we are on Manager
-            whnd = Win32Helper.FindWindow(Nothing, "Manager")
+            WorkOrderHandle = Win32Helper.FindWindow(Nothing, "Manager")
         End If
 
-        If whnd <> 0 Then
+        If WorkOrderHandle <> 0 Then
             'grab the frame that contains the odometers
-            Dim chnd As IntPtr = Win32Helper.FindWindowEx(whnd, CType(0, IntPtr), "#32770", Nothing)
-            chnd = Win32Helper.FindWindowEx(whnd, chnd, "#32770", Nothing)
-            chnd = Win32Helper.FindWindowEx(chnd, CType(0, IntPtr), "#32770", Nothing)
+            Dim ShopKeyTabContainer As IntPtr = Win32Helper.FindWindowEx(WorkOrderHandle, CType(0, IntPtr), "#32770", Nothing)
+            ShopKeyTabContainer = Win32Helper.FindWindowEx(WorkOrderHandle, ShopKeyTabContainer, "#32770", Nothing)
+            ShopKeyTabContainer = Win32Helper.FindWindowEx(ShopKeyTabContainer, CType(0, IntPtr), "#32770", Nothing)
             'grab the Odometer In from the RO/Est screen
             'grab the next handle, which is an edit window
-            Dim ehnd As IntPtr = Win32Helper.FindWindowEx(chnd, CType(0, IntPtr), "Edit", Nothing)
-            ehnd = Win32Helper.FindWindowEx(chnd, ehnd, "Edit", Nothing)
-            ehnd = Win32Helper.FindWindowEx(chnd, ehnd, "Edit", Nothing)
+            Dim OdometerInHandle As IntPtr = Win32Helper.FindWindowEx(ShopKeyTabContainer, CType(0, IntPtr), "Edit", Nothing)
+            OdometerInHandle = Win32Helper.FindWindowEx(ShopKeyTabContainer, OdometerInHandle, "Edit", Nothing)
+            OdometerInHandle = Win32Helper.FindWindowEx(ShopKeyTabContainer, OdometerInHandle, "Edit", Nothing)
             'the next window to the right would be Odometer out
-            Dim ehnd2 As IntPtr = Win32Helper.FindWindowEx(chnd, ehnd, "Edit", Nothing)
+            Dim OdometerOutHandle As IntPtr = Win32Helper.FindWindowEx(ShopKeyTabContainer, OdometerInHandle, "Edit", Nothing)
 
             Try
                 'collect the in and out odometers
-                Dim sOdomIn As String = Win32Helper.GetTextFromHandle(ehnd)
-                Dim sOdomOut As String = Win32Helper.GetTextFromHandle(ehnd2)
+                Dim sOdomIn As String = Win32Helper.GetTextFromHandle(OdometerInHandle)
+                Dim sOdomOut As String = Win32Helper.GetTextFromHandle(OdometerOutHandle)
 
                 'make sure that something is in at least one of these
                 If Not IsNumeric(sOdomIn) And Not IsNumeric(sOdomOut) Then Return 0
