@@ -62,31 +62,31 @@ Partial Public Class ShopManagementMKey
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
         For Each dr As DataRow In dt.Rows
-            Dim obj As New WorkOrderItem
-            obj.WorkOrderID = dr("OrderID")
-            obj.WorkOrderNumber = dr("OrderNumber")
-            obj.OdometerIn = dr("OdometerIn")
-            obj.OdometerOut = dr("OdometerOut")
+            Dim NewWorkOrder As New WorkOrderItem
+            NewWorkOrder.WorkOrderID = dr("OrderID")
+            NewWorkOrder.WorkOrderNumber = dr("OrderNumber")
+            NewWorkOrder.OdometerIn = dr("OdometerIn")
+            NewWorkOrder.OdometerOut = dr("OdometerOut")
 
             ' These strings must match the OrderType CASE in the SQL. An unmatched value leaves
             ' WorkOrderType at its default.
             Select Case dr("OrderType")
                 Case "Estimate"
-                    obj.WorkOrderType = WorkOrderItem.OrderType.Estimate
+                    NewWorkOrder.WorkOrderType = WorkOrderItem.OrderType.Estimate
                 Case "Repair Order"
-                    obj.WorkOrderType = WorkOrderItem.OrderType.RepairOrder
+                    NewWorkOrder.WorkOrderType = WorkOrderItem.OrderType.RepairOrder
                 Case "Invoice"
-                    obj.WorkOrderType = WorkOrderItem.OrderType.Invoice
+                    NewWorkOrder.WorkOrderType = WorkOrderItem.OrderType.Invoice
             End Select
 
-            ' An empty or "0" ID leaves obj.Customer as Nothing instead of an empty CustomerItem.
+            ' An empty or "0" ID leaves NewWorkOrder.Customer as Nothing instead of an empty CustomerItem.
             If (Not String.IsNullOrEmpty(dr("CustomerID")) AndAlso dr("CustomerID") <> "0") Then
                 Dim Customer As New CustomerItem
                 Customer.CustomerID = dr("CustomerID")
                 Customer.Company = dr("Company")
                 Customer.FirstName = dr("FirstName")
                 Customer.LastName = dr("LastName")
-                obj.Customer = Customer
+                NewWorkOrder.Customer = Customer
             End If
 
             If (Not String.IsNullOrEmpty(dr("VehicleID")) AndAlso dr("VehicleID") <> "0") Then
@@ -95,10 +95,10 @@ Partial Public Class ShopManagementMKey
                 Vehicle.Year = dr("VehicleYear")
                 Vehicle.Make = dr("VehicleMake")
                 Vehicle.Model = dr("VehicleModel")
-                obj.Vehicle = Vehicle
+                NewWorkOrder.Vehicle = Vehicle
             End If
 
-            ReturnList.Add(obj)
+            ReturnList.Add(NewWorkOrder)
         Next
         Return ReturnList
     End Function
@@ -240,11 +240,11 @@ Partial Public Class ShopManagementMKey
 
             If (mKeyProcess IsNot Nothing) Then
                 'need Reference to UIAutomationClient and UIAutomationTypes  
-                Dim e1 As System.Windows.Automation.AutomationElement = System.Windows.Automation.AutomationElement.FromHandle(mKeyProcess.MainWindowHandle)
+                Dim firstLevel As System.Windows.Automation.AutomationElement = System.Windows.Automation.AutomationElement.FromHandle(mKeyProcess.MainWindowHandle)
                 ' The walk goes main window, TabControl, selected TabItem, ucWorkOrder, Expander.
                 ' Only enabled children are searched at each level, so a disabled panel hides the
                 ' order.
-                Dim SecondLevl As System.Windows.Automation.AutomationElementCollection = e1.FindAll(System.Windows.Automation.TreeScope.Children, New System.Windows.Automation.PropertyCondition(System.Windows.Automation.AutomationElement.IsEnabledProperty, True))
+                Dim SecondLevl As System.Windows.Automation.AutomationElementCollection = firstLevel.FindAll(System.Windows.Automation.TreeScope.Children, New System.Windows.Automation.PropertyCondition(System.Windows.Automation.AutomationElement.IsEnabledProperty, True))
                 For Each mainMkeyWindow As System.Windows.Automation.AutomationElement In SecondLevl
                     If mainMkeyWindow.Current.ClassName IsNot Nothing AndAlso mainMkeyWindow.Current.ClassName = "TabControl" Then
 
