@@ -292,14 +292,14 @@ Partial Public Class ShopManagementMKey
 
 		Dim ConnectionName As String = String.Empty
 
-		Dim x As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "MPACT")
-		x.ShowDialog()
+		Dim ConnectionDialog As New SQLServerConnectionDialog(GetDatabaseConnectionSettings, "", "MPACT")
+		ConnectionDialog.ShowDialog()
 
-		If Not x.IsCancelled Then
+		If Not ConnectionDialog.IsCancelled Then
 			' Save the connection information into the registry
 			' User has selected a connection so save it in the registry instead
 			ConnectionName = "BOT_MKEY"
-			OdbcHelper.CreateSQLServerODBC(ConnectionName, x.ServerName, x.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
+			OdbcHelper.CreateSQLServerODBC(ConnectionName, ConnectionDialog.ServerName, ConnectionDialog.Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
 		End If
 
 		Return ConnectionName

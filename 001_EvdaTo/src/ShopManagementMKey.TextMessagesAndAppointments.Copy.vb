@@ -537,8 +537,8 @@ Partial Public Class ShopManagementMKey
         Dim tbl As DataTable = _DatabaseConnection.FillDataTable(query_string)
         Dim TF As String
         For Each Row As DataRow In tbl.Rows
-            Dim n As New TeamChatItem(Row)
-            ChatCodeBuilder.Append(n.CreateChatMessage())
+            Dim Item As New TeamChatItem(Row)
+            ChatCodeBuilder.Append(Item.CreateChatMessage())
         Next
 
         TF = ChatCodeBuilder.ToString
