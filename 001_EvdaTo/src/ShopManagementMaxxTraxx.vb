@@ -287,16 +287,16 @@ Partial Public Class ShopManagementMaxxTraxx
 
         If Not (Tables.Contains("BOT_RepairOrderStatus")) Then
 
-            Dim sql1 As String = String.Empty
-            sql1 &= "    CREATE TABLE [dbo].[BOT_RepairOrderStatus]("
-            sql1 &= "	[RepairOrderID] [int] NULL,"
-            sql1 &= "	[StatusID] int NULL,"
-            sql1 &= "	[DateTimeStamp] [datetime] NULL"
-            sql1 &= ") ON [PRIMARY]"
+            Dim sql As String = String.Empty
+            sql &= "    CREATE TABLE [dbo].[BOT_RepairOrderStatus]("
+            sql &= "	[RepairOrderID] [int] NULL,"
+            sql &= "	[StatusID] int NULL,"
+            sql &= "	[DateTimeStamp] [datetime] NULL"
+            sql &= ") ON [PRIMARY]"
             ' The default is attached in the same batch as the CREATE, so DateTimeStamp is filled
             ' by the trigger's insert, which names only RepairOrderID and StatusID.
-            sql1 &= " ALTER TABLE [dbo].[BOT_RepairOrderStatus] ADD  DEFAULT (getdate()) FOR [DateTimeStamp]"
-            _DatabaseConnection.Execute(sql1)
+            sql &= " ALTER TABLE [dbo].[BOT_RepairOrderStatus] ADD  DEFAULT (getdate()) FOR [DateTimeStamp]"
+            _DatabaseConnection.Execute(sql)
 
         End If
 
@@ -304,36 +304,36 @@ Partial Public Class ShopManagementMaxxTraxx
         ' while BOT_RepairOrderStatus still exists.
         If Not (Triggers.Contains("trgInsertRepairOrderStatus")) Then
 
-            Dim sql1 As String = String.Empty
-            sql1 &= "             CREATE TRIGGER [dbo].[trgInsertRepairOrderStatus] ON [dbo].InvoiceHeader"
-            sql1 &= "             AFTER UPDATE"
-            sql1 &= "             AS "
-            sql1 &= "             BEGIN"
-            sql1 &= "              	IF UPDATE([StaID]) "
-            sql1 &= "              	DECLARE @RepairOrderID int"
-            sql1 &= "              	DECLARE @StatusID int"
-            sql1 &= "              	DECLARE @PrevStatusID int"
-            sql1 &= "              	SELECT @RepairOrderID = i.ID FROM inserted i"
-            sql1 &= "              	SELECT @StatusID = i.StaID FROM inserted i"
-            sql1 &= "              	SELECT TOP 1 @PrevStatusID = StatusID"
-            sql1 &= "                 FROM dbo.[BOT_RepairOrderStatus] "
-            sql1 &= " 				WHERE dbo.[BOT_RepairOrderStatus].[RepairOrderID] = @RepairOrderID"
-            sql1 &= "                 ORDER BY DateTimeStamp DESC"
-            sql1 &= "              	INSERT INTO dbo.[BOT_RepairOrderStatus] (RepairOrderID, StatusID)"
-            sql1 &= "              	SELECT h.ID, h.StaID "
-            sql1 &= " 				FROM dbo.InvoiceHeader h INNER JOIN inserted i ON h.ID = i.ID"
-            sql1 &= " 				OUTER APPLY (SELECT TOP 1 r.StatusID FROM dbo.[BOT_RepairOrderStatus] r"
-            sql1 &= " 					WHERE r.[RepairOrderID] = h.ID ORDER BY r.DateTimeStamp DESC) p"
-            sql1 &= "                 WHERE h.StaID IS NOT NULL"
+            Dim sql As String = String.Empty
+            sql &= "             CREATE TRIGGER [dbo].[trgInsertRepairOrderStatus] ON [dbo].InvoiceHeader"
+            sql &= "             AFTER UPDATE"
+            sql &= "             AS "
+            sql &= "             BEGIN"
+            sql &= "              	IF UPDATE([StaID]) "
+            sql &= "              	DECLARE @RepairOrderID int"
+            sql &= "              	DECLARE @StatusID int"
+            sql &= "              	DECLARE @PrevStatusID int"
+            sql &= "              	SELECT @RepairOrderID = i.ID FROM inserted i"
+            sql &= "              	SELECT @StatusID = i.StaID FROM inserted i"
+            sql &= "              	SELECT TOP 1 @PrevStatusID = StatusID"
+            sql &= "                 FROM dbo.[BOT_RepairOrderStatus] "
+            sql &= " 				WHERE dbo.[BOT_RepairOrderStatus].[RepairOrderID] = @RepairOrderID"
+            sql &= "                 ORDER BY DateTimeStamp DESC"
+            sql &= "              	INSERT INTO dbo.[BOT_RepairOrderStatus] (RepairOrderID, StatusID)"
+            sql &= "              	SELECT h.ID, h.StaID "
+            sql &= " 				FROM dbo.InvoiceHeader h INNER JOIN inserted i ON h.ID = i.ID"
+            sql &= " 				OUTER APPLY (SELECT TOP 1 r.StatusID FROM dbo.[BOT_RepairOrderStatus] r"
+            sql &= " 					WHERE r.[RepairOrderID] = h.ID ORDER BY r.DateTimeStamp DESC) p"
+            sql &= "                 WHERE h.StaID IS NOT NULL"
             ' A row is logged only when the new status differs from the latest logged one, or when
             ' none has been logged yet. Saving the same status twice adds one row. The values come
             ' from InvoiceHeader and rows with a null StaID are skipped.
-            sql1 &= " 					AND (h.StaID <> p.StatusID OR p.StatusID IS NULL) "
-            sql1 &= "             END"
+            sql &= " 					AND (h.StaID <> p.StatusID OR p.StatusID IS NULL) "
+            sql &= "             END"
             ' Errors are ignored here. The trigger name then stays absent from sys.triggers, so
             ' the next startup tries to create it again.
             Try
-                _DatabaseConnection.Execute(sql1)
+                _DatabaseConnection.Execute(sql)
 
             Catch ex As Exception
 
@@ -343,45 +343,45 @@ Partial Public Class ShopManagementMaxxTraxx
 
         If Not (Tables.Contains("BOT_RepairOrderPhase")) Then
 
-            Dim sql1 As String = String.Empty
+            Dim sql As String = String.Empty
 
-            sql1 &= "                 CREATE TABLE [dbo].[BOT_RepairOrderPhase]("
-            sql1 &= "             	[RepairOrderID] [int] NULL,"
-            sql1 &= "             	[InvType] varchar(1) NULL,"
-            sql1 &= "             	[DateTimeStamp] [datetime] NULL"
-            sql1 &= "             ) ON [PRIMARY]"
+            sql &= "                 CREATE TABLE [dbo].[BOT_RepairOrderPhase]("
+            sql &= "             	[RepairOrderID] [int] NULL,"
+            sql &= "             	[InvType] varchar(1) NULL,"
+            sql &= "             	[DateTimeStamp] [datetime] NULL"
+            sql &= "             ) ON [PRIMARY]"
             ' Sent together with the CREATE so the default exists before any trigger insert. The
             ' trigger below also supplies getdate() explicitly.
-            sql1 &= "              ALTER TABLE [dbo].[BOT_RepairOrderPhase] ADD  DEFAULT (getdate()) FOR [DateTimeStamp]"
-            _DatabaseConnection.Execute(sql1)
+            sql &= "              ALTER TABLE [dbo].[BOT_RepairOrderPhase] ADD  DEFAULT (getdate()) FOR [DateTimeStamp]"
+            _DatabaseConnection.Execute(sql)
         End If
 
         ' Like the status trigger, this one is checked on its own and creation errors are
         ' swallowed, so it is retried on the next start.
         If Not (Triggers.Contains("trgInsertRepairOrderPhase")) Then
 
-            Dim sql1 As String = String.Empty
-            sql1 &= " CREATE TRIGGER [dbo].[trgInsertRepairOrderPhase] ON [dbo].[InvoiceHeader]"
-            sql1 &= " AFTER UPDATE"
-            sql1 &= " AS "
-            sql1 &= " BEGIN"
-            sql1 &= " IF UPDATE([InvType]) "
-            sql1 &= " 	DECLARE @RepairOrderID int"
-            sql1 &= " 	DECLARE @InvType varchar(1) "
-            sql1 &= " 	SELECT @RepairOrderID = i.ID, @InvType = i.InvType  FROM inserted i"
-            sql1 &= " 	INSERT INTO [dbo].[BOT_RepairOrderPhase] (RepairOrderID, InvType, DateTimeStamp)"
-            sql1 &= " 	SELECT InvoiceHeader.ID, InvoiceHeader.InvType, getdate()"
-            sql1 &= " 	FROM dbo.InvoiceHeader INNER JOIN inserted i ON InvoiceHeader.ID = i.ID LEFT  JOIN"
-            sql1 &= " 			dbo.[BOT_RepairOrderPhase] ON InvoiceHeader.ID = [BOT_RepairOrderPhase].RepairOrderID AND "
-            sql1 &= " 					InvoiceHeader.InvType = [BOT_RepairOrderPhase].InvType"
+            Dim sql As String = String.Empty
+            sql &= " CREATE TRIGGER [dbo].[trgInsertRepairOrderPhase] ON [dbo].[InvoiceHeader]"
+            sql &= " AFTER UPDATE"
+            sql &= " AS "
+            sql &= " BEGIN"
+            sql &= " IF UPDATE([InvType]) "
+            sql &= " 	DECLARE @RepairOrderID int"
+            sql &= " 	DECLARE @InvType varchar(1) "
+            sql &= " 	SELECT @RepairOrderID = i.ID, @InvType = i.InvType  FROM inserted i"
+            sql &= " 	INSERT INTO [dbo].[BOT_RepairOrderPhase] (RepairOrderID, InvType, DateTimeStamp)"
+            sql &= " 	SELECT InvoiceHeader.ID, InvoiceHeader.InvType, getdate()"
+            sql &= " 	FROM dbo.InvoiceHeader INNER JOIN inserted i ON InvoiceHeader.ID = i.ID LEFT  JOIN"
+            sql &= " 			dbo.[BOT_RepairOrderPhase] ON InvoiceHeader.ID = [BOT_RepairOrderPhase].RepairOrderID AND "
+            sql &= " 					InvoiceHeader.InvType = [BOT_RepairOrderPhase].InvType"
             ' The LEFT JOIN with IS NULL logs each (order, InvType) pair only once, with the time
             ' it first appeared. For example, a change from A to B and back to A logs A and B; the
             ' return to A adds nothing.
-            sql1 &= " 	WHERE [BOT_RepairOrderPhase].InvType IS NULL"
-            sql1 &= " 	"
-            sql1 &= " END"
+            sql &= " 	WHERE [BOT_RepairOrderPhase].InvType IS NULL"
+            sql &= " 	"
+            sql &= " END"
             Try
-                _DatabaseConnection.Execute(sql1)
+                _DatabaseConnection.Execute(sql)
 
             Catch ex As Exception
 
@@ -446,17 +446,17 @@ Partial Public Class ShopManagementMaxxTraxx
         End If
 
         If Not (Tables.Contains("BOT_Mobile_TechWorksheet")) Then
-            Dim sql1 As String = String.Empty
+            Dim sql As String = String.Empty
 
-            sql1 &= "             CREATE TABLE [dbo].[BOT_Mobile_TechWorksheet]("
-            sql1 &= "                 [TechWorksheetID] [int] IDENTITY(1,1) NOT NULL,"
-            sql1 &= "                 [LineItemID] [int] NOT NULL,"
+            sql &= "             CREATE TABLE [dbo].[BOT_Mobile_TechWorksheet]("
+            sql &= "                 [TechWorksheetID] [int] IDENTITY(1,1) NOT NULL,"
+            sql &= "                 [LineItemID] [int] NOT NULL,"
             ' No defaults are added here, so every insert must supply IsComplete and
             ' DateTimeStamp.
-            sql1 &= "                 [IsComplete] [bit] NOT NULL,"
-            sql1 &= "                 [DateTimeStamp] [datetime] NOT NULL"
-            sql1 &= "             ) ON [PRIMARY]"
-            _DatabaseConnection.Execute(sql1)
+            sql &= "                 [IsComplete] [bit] NOT NULL,"
+            sql &= "                 [DateTimeStamp] [datetime] NOT NULL"
+            sql &= "             ) ON [PRIMARY]"
+            _DatabaseConnection.Execute(sql)
         End If
 
         If Not (Tables.Contains("BOT_Mobile_MPI_Header")) Then
