@@ -74,7 +74,7 @@ Partial Public Class ShopManagementMaxxTraxx
         ' lookup below.
         Try
             NetInfo = _DatabaseConnection.FillDataRow(SQL)
-        Catch ex2 As Exception
+        Catch ex As Exception
 
         End Try
 
@@ -416,15 +416,15 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         For Each r As DataRow In Data.Rows
-            Dim x As New TextMessageQueueItem
-            x.Customer = New CustomerItem(r("CustID"))
-            x.Customer.FullName = r("CustName")
-            x.ContactName = r("CustName")
-            x.Message = r("TextMessage")
-            x.QueueID = r("QueueID")
+            Dim Queue As New TextMessageQueueItem
+            Queue.Customer = New CustomerItem(r("CustID"))
+            Queue.Customer.FullName = r("CustName")
+            Queue.ContactName = r("CustName")
+            Queue.Message = r("TextMessage")
+            Queue.QueueID = r("QueueID")
 
 
-            MsgQueue.Add(x)
+            MsgQueue.Add(Queue)
         Next
 
         Return MsgQueue
