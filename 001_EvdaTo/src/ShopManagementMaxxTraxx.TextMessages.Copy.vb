@@ -13,17 +13,17 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim CurrentShop As New ShopItem
 
 
-        Dim SqlG As String = String.Empty
-        SqlG &= " SELECT			ISNULL(CompanyName, '') AS ShopName,"
-        SqlG &= " 				LTRIM(RTRIM(ISNULL(Address1, '') + ' ' + ISNULL(Address2, ''))) AS [Address], "
-        SqlG &= " 				ISNULL(City, '') AS City, "
-        SqlG &= " 				ISNULL(State, '') AS State, "
-        SqlG &= " 				ISNULL(Zip, '') AS ZipCode, "
-        SqlG &= " 				ISNULL(Phone1, ISNULL(Phone2,'')) AS Phone"
-        SqlG &= " FROM           Setup"
+        Dim SQL As String = String.Empty
+        SQL &= " SELECT			ISNULL(CompanyName, '') AS ShopName,"
+        SQL &= " 				LTRIM(RTRIM(ISNULL(Address1, '') + ' ' + ISNULL(Address2, ''))) AS [Address], "
+        SQL &= " 				ISNULL(City, '') AS City, "
+        SQL &= " 				ISNULL(State, '') AS State, "
+        SQL &= " 				ISNULL(Zip, '') AS ZipCode, "
+        SQL &= " 				ISNULL(Phone1, ISNULL(Phone2,'')) AS Phone"
+        SQL &= " FROM           Setup"
 
         'GetResults
-        Dim dtShop As DataTable = _DatabaseConnection.FillDataTable(SqlG)
+        Dim dtShop As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         If dtShop.Rows.Count = 1 Then
             With dtShop.Rows(0)
@@ -44,11 +44,11 @@ Partial Public Class ShopManagementMaxxTraxx
 
     End Function
     Public Overrides Function GetShops() As List(Of ShopItem)
-        Dim bolist As New List(Of ShopItem)
+        Dim Shops As New List(Of ShopItem)
 
-        bolist.Add(GetShop())
+        Shops.Add(GetShop())
 
-        Return bolist
+        Return Shops
     End Function
 
     Public Overrides Function GetPhoneDescriptions() As List(Of String)
@@ -67,19 +67,19 @@ Partial Public Class ShopManagementMaxxTraxx
     Public Overrides Function GetCustomerPhones(Customer As CustomerItem) As List(Of PhoneNumberItem)
         'Phones contains ID, PhtID, OwnerID, Phone, and Extension. PhoneTypes contains ID and Description
         Dim StandardPhoneList As New List(Of PhoneNumberItem)
-        Dim SqlGcp As String = String.Empty
-        SqlGcp &= " SELECT		Phones.ID AS PhoneID, " & vbCrLf
-        SqlGcp &= " 			PhoneTypes.ID AS PhoneTypeID, " & vbCrLf
-        SqlGcp &= " 			Customers.ID AS CustomerID, " & vbCrLf
-        SqlGcp &= " 			Phones.Phone AS PhoneNumber, " & vbCrLf
-        SqlGcp &= " 			ISNULL(Phones.Extension, '') AS Extension," & vbCrLf
-        SqlGcp &= " 			PhoneTypes.Description AS PhoneType" & vbCrLf
-        SqlGcp &= " FROM           Phones INNER JOIN" & vbCrLf
-        SqlGcp &= "                PhoneTypes ON Phones.PhtID = PhoneTypes.ID INNER JOIN" & vbCrLf
-        SqlGcp &= "                Customers ON Phones.OwnerID = Customers.ID" & vbCrLf
-        SqlGcp &= " WHERE			Customers.ID = '{0}'" & vbCrLf
+        Dim SQL As String = String.Empty
+        SQL &= " SELECT		Phones.ID AS PhoneID, " & vbCrLf
+        SQL &= " 			PhoneTypes.ID AS PhoneTypeID, " & vbCrLf
+        SQL &= " 			Customers.ID AS CustomerID, " & vbCrLf
+        SQL &= " 			Phones.Phone AS PhoneNumber, " & vbCrLf
+        SQL &= " 			ISNULL(Phones.Extension, '') AS Extension," & vbCrLf
+        SQL &= " 			PhoneTypes.Description AS PhoneType" & vbCrLf
+        SQL &= " FROM           Phones INNER JOIN" & vbCrLf
+        SQL &= "                PhoneTypes ON Phones.PhtID = PhoneTypes.ID INNER JOIN" & vbCrLf
+        SQL &= "                Customers ON Phones.OwnerID = Customers.ID" & vbCrLf
+        SQL &= " WHERE			Customers.ID = '{0}'" & vbCrLf
 
-        Dim PhoneResults As DataTable = _DatabaseConnection.FillDataTable(String.Format(SqlGcp, Utilities.Parameter(Customer.CustomerID)))
+        Dim PhoneResults As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, Utilities.Parameter(Customer.CustomerID)))
         For Each row As DataRow In PhoneResults.Rows
             Dim _PhoneNumberItem As New PhoneNumberItem
             _PhoneNumberItem.PhoneID = row.Item("PhoneID")
@@ -104,21 +104,21 @@ Partial Public Class ShopManagementMaxxTraxx
 
         Dim Success As Boolean = False
 
-        Dim sqlTT As String
+        Dim SQL As String
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then TextMessage.Customer = New CustomerItem("NULL")
 
-        sqlTT = String.Empty
+        SQL = String.Empty
 
 
-        sqlTT &= " INSERT INTO dbo.BOT_Text_Transaction (PhoneNum, TextMessage, TimeSent, Direction, CustID, msgGUID, CustName, MediaUrl)"
+        SQL &= " INSERT INTO dbo.BOT_Text_Transaction (PhoneNum, TextMessage, TimeSent, Direction, CustID, msgGUID, CustName, MediaUrl)"
 
-        sqlTT &= " VALUES('{0}','{1}','{2}','{3}',{4},'{5}','{6}','{7}')"
+        SQL &= " VALUES('{0}','{1}','{2}','{3}',{4},'{5}','{6}','{7}')"
 
         Dim CustomerIDValue As String = If(TextMessage.Customer.CustomerID = "NULL", "NULL", "'" & Utilities.Parameter(TextMessage.Customer.CustomerID) & "'")
 
-        sqlTT = String.Format(sqlTT, Utilities.Parameter(TextMessage.Phone), Utilities.Parameter(TextMessage.Message), TextMessage.TimeSent.ToString("s"), TextMessageItem.DirectionToString(TextMessage.Direction), CustomerIDValue, TextMessage.MessageGuid, Utilities.Parameter(TextMessage.ContactName), Utilities.Parameter(TextMessage.MediaUrl))
+        SQL = String.Format(SQL, Utilities.Parameter(TextMessage.Phone), Utilities.Parameter(TextMessage.Message), TextMessage.TimeSent.ToString("s"), TextMessageItem.DirectionToString(TextMessage.Direction), CustomerIDValue, TextMessage.MessageGuid, Utilities.Parameter(TextMessage.ContactName), Utilities.Parameter(TextMessage.MediaUrl))
 
-        _DatabaseConnection.Execute(sqlTT)
+        _DatabaseConnection.Execute(SQL)
 
         Success = True
 
@@ -177,76 +177,76 @@ Partial Public Class ShopManagementMaxxTraxx
     End Function
 
     Public Overrides Function InsertTextMessageTemplate(TextTemplate As TitleDescriptionItem) As Integer
-        Dim StrSqlTT = String.Empty
-        StrSqlTT &= " INSERT INTO dbo.BOT_Text_Template(TemplateName, TemplateMessage) "
-        StrSqlTT &= " VALUES('{0}', '{1}') "
-        StrSqlTT &= " SELECT SCOPE_IDENTITY(); "
-        StrSqlTT = String.Format(StrSqlTT, Utilities.Parameter(TextTemplate.Title), Utilities.Parameter(TextTemplate.Description))
-        Return _DatabaseConnection.Scalar(StrSqlTT)
+        Dim SQL = String.Empty
+        SQL &= " INSERT INTO dbo.BOT_Text_Template(TemplateName, TemplateMessage) "
+        SQL &= " VALUES('{0}', '{1}') "
+        SQL &= " SELECT SCOPE_IDENTITY(); "
+        SQL = String.Format(SQL, Utilities.Parameter(TextTemplate.Title), Utilities.Parameter(TextTemplate.Description))
+        Return _DatabaseConnection.Scalar(SQL)
     End Function
 
     Public Overrides Sub UpdateTextMessageTemplate(TextTemplate As TitleDescriptionItem)
-        Dim StrSqlTT = String.Empty
-        StrSqlTT &= " UPDATE [dbo].[BOT_Text_Template]"
-        StrSqlTT &= "    SET [TemplateName] = '{1}' "
-        StrSqlTT &= "       ,[TemplateMessage] = '{2}' "
-        StrSqlTT &= "  WHERE [TemplateID] = '{0}'"
-        StrSqlTT = String.Format(StrSqlTT, Utilities.Parameter(TextTemplate.ID), Utilities.Parameter(TextTemplate.Title), Utilities.Parameter(TextTemplate.Description))
-        _DatabaseConnection.Execute(StrSqlTT)
+        Dim SQL = String.Empty
+        SQL &= " UPDATE [dbo].[BOT_Text_Template]"
+        SQL &= "    SET [TemplateName] = '{1}' "
+        SQL &= "       ,[TemplateMessage] = '{2}' "
+        SQL &= "  WHERE [TemplateID] = '{0}'"
+        SQL = String.Format(SQL, Utilities.Parameter(TextTemplate.ID), Utilities.Parameter(TextTemplate.Title), Utilities.Parameter(TextTemplate.Description))
+        _DatabaseConnection.Execute(SQL)
     End Sub
 
     Public Overrides Sub DeleteTextMessageTemplate(inID As String)
-        Dim SqlStl As String
-        SqlStl = "DELETE FROM dbo.BOT_Text_Template WHERE TemplateID = '" & Utilities.Parameter(inID) & "'"
-        _DatabaseConnection.Execute(SqlStl)
+        Dim SQL As String
+        SQL = "DELETE FROM dbo.BOT_Text_Template WHERE TemplateID = '" & Utilities.Parameter(inID) & "'"
+        _DatabaseConnection.Execute(SQL)
     End Sub
 
 #Region "Mobile"
     Public Overrides Function GetTeamChat(CurrentUser As EmployeeItem, ChattingWithEmployee As EmployeeItem) As String
 
-        Dim SqlGtc As String = String.Empty
+        Dim SQL As String = String.Empty
         If ChattingWithEmployee Is Nothing Then
-            SqlGtc &= "                                            SELECT      ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '')   AS SentFromUserName,"
-            SqlGtc &= "                                                ISNULL(CAST(BOT_Mobile_TeamChat.SentFromUserID AS nvarchar(50)), -1) AS SentFromUserID,"
-            SqlGtc &= "                                                ISNULL(BOT_Mobile_TeamChat.MessageText, '') AS MessageText,"
-            SqlGtc &= "                                                ISNULL(CONVERT(nvarchar(40), ImageUnique), '') AS ImageUnique,"
-            SqlGtc &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
-            SqlGtc &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
-            SqlGtc &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-            SqlGtc &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
-            SqlGtc &= " 									   Customers ON Employees.CusID = Customers.ID"
-            SqlGtc &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())"
-            SqlGtc &= "                                                        AND SentToUserID IS NULL"
-            SqlGtc &= "                                            ORDER BY DateTimeStamp"
+            SQL &= "                                            SELECT      ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '')   AS SentFromUserName,"
+            SQL &= "                                                ISNULL(CAST(BOT_Mobile_TeamChat.SentFromUserID AS nvarchar(50)), -1) AS SentFromUserID,"
+            SQL &= "                                                ISNULL(BOT_Mobile_TeamChat.MessageText, '') AS MessageText,"
+            SQL &= "                                                ISNULL(CONVERT(nvarchar(40), ImageUnique), '') AS ImageUnique,"
+            SQL &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
+            SQL &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
+            SQL &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
+            SQL &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
+            SQL &= " 									   Customers ON Employees.CusID = Customers.ID"
+            SQL &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE())"
+            SQL &= "                                                        AND SentToUserID IS NULL"
+            SQL &= "                                            ORDER BY DateTimeStamp"
         Else
-            SqlGtc &= " 			                   DECLARE @CurrentUserID varchar(6)"
-            SqlGtc &= "                                DECLARE @ChattingWithUserID varchar(6)"
-            SqlGtc &= "                                SET @CurrentUserID = '{0}'"
-            SqlGtc &= "                                SET @ChattingWithUserID = '{1}'"
-            SqlGtc &= "                                            SELECT    ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '') AS SentFromUserName,"
-            SqlGtc &= "                                                ISNULL(CAST(BOT_Mobile_TeamChat.SentFromUserID AS nvarchar(50)), -1) AS SentFromUserID,"
-            SqlGtc &= "                                                ISNULL(BOT_Mobile_TeamChat.MessageText, '') AS MessageText,"
-            SqlGtc &= "                                                ISNULL(CONVERT(nvarchar(40), ImageUnique), '') AS ImageUnique,"
-            SqlGtc &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
-            SqlGtc &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
-            SqlGtc &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
-            SqlGtc &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
-            SqlGtc &= " 									   Customers ON Employees.CusID = Customers.ID"
-            SqlGtc &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE()) "
-            SqlGtc &= "                                                        AND ("
-            SqlGtc &= "                                                                (SentFromUserID = @ChattingWithUserID AND SentToUserID = @CurrentUserID)"
-            SqlGtc &= "                                                                    OR"
-            SqlGtc &= "                                                                 (SentFromUserID = @CurrentUserID AND SentToUserID = @ChattingWithUserID)"
-            SqlGtc &= "                                                        )"
-            SqlGtc &= "                                            ORDER BY DateTimeStamp"
-            SqlGtc = String.Format(SqlGtc, Utilities.Parameter(CurrentUser.EmployeeID), Utilities.Parameter(ChattingWithEmployee.EmployeeID))
+            SQL &= " 			                   DECLARE @CurrentUserID varchar(6)"
+            SQL &= "                                DECLARE @ChattingWithUserID varchar(6)"
+            SQL &= "                                SET @CurrentUserID = '{0}'"
+            SQL &= "                                SET @ChattingWithUserID = '{1}'"
+            SQL &= "                                            SELECT    ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '') AS SentFromUserName,"
+            SQL &= "                                                ISNULL(CAST(BOT_Mobile_TeamChat.SentFromUserID AS nvarchar(50)), -1) AS SentFromUserID,"
+            SQL &= "                                                ISNULL(BOT_Mobile_TeamChat.MessageText, '') AS MessageText,"
+            SQL &= "                                                ISNULL(CONVERT(nvarchar(40), ImageUnique), '') AS ImageUnique,"
+            SQL &= "                                                CONVERT(nvarchar, BOT_Mobile_TeamChat.DateTimeStamp, 100) AS DateTimeText,"
+            SQL &= "                                                BOT_Mobile_TeamChat.DateTimeStamp"
+            SQL &= "                                            FROM            BOT_Mobile_TeamChat LEFT OUTER JOIN"
+            SQL &= "                                                                        Employees ON BOT_Mobile_TeamChat.SentFromUserID = Employees.ID LEFT OUTER JOIN"
+            SQL &= " 									   Customers ON Employees.CusID = Customers.ID"
+            SQL &= "                                            WHERE BOT_Mobile_TeamChat.IsDeleted <> 1 AND  DateTimeStamp >= DATEADD(WEEK, -1, GETDATE()) "
+            SQL &= "                                                        AND ("
+            SQL &= "                                                                (SentFromUserID = @ChattingWithUserID AND SentToUserID = @CurrentUserID)"
+            SQL &= "                                                                    OR"
+            SQL &= "                                                                 (SentFromUserID = @CurrentUserID AND SentToUserID = @ChattingWithUserID)"
+            SQL &= "                                                        )"
+            SQL &= "                                            ORDER BY DateTimeStamp"
+            SQL = String.Format(SQL, Utilities.Parameter(CurrentUser.EmployeeID), Utilities.Parameter(ChattingWithEmployee.EmployeeID))
         End If
 
 
         Dim ChatBuilder As New StringBuilder
 
         'GetResults
-        Dim dtChatting As DataTable = _DatabaseConnection.FillDataTable(SqlGtc)
+        Dim dtChatting As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         For Each row As DataRow In dtChatting.Rows
             Dim NewMessage As New TeamChatItem(row)
@@ -261,48 +261,48 @@ Partial Public Class ShopManagementMaxxTraxx
 
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem
 
-        Dim LastMessagePostedTime As New TeamChatItem
+        Dim MostRecentChat As New TeamChatItem
 
 
-        Dim SqlGtcmr As String = String.Empty
+        Dim SQL As String = String.Empty
 
-        SqlGtcmr &= " SELECT    TOP 1 TeamChatID, SentFromUserID, SentToUserID, MessageText, DateTimeStamp, ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '')  AS SentFromUserName"
-        SqlGtcmr &= "   FROM dbo.BOT_Mobile_TeamChat LEFT OUTER JOIN"
-        SqlGtcmr &= "        dbo.Employees ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employees.ID LEFT OUTER JOIN"
-        SqlGtcmr &= " 		 Customers ON Employees.CusID = Customers.ID"
-        SqlGtcmr &= "   WHERE BOT_Mobile_TeamChat.IsDeleted = 0  "
-        SqlGtcmr &= "   ORDER BY DateTimeStamp DESC"
+        SQL &= " SELECT    TOP 1 TeamChatID, SentFromUserID, SentToUserID, MessageText, DateTimeStamp, ISNULL(Customers.FirstName, '') + ' ' +  ISNULL(Customers.LastName, '')  AS SentFromUserName"
+        SQL &= "   FROM dbo.BOT_Mobile_TeamChat LEFT OUTER JOIN"
+        SQL &= "        dbo.Employees ON dbo.BOT_Mobile_TeamChat.SentFromUserID = dbo.Employees.ID LEFT OUTER JOIN"
+        SQL &= " 		 Customers ON Employees.CusID = Customers.ID"
+        SQL &= "   WHERE BOT_Mobile_TeamChat.IsDeleted = 0  "
+        SQL &= "   ORDER BY DateTimeStamp DESC"
 
         'GetResults
-        Dim dtMostRecent As DataTable = _DatabaseConnection.FillDataTable(SqlGtcmr)
+        Dim dtMostRecent As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
 
         If dtMostRecent.Rows.Count > 0 Then
-            LastMessagePostedTime.TeamChatID = dtMostRecent.Rows(0)("TeamChatID")
+            MostRecentChat.TeamChatID = dtMostRecent.Rows(0)("TeamChatID")
             If CheckDbNull(dtMostRecent.Rows(0)("SentFromUserID"), String.Empty).ToString <> String.Empty Then
-                LastMessagePostedTime.SentFromUser = New EmployeeItem(dtMostRecent.Rows(0)("SentFromUserID").ToString)
-                LastMessagePostedTime.SentFromUser.Name = CheckDbNull(dtMostRecent.Rows(0)("SentFromUserName"))
+                MostRecentChat.SentFromUser = New EmployeeItem(dtMostRecent.Rows(0)("SentFromUserID").ToString)
+                MostRecentChat.SentFromUser.Name = CheckDbNull(dtMostRecent.Rows(0)("SentFromUserName"))
             End If
 
             If CheckDbNull(dtMostRecent.Rows(0)("SentToUserID"), String.Empty).ToString <> String.Empty Then
-                LastMessagePostedTime.SentToUser = New EmployeeItem(CStr(dtMostRecent.Rows(0)("SentToUserID")))
+                MostRecentChat.SentToUser = New EmployeeItem(CStr(dtMostRecent.Rows(0)("SentToUserID")))
             End If
 
-            LastMessagePostedTime.MessageText = CheckDbNull(dtMostRecent.Rows(0)("MessageText"))
-            LastMessagePostedTime.DateTimeStamp = CheckDbNull(dtMostRecent.Rows(0)("DateTimeStamp"), Date.Now())
+            MostRecentChat.MessageText = CheckDbNull(dtMostRecent.Rows(0)("MessageText"))
+            MostRecentChat.DateTimeStamp = CheckDbNull(dtMostRecent.Rows(0)("DateTimeStamp"), Date.Now())
         End If
 
-        Return LastMessagePostedTime
+        Return MostRecentChat
 
     End Function
 
     Public Overrides Sub InsertTeamChat(TeamChat As TeamChatItem)
 
-        Dim SqlItc As String = String.Empty
-        SqlItc &= " INSERT INTO  BOT_Mobile_TeamChat (SentFromUserID, SentToUserID, MessageText, DateTimeStamp )"
-        SqlItc &= "      VALUES  (?, ?, ?, GETDATE())"
+        Dim SQL As String = String.Empty
+        SQL &= " INSERT INTO  BOT_Mobile_TeamChat (SentFromUserID, SentToUserID, MessageText, DateTimeStamp )"
+        SQL &= "      VALUES  (?, ?, ?, GETDATE())"
 
-        Dim Command As New Odbc.OdbcCommand(SqlItc)
+        Dim Command As New Odbc.OdbcCommand(SQL)
 
         Command.Parameters.AddWithValue("@SentFromUserID", TeamChat.SentFromUser.EmployeeID)
         Command.Parameters.AddWithValue("@SentToUserID", If(TeamChat.SentToUser IsNot Nothing, TeamChat.SentToUser.EmployeeID, DBNull.Value))
@@ -317,17 +317,17 @@ Partial Public Class ShopManagementMaxxTraxx
 
         Dim EmployeeList As New List(Of EmployeeItem)
 
-        Dim SQLm As String = String.Empty
-        SQLm &= " SELECT			Employees.ID AS EmployeeID, "
-        SQLm &= " 				ISNULL(Employees.JobTitle, '') AS Description, "
-        SQLm &= " 				LTRIM(RTRIM(ISNULL(Customers.LastName, ''))) AS LastName,"
-        SQLm &= " 				LTRIM(RTRIM(ISNULL(Customers.FirstName, ''))) AS FirstName"
-        SQLm &= " FROM            Employees INNER JOIN"
-        SQLm &= "                 Customers ON Employees.CusID = Customers.ID"
-        SQLm &= " WHERE			Employees.IsActive = 1 "
-        SQLm &= " ORDER BY LTRIM(RTRIM(ISNULL(Customers.LastName, ''))), LTRIM(RTRIM(ISNULL(Customers.FirstName, '')))"
+        Dim SQL As String = String.Empty
+        SQL &= " SELECT			Employees.ID AS EmployeeID, "
+        SQL &= " 				ISNULL(Employees.JobTitle, '') AS Description, "
+        SQL &= " 				LTRIM(RTRIM(ISNULL(Customers.LastName, ''))) AS LastName,"
+        SQL &= " 				LTRIM(RTRIM(ISNULL(Customers.FirstName, ''))) AS FirstName"
+        SQL &= " FROM            Employees INNER JOIN"
+        SQL &= "                 Customers ON Employees.CusID = Customers.ID"
+        SQL &= " WHERE			Employees.IsActive = 1 "
+        SQL &= " ORDER BY LTRIM(RTRIM(ISNULL(Customers.LastName, ''))), LTRIM(RTRIM(ISNULL(Customers.FirstName, '')))"
 
-        Dim results As DataTable = _DatabaseConnection.FillDataTable(SQLm)
+        Dim results As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         For Each row As DataRow In results.Rows
             Dim NewEmployee As New EmployeeItem
@@ -347,19 +347,19 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim DatePosted As Date
         Dim OdomPerDay = 0, VehOdom As Integer, totDays As Integer, totOdom As Integer
 
-        Dim SQLotpdo As String = String.Empty
-        SQLotpdo &= " SELECT TOP 1 Odom =	CASE WHEN ISNULL(Mileage, 0) > ISNULL(MileageOut, 0) THEN ISNULL(Mileage, 0) ELSE ISNULL(MileageOut, 0) END,"
-        SQLotpdo &= " 					 dbo.MaxxTraxxToSQLDateTime(InvoiceHeader.CreateDate, 0) AS DatePosted"
-        SQLotpdo &= " FROM				InvoiceHeader"
-        SQLotpdo &= " WHERE				(ISNULL(Mileage, 0) <> 0 OR "
-        SQLotpdo &= " 					ISNULL(MileageOut, 0) <> 0) AND "
-        SQLotpdo &= " 					InvoiceHeader.InvoiceDate IS NOT NULL AND "
-        SQLotpdo &= " 					VehID = '{0}'"
-        SQLotpdo &= " ORDER BY CASE WHEN Mileage > MileageOut THEN Mileage ELSE MileageOut END"
+        Dim SQL As String = String.Empty
+        SQL &= " SELECT TOP 1 Odom =	CASE WHEN ISNULL(Mileage, 0) > ISNULL(MileageOut, 0) THEN ISNULL(Mileage, 0) ELSE ISNULL(MileageOut, 0) END,"
+        SQL &= " 					 dbo.MaxxTraxxToSQLDateTime(InvoiceHeader.CreateDate, 0) AS DatePosted"
+        SQL &= " FROM				InvoiceHeader"
+        SQL &= " WHERE				(ISNULL(Mileage, 0) <> 0 OR "
+        SQL &= " 					ISNULL(MileageOut, 0) <> 0) AND "
+        SQL &= " 					InvoiceHeader.InvoiceDate IS NOT NULL AND "
+        SQL &= " 					VehID = '{0}'"
+        SQL &= " ORDER BY CASE WHEN Mileage > MileageOut THEN Mileage ELSE MileageOut END"
 
-        SQLotpdo = String.Format(SQLotpdo, Utilities.Parameter(Vehicle.VehicleID))
+        SQL = String.Format(SQL, Utilities.Parameter(Vehicle.VehicleID))
 
-        dt = _DatabaseConnection.FillDataTable(SQLotpdo)
+        dt = _DatabaseConnection.FillDataTable(SQL)
         If dt.Rows.Count > 0 Then
             Odom = CType(dt.Rows(0)("Odom"), Integer)
             DatePosted = CType(dt.Rows(0)("DatePosted"), Date)
