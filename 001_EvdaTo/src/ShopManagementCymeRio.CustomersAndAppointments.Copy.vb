@@ -14,8 +14,8 @@ Partial Public Class ShopManagementCymeRio
 
 #Region "Delete Methods"
     Public Overrides Sub DeleteTextMessageTemplate(inID As String)
-        Dim instance As String = "DELETE FROM dbo.BOT_Text_Template WHERE TemplateID = '" & Parameter(inID) & "'"
-        _DatabaseConnection.Execute(instance)
+        Dim SqlString As String = "DELETE FROM dbo.BOT_Text_Template WHERE TemplateID = '" & Parameter(inID) & "'"
+        _DatabaseConnection.Execute(SqlString)
     End Sub
 #End Region
 
@@ -205,7 +205,7 @@ Partial Public Class ShopManagementCymeRio
 
 #Region "Get CustomerPhone Methods"
     Public Overrides Function GetCustomerPhones(Customer As CustomerItem) As List(Of PhoneNumberItem)
-        Dim CustRev As New List(Of PhoneNumberItem)
+        Dim OutPhones As New List(Of PhoneNumberItem)
         Dim SQL = String.Empty
         SQL &= " SELECT [Phone] ,[BusPhone] ,[Cell] ,[Pager]"
         SQL &= "   FROM dbo.Customer WHERE CustomerID = '{0}'"
@@ -215,22 +215,22 @@ Partial Public Class ShopManagementCymeRio
             Dim row As DataRow = dt.Rows(0)
             For Each fld As String In GetPhoneDescriptions()
                 If Not IsDBNull(row(fld)) AndAlso Not String.IsNullOrWhiteSpace(row(fld)) Then
-                    Dim cpbot = New PhoneNumberItem()
-                    cpbot.PhoneID = fld
-                    cpbot.PhoneType = fld
-                    cpbot.PhoneNumber = RemoveNonNumeric(row(fld))
-                    If cpbot.PhoneType = Settings("BOT.MessageManager.sMobileTitle1") Then
-                        cpbot.IsPrimarySMS = True
-                    ElseIf cpbot.PhoneType = Settings("BOT.MessageManager.sMobileTitle2") Then
-                        cpbot.IsSecondarySMS = True
+                    Dim Ph = New PhoneNumberItem()
+                    Ph.PhoneID = fld
+                    Ph.PhoneType = fld
+                    Ph.PhoneNumber = RemoveNonNumeric(row(fld))
+                    If Ph.PhoneType = Settings("BOT.MessageManager.sMobileTitle1") Then
+                        Ph.IsPrimarySMS = True
+                    ElseIf Ph.PhoneType = Settings("BOT.MessageManager.sMobileTitle2") Then
+                        Ph.IsSecondarySMS = True
                     End If
 
-                    CustRev.Add(cpbot)
+                    OutPhones.Add(Ph)
                 End If
             Next
         End If
 
-        Return CustRev
+        Return OutPhones
     End Function
 
     Public Overrides Function GetCustomers(SearchText As String) As List(Of CustomerItem)
@@ -253,17 +253,17 @@ Partial Public Class ShopManagementCymeRio
 
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(String.Format(SQL, Parameter(SearchText)))
         For Each row As DataRow In dt.Rows
-            Dim cpbot = New CustomerItem
-            cpbot.CustomerID = row("CustomerID")
-            cpbot.Company = row("Company")
-            cpbot.FirstName = row("FirstName")
-            cpbot.LastName = row("LastName")
-            cpbot.Address = row("Address")
-            cpbot.City = row("City")
-            cpbot.State = row("State")
-            cpbot.Zip = row("Zip")
-            cpbot.Email = row("Email")
-            CustRev.Add(cpbot)
+            Dim Customer = New CustomerItem
+            Customer.CustomerID = row("CustomerID")
+            Customer.Company = row("Company")
+            Customer.FirstName = row("FirstName")
+            Customer.LastName = row("LastName")
+            Customer.Address = row("Address")
+            Customer.City = row("City")
+            Customer.State = row("State")
+            Customer.Zip = row("Zip")
+            Customer.Email = row("Email")
+            CustRev.Add(Customer)
         Next
         Return CustRev
     End Function
@@ -282,11 +282,11 @@ Partial Public Class ShopManagementCymeRio
         SQL &= "   FROM dbo.Employee WHERE EmployeeID > 0 AND DELETEDBy IS NULL"
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
         For Each row As DataRow In dt.Rows
-            Dim cpbot = New EmployeeItem
-            cpbot.LastName = row("Name")
-            cpbot.Name = cpbot.LastName
-            cpbot.EmployeeID = row("EmployeeID")
-            EmpRev.Add(cpbot)
+            Dim item = New EmployeeItem
+            item.LastName = row("Name")
+            item.Name = item.LastName
+            item.EmployeeID = row("EmployeeID")
+            EmpRev.Add(item)
         Next
         Return EmpRev
     End Function
