@@ -11,7 +11,7 @@ Partial Public Class ShopManagementCymeRio
     ''' tables as they are.
     ''' </summary>
     Public Overrides Sub CheckDatabaseTables()
-        Dim textMessageDefaultsAdded As Boolean = False
+        Dim isNewMessageHistory As Boolean = False
         Dim isUpgrade As Boolean = False
         Dim currentDbVersion As Integer
 
@@ -39,7 +39,7 @@ Partial Public Class ShopManagementCymeRio
             _DatabaseConnection.Execute(sql)
             ' The flag is set only when the transaction table is created in this call, so the
             ' welcome message below is written once per database.
-            textMessageDefaultsAdded = True
+            isNewMessageHistory = True
         End If
 
         If tables.Contains("BOT_Mobile_TeamChat") = False Then
@@ -550,7 +550,7 @@ Partial Public Class ShopManagementCymeRio
         End If
 
         'Add initial TextMessage Insert
-        If textMessageDefaultsAdded Then
+        If isNewMessageHistory Then
             ' Written after the upgrades, so by this point the transaction table already carries
             ' the MediaUrl column added in version 2.
             InsertTextMessageTransaction(New TextMessageItem("5550100123", "[RalroVex] Welcome to Message Manage Pro!", Date.Now, Nothing, TextMessageItem.MessageDirection.Inbound, String.Empty, String.Empty))
