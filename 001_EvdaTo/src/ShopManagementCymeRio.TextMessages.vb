@@ -148,9 +148,9 @@ Partial Public Class ShopManagementCymeRio
     Public Overrides Function GetTextMessageTemplates() As System.Collections.Generic.List(Of TitleDescriptionItem)
         Dim mResult As New List(Of TitleDescriptionItem)
 
-        Dim mTestSQL As String = "SELECT * FROM dbo.BOT_Text_Template  "
+        Dim mSQL As String = "SELECT * FROM dbo.BOT_Text_Template  "
 
-        Dim mResults = _DatabaseConnection.FillDataTable(mTestSQL)
+        Dim mResults = _DatabaseConnection.FillDataTable(mSQL)
 
         For Each mRow As DataRow In mResults.Rows
             Dim mTextTemplateItem As New TitleDescriptionItem(mRow("TemplateID").ToString, mRow("TemplateName"), mRow("TemplateMessage"))
@@ -594,7 +594,7 @@ Partial Public Class ShopManagementCymeRio
 
         Dim mHistoricalOdomReading As Integer
         Dim mHistoricalOdomDate As Date
-        Dim mToday As Integer
+        Dim mTodayOdomReading As Integer
         Dim mTodayDate As Date
         Dim mDateDifference As Integer
         Dim mOdomDifference As Integer
@@ -602,10 +602,10 @@ Partial Public Class ShopManagementCymeRio
         If mResultsTable.Rows.Count > 0 Then
             mHistoricalOdomReading = mResultsTable.Rows(0)("Odom")
             mHistoricalOdomDate = mResultsTable.Rows(0)("DatePosted")
-            mToday = CurrentOdometer
+            mTodayOdomReading = CurrentOdometer
             mTodayDate = Date.Today()
             mDateDifference = DateDiff(DateInterval.Day, mHistoricalOdomDate, mTodayDate)
-            mOdomDifference = mToday - mHistoricalOdomReading
+            mOdomDifference = mTodayOdomReading - mHistoricalOdomReading
 
             If mDateDifference > 0 Then
                 mResult = CInt(mOdomDifference / mDateDifference)
