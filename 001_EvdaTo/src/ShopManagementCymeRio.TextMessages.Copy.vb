@@ -29,10 +29,10 @@ Partial Public Class ShopManagementCymeRio
         SQL += " 	    isNull(Shop.Phone,'') AS Phone "
         SQL += " FROM dbo.SHOP Shop "
 
-        Dim ds As DataTable = _DatabaseConnection.FillDataTable(SQL)
+        Dim dt As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
-        If ds.Rows.Count = 1 Then
-            Dim dr As DataRow = ds.Rows(0)
+        If dt.Rows.Count = 1 Then
+            Dim dr As DataRow = dt.Rows(0)
             newShop = New ShopItem
             newShop.Name = dr("ShopName")
             newShop.Address = dr("Address")
@@ -405,21 +405,21 @@ Partial Public Class ShopManagementCymeRio
         WorkOrderID = String.Empty
 
         ' Get the handle of the shop program's main window
-        Dim parentQboHandle As IntPtr = Win32Helper.FindWindow("ThunderRT6MDIForm", Nothing)
+        Dim mainWindowHandle As IntPtr = Win32Helper.FindWindow("ThunderRT6MDIForm", Nothing)
 
-        Dim qboHandle As IntPtr = Win32Helper.FindWindowEx(parentQboHandle, IntPtr.Zero, "MDIClient", Nothing)
-        Dim ordersHandle As IntPtr = Win32Helper.FindWindowEx(qboHandle, IntPtr.Zero, "ThunderRT6FormDC", Nothing)
+        Dim mdiClientHandle As IntPtr = Win32Helper.FindWindowEx(mainWindowHandle, IntPtr.Zero, "MDIClient", Nothing)
+        Dim ordersHandle As IntPtr = Win32Helper.FindWindowEx(mdiClientHandle, IntPtr.Zero, "ThunderRT6FormDC", Nothing)
         ' Get the form title
         Dim ordersTitle As String = Win32Helper.GetTextFromHandle(ordersHandle)
 
         If (ordersTitle.Contains("Repair Order") Or ordersTitle.Contains("Estimate") Or ordersTitle.Contains("Invoice")) Then
-            Dim openBracketLocation As Integer = ordersTitle.IndexOf(": ")
+            Dim index As Integer = ordersTitle.IndexOf(": ")
 
-            If openBracketLocation <> -1 Then
+            If index <> -1 Then
 
                 'Moves Index by two to allow reading of number
-                openBracketLocation += 2
-                WorkOrderNumber = ordersTitle.Substring(openBracketLocation)
+                index += 2
+                WorkOrderNumber = ordersTitle.Substring(index)
 
                 If IsNumeric(WorkOrderNumber) Then
 
