@@ -277,17 +277,17 @@ Partial Public Class ShopManagementCymeRio
 
         Dim dt = _DatabaseConnection.FillDataTable(sSQL)
         For Each dr As DataRow In dt.Rows
-            Dim o As New CloudPrintItem
-            o.PrintType = dr.Item("PrintType")
-            o.VehicleID = dr.Item("VehicleID")
-            o.CurrentMiles = dr.Item("CurrentMiles")
-            o.SelectedInterval = dr.Item("SelectedInterval")
-            o.ComputerName = dr.Item("ComputerName")
-            o.DateTimeStamp = dr.Item("DateTimeStamp")
+            Dim NewItem As New CloudPrintItem
+            NewItem.PrintType = dr.Item("PrintType")
+            NewItem.VehicleID = dr.Item("VehicleID")
+            NewItem.CurrentMiles = dr.Item("CurrentMiles")
+            NewItem.SelectedInterval = dr.Item("SelectedInterval")
+            NewItem.ComputerName = dr.Item("ComputerName")
+            NewItem.DateTimeStamp = dr.Item("DateTimeStamp")
             ' StickerData is the only column here that is checked for NULL. The other columns must
             ' hold values.
-            o.StickerData = Utilities.CheckDbNull(dr.Item("StickerData"), String.Empty)
-            oList.Add(o)
+            NewItem.StickerData = Utilities.CheckDbNull(dr.Item("StickerData"), String.Empty)
+            oList.Add(NewItem)
         Next
         Return oList
     End Function

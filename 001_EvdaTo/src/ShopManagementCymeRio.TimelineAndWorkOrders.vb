@@ -222,10 +222,10 @@ Partial Public Class ShopManagementCymeRio
 
         'Status Tracker
         If Parameters.IsStatusTracker Then
-            Dim LWST As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
+            Dim LastWorkOrderStatusDate As Date = Settings("BOT.MessageManager.StatusTrackerLastWorkOrderStatusDate")
             ' The saved time is written to whole seconds and one second is added. For example,
             ' a saved 10:15:30 only matches phase changes stamped after 10:15:31.
-            WhereClause &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp > DateAdd(Second, 1, '{0}') ", LWST.ToString("yyyy-MM-dd HH:mm:ss"))
+            WhereClause &= String.Format(" AND ro.RepairOrderPhaseId = 3 And SM.BOT_RepairOrderPhase.DateTimeStamp > DateAdd(Second, 1, '{0}') ", LastWorkOrderStatusDate.ToString("yyyy-MM-dd HH:mm:ss"))
             ' Each block sets the sort only if none is set yet, so the first active filter in
             ' this order decides the ORDER BY.
             If SortClause = String.Empty Then SortClause = " ORDER BY BOT_RepairOrderPhase.DateTimeStamp DESC "
