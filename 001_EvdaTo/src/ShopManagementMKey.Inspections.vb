@@ -179,30 +179,30 @@ Partial Public Class ShopManagementMKey
     ''' Nothing, so callers should check MPIID.
     ''' </summary>
     Public Overrides Function GetInspectionHeader(MPIID As Integer) As InspectionItem
-        Dim I As New InspectionItem
+        Dim Inspection As New InspectionItem
         Dim Sql As String = String.Format("SELECT * FROM BOT_Mobile_MPI_Header WHERE MPIID = {0}", MPIID)
-        Dim IT As DataTable = _DatabaseConnection.FillDataTable(Sql)
-        If IT.Rows.Count = 1 Then
-            Dim Row As DataRow = IT.Rows(0)
-            I.MPIID = MPIID
-            If Not IsDBNull(Row.Item("RepairOrderID")) Then I.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
-            I.Customer = GetCustomer(New CustomerItem(Row.Item("CustID")))
-            I.Vehicle = GetVehicle(New VehicleItem(Row.Item("VehicleID")))
+        Dim HeaderTable As DataTable = _DatabaseConnection.FillDataTable(Sql)
+        If HeaderTable.Rows.Count = 1 Then
+            Dim Row As DataRow = HeaderTable.Rows(0)
+            Inspection.MPIID = MPIID
+            If Not IsDBNull(Row.Item("RepairOrderID")) Then Inspection.WorkOrder = GetWorkOrder(New WorkOrderItem(Row.Item("RepairOrderID")))
+            Inspection.Customer = GetCustomer(New CustomerItem(Row.Item("CustID")))
+            Inspection.Vehicle = GetVehicle(New VehicleItem(Row.Item("VehicleID")))
             ' The technician is optional, and Technician stays unset when TechnicianID is null.
-            If Not IsDBNull(Row.Item("TechnicianID")) Then I.Technician = GetEmployee(New EmployeeItem(Row.Item("TechnicianID")))
-            I.MPIHeaderID = Row.Item("MPITypeID")
-            I.Odometer = Row.Item("Odometer")
-            I.DateTimeStamp = Row.Item("DateTimeStamp")
-            I.OrderTotalBeforeInspection = Utilities.CheckDbNull(Row.Item("OrderTotalBeforeInspection"), 0)
-            I.Title = Utilities.CheckDbNull(Row.Item("ReportTitle"), String.Empty)
-            I.Status = Utilities.CheckDbNull(Row.Item("InspectionStatus"), String.Empty)
+            If Not IsDBNull(Row.Item("TechnicianID")) Then Inspection.Technician = GetEmployee(New EmployeeItem(Row.Item("TechnicianID")))
+            Inspection.MPIHeaderID = Row.Item("MPITypeID")
+            Inspection.Odometer = Row.Item("Odometer")
+            Inspection.DateTimeStamp = Row.Item("DateTimeStamp")
+            Inspection.OrderTotalBeforeInspection = Utilities.CheckDbNull(Row.Item("OrderTotalBeforeInspection"), 0)
+            Inspection.Title = Utilities.CheckDbNull(Row.Item("ReportTitle"), String.Empty)
+            Inspection.Status = Utilities.CheckDbNull(Row.Item("InspectionStatus"), String.Empty)
             ' Null start and end times become Nothing and a null order total becomes 0, so the
             ' assignments below do not fail on DBNull.
-            I.StartDateTime = Utilities.CheckDbNull(Row.Item("StartDateTime"), Nothing)
-            I.EndDateTime = Utilities.CheckDbNull(Row.Item("EndDateTime"), Nothing)
-            I.OrderRevisionID = Utilities.CheckDbNull(Row.Item("OrderRevisionID"), String.Empty)
+            Inspection.StartDateTime = Utilities.CheckDbNull(Row.Item("StartDateTime"), Nothing)
+            Inspection.EndDateTime = Utilities.CheckDbNull(Row.Item("EndDateTime"), Nothing)
+            Inspection.OrderRevisionID = Utilities.CheckDbNull(Row.Item("OrderRevisionID"), String.Empty)
         End If
-        Return I
+        Return Inspection
     End Function
 
     Public Overrides Function GetInspectionHeaders() As List(Of InspectionItem)

@@ -101,15 +101,15 @@ Partial Public Class ShopManagementMKey
         Dim SQL As String = "SELECT * FROM dbo.BOT_Text_Queue WHERE IsSent = 0 AND IsDeleted = 0 ORDER BY DateTimeStamp DESC"
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(SQL)
         For Each R As DataRow In DT.Rows
-            Dim Q As New TextMessageQueueItem
-            Q.Customer = New CustomerItem(CStr(R("CustID")))
-            Q.Customer.FullName = CStr(R("CustName"))
+            Dim QueueItem As New TextMessageQueueItem
+            QueueItem.Customer = New CustomerItem(CStr(R("CustID")))
+            QueueItem.Customer.FullName = CStr(R("CustName"))
             ' There is no separate contact column, so the customer name is used as the contact
             ' name too.
-            Q.ContactName = CStr(R("CustName"))
-            Q.Message = CStr(R("TextMessage"))
-            Q.QueueID = CInt(R("QueueID"))
-            Queue.Add(Q)
+            QueueItem.ContactName = CStr(R("CustName"))
+            QueueItem.Message = CStr(R("TextMessage"))
+            QueueItem.QueueID = CInt(R("QueueID"))
+            Queue.Add(QueueItem)
         Next
         Return Queue
     End Function
@@ -149,7 +149,7 @@ Partial Public Class ShopManagementMKey
     ''' description. IDs are passed on as strings.
     ''' </summary>
     Public Overrides Function GetPaymentTypes() As List(Of PaymentTypeItem)
-        Dim L As New List(Of PaymentTypeItem)
+        Dim PaymentTypes As New List(Of PaymentTypeItem)
         Dim SQL As String = String.Empty
         SQL &= " select PmtAutoId AS PaymentTypeID, PmtDesc AS Description"
         SQL &= " from tblPmtMethod"
@@ -158,9 +158,9 @@ Partial Public Class ShopManagementMKey
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(SQL)
         ' Item is late-bound as Object, which only compiles because Option Strict is Off.
         For Each Item In DT.Rows
-            L.Add(New PaymentTypeItem(CStr(Item.item("PaymentTypeID")), CStr(Item.item("Description"))))
+            PaymentTypes.Add(New PaymentTypeItem(CStr(Item.item("PaymentTypeID")), CStr(Item.item("Description"))))
         Next
-        Return L
+        Return PaymentTypes
     End Function
 
     Public Overrides Function InsertWorkOrderPayment(ByVal Payment As PaymentItem) As PaymentItem

@@ -190,8 +190,8 @@ Partial Public Class ShopManagementMKey
 
     'MKEY
     Public Overrides Function GetInspectionTemplates() As List(Of InspectionItem)
-        Dim files As New List(Of InspectionItem)
-        Dim file As InspectionItem
+        Dim Inspections As New List(Of InspectionItem)
+        Dim Inspection As InspectionItem
 
         Dim sqlQuery As String = String.Empty
         ' Counts exclude soft-deleted groups. The point count also excludes soft-deleted points,
@@ -214,17 +214,17 @@ Partial Public Class ShopManagementMKey
         Dim Results As DataTable = _DatabaseConnection.FillDataTable(sqlQuery)
 
         For Each R As DataRow In Results.Rows
-            file = New InspectionItem
+            Inspection = New InspectionItem
 
-            file.MPIHeaderID = R("MPIHeaderID")
-            file.Title = R("ReportTitle")
-            file.GroupCount = R("TotalGroups")
-            file.PointCount = R("TotalPoints")
+            Inspection.MPIHeaderID = R("MPIHeaderID")
+            Inspection.Title = R("ReportTitle")
+            Inspection.GroupCount = R("TotalGroups")
+            Inspection.PointCount = R("TotalPoints")
 
-            files.Add(file)
+            Inspections.Add(Inspection)
         Next
 
-        Return files
+        Return Inspections
 
     End Function
 
