@@ -108,8 +108,8 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim WorkOrder As WorkOrderItem = Nothing
 
 
-        Dim InvString As String = "QUOTE# "
-        Dim PoString As String = "RO# "
+        Dim QuoteText As String = "QUOTE# "
+        Dim ROText As String = "RO# "
         Dim searchString As String = String.Empty
         Dim TitleBarText As String = String.Empty
         Dim FoundMatch As Boolean = False
@@ -126,13 +126,13 @@ Partial Public Class ShopManagementMaxxTraxx
 
                 ' RO# is tested before QUOTE#, so a title containing both is read as a repair
                 ' order. Exit For keeps the first matching window and ignores all later ones.
-                If TitleBarText.Contains(PoString) Then
-                    searchString = PoString
+                If TitleBarText.Contains(ROText) Then
+                    searchString = ROText
                     FoundMatch = True
                     Exit For
 
-                ElseIf TitleBarText.Contains(InvString) Then
-                    searchString = InvString
+                ElseIf TitleBarText.Contains(QuoteText) Then
+                    searchString = QuoteText
                     FoundMatch = True
                     Exit For
 

@@ -326,7 +326,7 @@ Partial Public Class ShopManagementMaxxTraxx
     ''' dialog. Returns an empty string unless both a server and a database were found.
     ''' </summary>
     Public Overrides Function CreateDatabaseConnection() As String
-        Dim connectionString As String = String.Empty
+        Dim ODBCName As String = String.Empty
         Dim Server As String = String.Empty
         Dim Database As String = String.Empty
         Dim MaxxTraxxInstallFolder As String = String.Empty
@@ -378,10 +378,10 @@ Partial Public Class ShopManagementMaxxTraxx
         If Server <> String.Empty AndAlso Database <> String.Empty Then
             ' The returned value is the ODBC data source name, and it is created or
             ' overwritten with the shared credentials.
-            connectionString = "BOT_MAXXTRAXX"
-            OdbcHelper.CreateSQLServerODBC(connectionString, Server, Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
+            ODBCName = "BOT_MAXXTRAXX"
+            OdbcHelper.CreateSQLServerODBC(ODBCName, Server, Database, GetDatabaseConnectionSettings.UserName, GetDatabaseConnectionSettings.Password)
         End If
-        Return connectionString
+        Return ODBCName
     End Function
 
     Public Overrides Sub PerformPostInstallSteps(InstallationInfo As InstallationInfoItem)
@@ -420,20 +420,20 @@ Partial Public Class ShopManagementMaxxTraxx
     Public Overrides Function GetReviews() As List(Of ReviewItem)
         Dim list As New List(Of ReviewItem)
         Dim dtsummary As DataTable = _DatabaseConnection.FillDataTable("SELECT * FROM dbo.BOT_Text_ReviewSummary")
-        Dim dtgrid As DataTable = _DatabaseConnection.FillDataTable("SELECT * FROM dbo.BOT_Text_ReviewDetail")
+        Dim dtDetail As DataTable = _DatabaseConnection.FillDataTable("SELECT * FROM dbo.BOT_Text_ReviewDetail")
         For Each dr As DataRow In dtsummary.Rows
             Dim summary As New ReviewItem()
             summary.Source = dr("SourceID")
             summary.AverageRating = dr("AverageRating")
             summary.TotalRatings = dr("TotalRatings")
 
-            For Each drgrid As DataRow In dtgrid.Rows
-                If drgrid("SourceID") = summary.Source Then
+            For Each drDetail As DataRow In dtDetail.Rows
+                If drDetail("SourceID") = summary.Source Then
                     Dim detail As New ReviewItem.ReviewDetailItem(summary.Source)
-                    detail.Person = drgrid("Person")
-                    detail.RatingValue = drgrid("RatingValue")
-                    detail.ReviewText = drgrid("ReviewText")
-                    detail.ReviewDate = drgrid("ReviewDate")
+                    detail.Person = drDetail("Person")
+                    detail.RatingValue = drDetail("RatingValue")
+                    detail.ReviewText = drDetail("ReviewText")
+                    detail.ReviewDate = drDetail("ReviewDate")
                     summary.ReviewDetails.Add(detail)
                 End If
             Next

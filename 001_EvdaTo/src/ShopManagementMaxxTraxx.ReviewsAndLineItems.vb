@@ -202,8 +202,8 @@ Partial Public Class ShopManagementMaxxTraxx
         SQL = String.Format(SQL, LastDate.ToString("yyyy-MM-dd HH:mm:ss"))
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If DT.Rows.Count > 0 Then
-            For Row As Integer = 0 To DT.Rows.Count - 1
-                Dim DR As DataRow = DT.Rows(Row)
+            For i As Integer = 0 To DT.Rows.Count - 1
+                Dim DR As DataRow = DT.Rows(i)
                 Dim Status As New WorkOrderStatusItem
                 Status.WorkOrderId = CType(DR("RepairOrderID"), String)
                 Status.WorkOrderNumber = "Order #" & DR("WorkOrderNumber")
@@ -213,7 +213,7 @@ Partial Public Class ShopManagementMaxxTraxx
                 Statuses.Add(Status)
                 ' Rows are ordered newest first, so row 0 carries the newest timestamp. The
                 ' setting is saved before the remaining rows are read.
-                If Row = 0 Then Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", Status.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss"))
+                If i = 0 Then Settings.SetSettingAndSave("BOT.MessageManager.StatusTrackerLastDate", Status.DateTimeStamp.ToString("yyyy-MM-dd HH:mm:ss"))
             Next
         End If
         Return Statuses

@@ -611,11 +611,11 @@ Partial Public Class ShopManagementMaxxTraxx
         Creds.Add(New DatabaseConnectionSettings("sa", "<SA_PASSWORD>", Config.DSN))
         Creds.Add(New DatabaseConnectionSettings("MaxxTraxx", "<MAXXTRAXX_PASSWORD>", Config.DSN))
 
-        For Each Settings As DatabaseConnectionSettings In Creds
-            DatabaseConnectionManager = New DatabaseConnectionManager(Settings)
+        For Each ConnectionSettings As DatabaseConnectionSettings In Creds
+            DatabaseConnectionManager = New DatabaseConnectionManager(ConnectionSettings)
             If DatabaseConnectionManager.IsValidConnection() Then
-                _DatabaseConnectionSettings = Settings
-                Return Settings
+                _DatabaseConnectionSettings = ConnectionSettings
+                Return ConnectionSettings
             End If
         Next
 
