@@ -95,9 +95,7 @@ Partial Public Class ShopManagementCymeRio
     ''' Always returns an empty list, never Nothing.
     ''' </summary>
     Public Overrides Function GetLineItemEmployees(Parameters As LineItemEmployeeSearchParameters) As List(Of LineItemEmployeeItem)
-        Dim EmployeesReturn As New List(Of LineItemEmployeeItem)
-
-        Return EmployeesReturn
+        Return New List(Of LineItemEmployeeItem)
     End Function
     Public Overrides Function GetDatabaseHostComputer() As String
         Dim DatabaseHostComputer As String = String.Empty

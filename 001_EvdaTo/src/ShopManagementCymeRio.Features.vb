@@ -82,9 +82,7 @@ Partial Public Class ShopManagementCymeRio
     End Function
 
     Public Overrides Function GetLineItemEmployees(Parameters As LineItemEmployeeSearchParameters) As List(Of LineItemEmployeeItem)
-        Dim l_LineItemEmployees As New List(Of LineItemEmployeeItem)()
-
-        Return l_LineItemEmployees
+        Return New List(Of LineItemEmployeeItem)()
     End Function
 
     Public Overrides Function GetDatabaseHostComputer() As String

@@ -40,10 +40,7 @@ Partial Public Class ShopManagementCymeRio
 #Region "Status Tracker"
 
     Public Overrides Function GetStatusTrackerWorkOrders() As System.Collections.Generic.List(Of WorkOrderItem)
-        Dim ret As New List(Of WorkOrderItem)
-
-
-        Return ret
+        Return New List(Of WorkOrderItem)
     End Function
 
 #End Region
@@ -172,9 +169,7 @@ Partial Public Class ShopManagementCymeRio
 #Region "ShopManagementCymeRio Line Items Employees"
 
     Public Overrides Function GetLineItemEmployees(LineItem As LineItemItem) As List(Of LineItemEmployeeItem)
-        Dim ret As New List(Of LineItemEmployeeItem)
-
-        Return ret
+        Return New List(Of LineItemEmployeeItem)
     End Function
 
 #End Region
@@ -194,11 +189,7 @@ Partial Public Class ShopManagementCymeRio
 #Region "Stock Type Sales"
 
     Public Overrides Function GetPaymentTypes() As List(Of PaymentTypeItem)
-        Dim ret As List(Of PaymentTypeItem)
-
-        ret = PaymentTypeItem.GetStandardPaymentTypes()
-
-        Return ret
+        Return PaymentTypeItem.GetStandardPaymentTypes()
     End Function
 
     Public Overrides Function InsertWorkOrderPayment(Payment As PaymentItem) As PaymentItem
@@ -238,9 +229,7 @@ Partial Public Class ShopManagementCymeRio
 #Region "Credit Cards"
 
     Public Overrides Function GetWorkOrderPayments(WorkOrder As WorkOrderItem) As List(Of PaymentItem)
-        Dim ret As New List(Of PaymentItem)
-
-        Return ret
+        Return New List(Of PaymentItem)
     End Function
 
 #End Region

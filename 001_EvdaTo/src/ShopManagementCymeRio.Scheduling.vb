@@ -204,7 +204,6 @@ Partial Public Class ShopManagementCymeRio
     Private Function ParseCannedJobsDataTable(Results As DataTable) As List(Of CannedJobItem)
 
         Dim UnsortedCannedJobs As New List(Of CannedJobItem)
-        Dim CannedJobs As New List(Of CannedJobItem)
         For Each Row As DataRow In Results.Rows
             Dim CannedJob As New CannedJobItem
             CannedJob.CannedJobID = Row("ShopJobID")
@@ -220,8 +219,7 @@ Partial Public Class ShopManagementCymeRio
             UnsortedCannedJobs.Add(CannedJob)
         Next
         ' The list is not re-sorted, so the order always comes from the caller's ORDER BY.
-        CannedJobs = UnsortedCannedJobs
-        Return CannedJobs
+        Return UnsortedCannedJobs
     End Function
 
     Public Overrides Function GetCannedJobs() As List(Of CannedJobItem)

@@ -167,9 +167,7 @@ Partial Public Class ShopManagementCymeRio
         Dim response As DataTable
         response = _DatabaseConnection.FillDataTable(SQL)
         If response.Rows.Count > 0 Then
-            Dim newItem As New TitleDescriptionItem(response.Rows(0).Item("TemplateID"), response.Rows(0).Item("TemplateName"), response.Rows(0).Item("TemplateMessage"))
-
-            Return newItem
+            Return New TitleDescriptionItem(response.Rows(0).Item("TemplateID"), response.Rows(0).Item("TemplateName"), response.Rows(0).Item("TemplateMessage"))
         Else
             Return Nothing
         End If
@@ -519,7 +517,6 @@ Partial Public Class ShopManagementCymeRio
     End Function
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim Success As Boolean = False
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then
             TextMessage.Customer = New CustomerItem("NULL")
 
@@ -543,9 +540,8 @@ Partial Public Class ShopManagementCymeRio
         cmd.Parameters.AddWithValue("@MediaUrl", If(TextMessage.MediaUrl, String.Empty))
 
         _DatabaseConnection.Execute(cmd)
-        Success = True
 
-        Return Success
+        Return True
 
     End Function
 

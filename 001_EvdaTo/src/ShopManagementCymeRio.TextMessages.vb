@@ -480,8 +480,6 @@ Partial Public Class ShopManagementCymeRio
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
 
-        Dim mResult As Boolean = False
-
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then
             TextMessage.Customer = New CustomerItem("NULL")
         End If
@@ -502,8 +500,7 @@ Partial Public Class ShopManagementCymeRio
 
         _DatabaseConnection.Execute(mSqlCommand)
 
-        mResult = True
-        Return mResult
+        Return True
 
     End Function
 
