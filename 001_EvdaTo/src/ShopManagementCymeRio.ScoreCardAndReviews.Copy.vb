@@ -391,7 +391,6 @@ Partial Public Class ShopManagementCymeRio
         sSQL += " 		dbo.BOT_Text_Queue.QueueID IS NULL"
         Dim dt = _DatabaseConnection.FillDataTable(sSQL)
         If dt.Rows.Count > 0 Then
-            Dim oList As New List(Of TextMessageQueueItem)
             Dim ReviewMsg = Settings("BOT.MessageManager.ReviewRequestMessage")
             ' If the review message setting is empty, nothing is queued.
             If ReviewMsg <> String.Empty Then

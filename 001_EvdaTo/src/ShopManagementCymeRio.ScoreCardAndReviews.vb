@@ -404,7 +404,6 @@ Partial Public Class ShopManagementCymeRio
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         If Data.Rows.Count > 0 Then
-            Dim RowList As New List(Of Queue)
             Dim TextMessage As String = CType(Settings("BOT.MessageManager.ReviewRequestMessage"), String)
             ' When the review-request message setting is empty, no customer is queued.
             If TextMessage <> String.Empty Then

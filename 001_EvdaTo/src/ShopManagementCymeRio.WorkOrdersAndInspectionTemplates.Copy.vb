@@ -8,7 +8,6 @@ Partial Public Class ShopManagementCymeRio
 #Region "Workorders"
 
     Public Overrides Function GetWorkOrders(Customer As CustomerItem) As List(Of WorkOrderItem)
-        Dim _WorkOrders As New List(Of WorkOrderItem)
         Dim sql As String = String.Empty
         sql &= "          select Head.ERCID AS OrderID, "
         sql &= "          		Head.EstimateNumber AS OrderNumber,"

@@ -2,7 +2,6 @@ Partial Public Class ShopManagementCymeRio
     Inherits ShopManagement
 
     Public Overrides Function GetWorkOrders(Customer As CustomerItem) As List(Of WorkOrderItem)
-        Dim ListOfWorkOrders As New List(Of WorkOrderItem)
         Dim SQL As String = String.Empty
 
         SQL &= "          select Head.ERCID AS OrderID, "
