@@ -113,7 +113,7 @@ Partial Public Class ShopManagementCymeRio
         ' Round-tripping the ID through Long.Parse means only a parsed whole number is
         ' formatted into the SQL text. A non-numeric ID throws a FormatException before any
         ' query runs.
-        sql = String.Format(sql, Long.Parse(CStr(WorkOrder.WorkOrderID), Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture))
+        sql = String.Format(sql, Long.Parse(WorkOrder.WorkOrderID, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture))
         Dim dt As DataTable = _DatabaseConnection.FillDataTable(sql)
 
         For Each dr As DataRow In dt.Rows
@@ -211,8 +211,8 @@ Partial Public Class ShopManagementCymeRio
             cmd.Parameters.AddWithValue("@Amount", Payment.Amount)
             ' A null transaction ID or auth code is stored as an empty string rather than
             ' NULL.
-            cmd.Parameters.AddWithValue("@RefNumber", If(CStr(Payment.TransactionId), String.Empty))
-            cmd.Parameters.AddWithValue("@AuthNumber", If(CStr(Payment.AuthorizationCode), String.Empty))
+            cmd.Parameters.AddWithValue("@RefNumber", If(Payment.TransactionId, String.Empty))
+            cmd.Parameters.AddWithValue("@AuthNumber", If(Payment.AuthorizationCode, String.Empty))
 
             _DatabaseConnection.Execute(cmd)
         End If

@@ -248,7 +248,7 @@ Partial Public Class ShopManagementCymeRio
         CommandText &= " WHERE        (ISNULL(ShopJob.Description, '') <> '')  AND ShopJob.DeletedBy IS NULL AND Job.Source = 'Shop Job'  AND ERC.ERCID = {0}"
         Dim WorkOrderID As Long
         ' A WorkOrderID that does not parse as Long returns an empty list without querying.
-        If Not Long.TryParse(CStr(WorkOrder.WorkOrderID), WorkOrderID) Then
+        If Not Long.TryParse(WorkOrder.WorkOrderID, WorkOrderID) Then
             Return New List(Of CannedJobItem)
         End If
         CommandText = String.Format(CommandText, WorkOrderID)
@@ -403,7 +403,7 @@ Partial Public Class ShopManagementCymeRio
         Dim Signature As New SignatureItem
         Dim WorkOrderID As Long
         ' An unparsable ID or a missing row returns an empty SignatureItem, never Nothing.
-        If Not Long.TryParse(CStr(WorkOrder.WorkOrderID), WorkOrderID) Then
+        If Not Long.TryParse(WorkOrder.WorkOrderID, WorkOrderID) Then
             Return Signature
         End If
         Dim Results As DataTable = _DatabaseConnection.FillDataTable("SELECT TOP 1 SignatureImage, DateTimeStamp FROM  BOT_Mobile_SignatureImage WHERE RepairOrderID =  " & WorkOrderID.ToString())
@@ -448,7 +448,7 @@ Partial Public Class ShopManagementCymeRio
         Dim WorkOrderID As Long
         ' Only an ID that parses as Long reaches the SQL text. Anything else returns an empty
         ' list without running the query.
-        If Not Long.TryParse(CStr(WorkOrder.WorkOrderID), WorkOrderID) Then
+        If Not Long.TryParse(WorkOrder.WorkOrderID, WorkOrderID) Then
             Return Coupons
         End If
         ' Both {0} placeholders receive the same parsed ID.

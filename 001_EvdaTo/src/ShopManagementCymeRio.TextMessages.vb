@@ -546,7 +546,7 @@ Partial Public Class ShopManagementCymeRio
             "
 
         mSQL = String.Format(mSQL, CInt(Appointment.AppointmentID),
-                              CDate(Appointment.AppointmentDate).ToString("s"), CDate(Appointment.AppointmentEndDate).ToString("s"))
+                              Appointment.AppointmentDate.ToString("s"), Appointment.AppointmentEndDate.ToString("s"))
 
         Dim mSqlCommand As New OdbcCommand(mSQL)
         mSqlCommand.Parameters.AddWithValue("@JobName", If(Utilities.Truncate(Appointment.Note, 100), String.Empty))
