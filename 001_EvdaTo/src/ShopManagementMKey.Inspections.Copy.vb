@@ -256,8 +256,7 @@ Partial Public Class ShopManagementMKey
 			" FROM dbo.BOT_Mobile_MPI_Detail WHERE MPIID = {0} "
 
 		sSQL = String.Format(sSQL, MPIID)
-		Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSQL)
-		Return dt
+		Return _DatabaseConnection.FillDataTable(sSQL)
 
 	End Function
 
@@ -281,8 +280,7 @@ Partial Public Class ShopManagementMKey
 
 		sSQL = String.Format(sSQL, MPIID, Utilities.Parameter(GetShop.Phone))
 
-		Dim dt As DataTable = _DatabaseConnection.FillDataTable(sSQL)
-		Return dt
+		Return _DatabaseConnection.FillDataTable(sSQL)
 	End Function
 
 End Class

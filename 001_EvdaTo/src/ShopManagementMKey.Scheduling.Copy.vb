@@ -180,8 +180,6 @@ Partial Public Class ShopManagementMKey
     End Sub
 
     Private Function ParseCannedJobsDataTable(ByVal Results As DataTable) As List(Of CannedJobItem)
-        Dim SortedCannedJobs As New List(Of CannedJobItem)
-
         Dim Items As New List(Of CannedJobItem)
         For Each Row As DataRow In Results.Rows
             Dim Item As New CannedJobItem
@@ -194,9 +192,7 @@ Partial Public Class ShopManagementMKey
             Items.Add(Item)
         Next
 
-        SortedCannedJobs = Items
-
-        Return SortedCannedJobs
+        Return Items
     End Function
 
     Public Overrides Function GetCannedJobs() As List(Of CannedJobItem)
@@ -372,8 +368,7 @@ Partial Public Class ShopManagementMKey
 #Region "Get Calendars"
     Public Overrides Function GetCalendars() As List(Of KeyValuePair(Of String, String))
 
-        Dim Calendars As List(Of KeyValuePair(Of String, String)) = _DatabaseConnection.FillKeyValuePairList("SELECT ResourceID, ResourceName FROM Resources WHERE Active = 1 ORDER BY ResourceName")
-        Return Calendars
+        Return _DatabaseConnection.FillKeyValuePairList("SELECT ResourceID, ResourceName FROM Resources WHERE Active = 1 ORDER BY ResourceName")
 
     End Function
 #End Region

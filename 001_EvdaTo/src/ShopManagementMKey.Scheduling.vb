@@ -384,9 +384,7 @@ Partial Public Class ShopManagementMKey
     End Function
 
     Public Overrides Function GetDatabaseConnectionSettings() As DatabaseConnectionSettings
-        Dim ConnectionSettings As New DatabaseConnectionSettings("sa", "<password>")
-
-        Return ConnectionSettings
+        Return New DatabaseConnectionSettings("sa", "<password>")
     End Function
 
     Public Overrides Function GetWorkOrderSignature(WorkOrder As WorkOrderItem) As SignatureItem

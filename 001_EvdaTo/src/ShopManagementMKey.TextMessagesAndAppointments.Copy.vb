@@ -182,16 +182,12 @@ Partial Public Class ShopManagementMKey
     ''' </summary>
     Public Overrides Function GetRecommendations(Vehicle As VehicleItem) As List(Of RecommendationItem)
 
-        Dim Recommendations As New List(Of RecommendationItem)
-
-        Return Recommendations
+        Return New List(Of RecommendationItem)
     End Function
 
     Public Overrides Function GetRecommendations(StartDate As Date, EndDate As Date) As List(Of RecommendationItem)
 
-        Dim Recommendations As New List(Of RecommendationItem)
-
-        Return Recommendations
+        Return New List(Of RecommendationItem)
     End Function
 
 #End Region
@@ -316,12 +312,10 @@ Partial Public Class ShopManagementMKey
 #Region "Customers"
 
     Public Overrides Function GetPhoneDescriptions() As List(Of String)
-        Dim Descriptions As New List(Of String)
         ' Each description is also looked up as a column name in GetCustomerPhones, so these
         ' entries and the query aliases have to match.
         Dim aDesc() As String = {"Home", "Work", "Other", "Cell", "Cell 2", "Fax"}
-        Descriptions = aDesc.ToList
-        Return Descriptions
+        Return aDesc.ToList
     End Function
 
     Public Overrides Function GetCustomerPhones(Customer As CustomerItem) As List(Of PhoneNumberItem)
@@ -369,8 +363,6 @@ Partial Public Class ShopManagementMKey
 
 
     Public Overrides Function InsertTextMessageTransaction(ByVal TextMessage As TextMessageItem) As Boolean
-        Dim op As Boolean = False
-
         ' A missing customer becomes the ID "NULL". The check below depends on this to write a SQL
         ' NULL instead of a quoted string.
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then TextMessage.Customer = New CustomerItem("NULL")
@@ -394,9 +386,7 @@ Partial Public Class ShopManagementMKey
         _DatabaseConnection.Execute(sSql)
 
         ' The result is True whenever Execute returns, so this method never returns False.
-        op = True
-
-        Return op
+        Return True
     End Function
 
     Public Overrides Sub UpdateAppointment(Appointment As AppointmentItem)
@@ -535,15 +525,12 @@ Partial Public Class ShopManagementMKey
 
         'Pass the query into the database connection object.
         Dim tbl As DataTable = _DatabaseConnection.FillDataTable(query_string)
-        Dim TF As String
         For Each Row As DataRow In tbl.Rows
             Dim Item As New TeamChatItem(Row)
             ChatCodeBuilder.Append(Item.CreateChatMessage())
         Next
 
-        TF = ChatCodeBuilder.ToString
-
-        Return TF
+        Return ChatCodeBuilder.ToString
     End Function
 
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem

@@ -236,13 +236,11 @@ Partial Public Class ShopManagementMKey
     End Function
 
     Public Overrides Function GetPhoneDescriptions() As List(Of String)
-        Dim PhoneDescriptions As New List(Of String)
         ' These strings double as column aliases in GetCustomerPhones. Renaming one means renaming
         ' the alias too.
         Dim Descriptions() As String = {"Home", "Work", "Other", "Cell", "Cell 2", "Fax"}
 
-        PhoneDescriptions = Descriptions.ToList
-        Return PhoneDescriptions
+        Return Descriptions.ToList
     End Function
     Public Overrides Function GetCustomerPhones(Customer As CustomerItem) As List(Of PhoneNumberItem)
         Dim customerPhones As New List(Of PhoneNumberItem)
@@ -284,7 +282,6 @@ Partial Public Class ShopManagementMKey
         Return customerPhones
     End Function
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim IsSuccess As Boolean = False
         ' A missing customer is swapped for a CustomerItem with ID "NULL" on the caller's own
         ' object. That value is then written as an unquoted SQL NULL instead of the text 'NULL'.
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then
@@ -309,8 +306,7 @@ Partial Public Class ShopManagementMKey
         _DatabaseConnection.Execute(SQL)
         ' The result is True whenever Execute returns. Any failure surfaces as an exception, never
         ' as False.
-        IsSuccess = True
-        Return IsSuccess
+        Return True
     End Function
 
     Public Overrides Sub UpdateAppointment(Appointment As AppointmentItem)
@@ -425,15 +421,13 @@ Partial Public Class ShopManagementMKey
         ' Rows are appended oldest first. An empty result returns an empty string, not Nothing.
         Dim sb As New Text.StringBuilder
         Dim TeamChatTable As DataTable = _DatabaseConnection.FillDataTable(SQLTeamChat)
-        Dim ChatMessageHTML As String
         'Create the string of HTML
         For Each TeamRow As DataRow In TeamChatTable.Rows
             Dim Item As New TeamChatItem(TeamRow)
             sb.Append(Item.CreateChatMessage)
         Next
 
-        ChatMessageHTML = sb.ToString
-        Return ChatMessageHTML
+        Return sb.ToString
     End Function
 
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem

@@ -51,11 +51,7 @@ Partial Public Class ShopManagementMKey
 
         sql = String.Format(sql, Utilities.Parameter(Customer.CustomerID))
 
-        Dim WOList As New List(Of WorkOrderItem)
-        WOList = ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
-
-
-        Return WOList
+        Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
 
     End Function
 
@@ -91,9 +87,7 @@ Partial Public Class ShopManagementMKey
 
         sql = String.Format(sql, Utilities.Parameter(SearchText))
 
-        Dim WOList = ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
-
-        Return WOList
+        Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
     End Function
 
     Public Overrides Function GetWorkOrders(StartDate As Date, EndDate As Date) As List(Of WorkOrderItem)
@@ -127,9 +121,7 @@ Partial Public Class ShopManagementMKey
         ' Only the date part of each argument is used; the format drops any time of day.
         sql = String.Format(sql, StartDate.ToString("yyyy-MM-dd"), EndDate.ToString("yyyy-MM-dd"))
 
-        Dim WOList = ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
-
-        Return WOList
+        Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sql))
     End Function
 
     Private Function ParseWorkOrdersDataTable(Results As DataTable) As List(Of WorkOrderItem)
