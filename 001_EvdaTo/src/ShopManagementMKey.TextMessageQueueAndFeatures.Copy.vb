@@ -31,7 +31,6 @@ Partial Public Class ShopManagementMKey
         SQL &= "          		dbo.BOT_Text_Queue.QueueID IS NULL"
         Dim Table As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If Table.Rows.Count > 0 Then
-            Dim Queue As New List(Of Queue)
             Dim ReviewRequestMessage As String = CType(Settings("BOT.MessageManager.ReviewRequestMessage"), String)
             ' A missing setting casts to Nothing, which VB compares equal to String.Empty. In
             ' that case nothing is queued, although the query has already run.

@@ -32,7 +32,6 @@ Partial Public Class ShopManagementMKey
         SQL &= "          		dbo.BOT_Text_Queue.QueueID IS NULL"
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If DT.Rows.Count > 0 Then
-            Dim Queue As New List(Of Queue)
             ' With an empty message setting nothing is queued, although the query above still
             ' runs.
             Dim Message As String = CStr(Settings("BOT.MessageManager.ReviewRequestMessage"))
