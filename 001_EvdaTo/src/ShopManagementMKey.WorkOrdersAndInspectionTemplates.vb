@@ -37,7 +37,7 @@ Partial Public Class ShopManagementMKey
         sqlQuery &= "		  cus.ID = {0} "
         sqlQuery &= "ORDER BY wo.ID DESC "
 
-        sqlQuery = String.Format(sqlQuery, IdValue(CStr(Customer.CustomerID)))
+        sqlQuery = String.Format(sqlQuery, IdValue(Customer.CustomerID))
 
         Return ParseWorkOrdersDataTable(_DatabaseConnection.FillDataTable(sqlQuery))
     End Function
@@ -179,7 +179,7 @@ Partial Public Class ShopManagementMKey
     Public Overrides Sub UpdateWorkOrderOdometer(ByVal WorkOrder As WorkOrderItem)
         ' Placeholder {0} is the order ID. {1} and {2} are the in and out readings, formatted with
         ' the current culture.
-        _DatabaseConnection.Execute(String.Format(" UPDATE wo_main SET veh_MilesIn = {1}, veh_miles = {2} WHERE pk_id = {0} ", IdValue(CStr(WorkOrder.WorkOrderID)), WorkOrder.OdometerIn, WorkOrder.OdometerOut))
+        _DatabaseConnection.Execute(String.Format(" UPDATE wo_main SET veh_MilesIn = {1}, veh_miles = {2} WHERE pk_id = {0} ", IdValue(WorkOrder.WorkOrderID), WorkOrder.OdometerIn, WorkOrder.OdometerOut))
     End Sub
 
 #End Region
@@ -385,7 +385,7 @@ Partial Public Class ShopManagementMKey
 
     'MKEY
     Public Overrides Sub UpdateInspectionTemplate(Inspection As InspectionItem)
-        _DatabaseConnection.Execute(String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = {0}", IdValue(CStr(Inspection.MPIHeaderID)), Utilities.Parameter(Inspection.Title)))
+        _DatabaseConnection.Execute(String.Format("UPDATE BOT_MPI_Header SET ReportTitle = '{1}' WHERE MPIHeaderID  = {0}", IdValue(Inspection.MPIHeaderID), Utilities.Parameter(Inspection.Title)))
     End Sub
 
 #Region "TemplatePointOptions"
@@ -412,7 +412,7 @@ Partial Public Class ShopManagementMKey
     'MKEY
     Public Overrides Sub DeleteInspectionPointCannedJob(ByVal MPIPointID As Integer, ByVal CannedJob As CannedJobItem)
         ' Removes only the link between the point and the package. The SalesPackage row is kept.
-        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_MPI_PointCannedJob WHERE CannedJobID = {0} AND MPIPointID = {1}", IdValue(CStr(CannedJob.CannedJobID)), MPIPointID))
+        _DatabaseConnection.Execute(String.Format("DELETE FROM BOT_MPI_PointCannedJob WHERE CannedJobID = {0} AND MPIPointID = {1}", IdValue(CannedJob.CannedJobID), MPIPointID))
     End Sub
 
     'MKEY
