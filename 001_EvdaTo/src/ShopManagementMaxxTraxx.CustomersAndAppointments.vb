@@ -511,11 +511,7 @@ Partial Public Class ShopManagementMaxxTraxx
     End Function
 
     Public Overrides Function GetCategories() As List(Of KeyValuePair(Of String, String))
-        Dim Categories As List(Of KeyValuePair(Of String, String))
-
-        Categories = _DatabaseConnection.FillKeyValuePairList("SELECT ID AS CategoryID, Description FROM CatalogCategory WHERE IsActive = 1")
-
-        Return Categories
+        Return _DatabaseConnection.FillKeyValuePairList("SELECT ID AS CategoryID, Description FROM CatalogCategory WHERE IsActive = 1")
     End Function
 
 

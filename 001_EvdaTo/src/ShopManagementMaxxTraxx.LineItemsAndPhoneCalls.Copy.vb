@@ -230,9 +230,8 @@ Partial Public Class ShopManagementMaxxTraxx
     End Sub
     Public Overrides Function GetWorkOrderPayments(WorkOrder As WorkOrderItem) As List(Of PaymentItem)
         ' Callers get an empty list, never Nothing.
-        Dim Records As New List(Of PaymentItem)
         'Not documented functionality, return nothing
-        Return Records
+        Return New List(Of PaymentItem)
     End Function
 
     Public Overrides Function GetPhoneCalls(StartDate As Date, EndDate As Date, Customer As CustomerItem, MaxCount As Integer) As List(Of PhoneCallItem)

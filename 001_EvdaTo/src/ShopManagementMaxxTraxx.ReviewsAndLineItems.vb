@@ -442,8 +442,7 @@ Partial Public Class ShopManagementMaxxTraxx
     End Sub
 
     Public Overrides Function GetWorkOrderPayments(WorkOrder As WorkOrderItem) As List(Of PaymentItem)
-        Dim Payments As New List(Of PaymentItem)
-        Return Payments
+        Return New List(Of PaymentItem)
     End Function
 
 #End Region

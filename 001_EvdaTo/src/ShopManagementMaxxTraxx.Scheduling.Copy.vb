@@ -401,7 +401,6 @@ Partial Public Class ShopManagementMaxxTraxx
     Private Function ParseCannedJobsDataTable(ByVal Results As DataTable) As List(Of CannedJobItem)
 
         Dim ReturnList As New List(Of CannedJobItem)
-        Dim CorrectedList As New List(Of CannedJobItem)
 
         For Each Row As DataRow In Results.Rows
 
@@ -422,9 +421,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
         Next
 
-        CorrectedList = ReturnList
-
-        Return CorrectedList
+        Return ReturnList
 
     End Function
 

@@ -258,7 +258,6 @@ Partial Public Class ShopManagementMaxxTraxx
     ''' </summary>
     Private Function ParseCannedJobsDataTable(Results As DataTable) As List(Of CannedJobItem)
         Dim ResultsList As List(Of CannedJobItem) = New List(Of CannedJobItem)
-        Dim CannedJobs As List(Of CannedJobItem) = New List(Of CannedJobItem)
 
         For Each Row As DataRow In Results.Rows
 
@@ -274,9 +273,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
         Next Row
 
-        CannedJobs = ResultsList
-
-        Return CannedJobs
+        Return ResultsList
 
     End Function
 

@@ -102,8 +102,6 @@ Partial Public Class ShopManagementMaxxTraxx
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
 
-        Dim Success As Boolean = False
-
         Dim SQL As String
         If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then TextMessage.Customer = New CustomerItem("NULL")
 
@@ -120,9 +118,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
         _DatabaseConnection.Execute(SQL)
 
-        Success = True
-
-        Return Success
+        Return True
     End Function
     ''' <summary>
     ''' This method changes the appointment with the specified information. 
@@ -167,8 +163,7 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim results As DataTable = _DatabaseConnection.FillDataTable(SQLQuery)
 
         If results.Rows.Count > 0 Then
-            Dim RowItem As New TitleDescriptionItem(CStr(results.Rows(0)("TemplateID")), CStr(results.Rows(0)("TemplateName")), CStr(results.Rows(0)("TemplateMessage")))
-            Return RowItem
+            Return New TitleDescriptionItem(CStr(results.Rows(0)("TemplateID")), CStr(results.Rows(0)("TemplateName")), CStr(results.Rows(0)("TemplateMessage")))
         Else
             Return Nothing
         End If
@@ -253,9 +248,7 @@ Partial Public Class ShopManagementMaxxTraxx
             ChatBuilder.Append(NewMessage.CreateChatMessage())
         Next
 
-        Dim completeMessage As String = ChatBuilder.ToString
-
-        Return completeMessage
+        Return ChatBuilder.ToString
 
     End Function
 

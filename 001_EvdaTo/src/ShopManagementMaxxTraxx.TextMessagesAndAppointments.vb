@@ -62,8 +62,6 @@ Partial Public Class ShopManagementMaxxTraxx
 	End Function
 
 	Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-		Dim retVal As Boolean = False
-
 		If TextMessage.Customer Is Nothing OrElse TextMessage.Customer.CustomerID = String.Empty Then
 			TextMessage.Customer = New CustomerItem("NULL")
 		End If
@@ -84,9 +82,7 @@ Partial Public Class ShopManagementMaxxTraxx
 
 		_DatabaseConnection.Execute(sql)
 		' There is no path that returns False, so True only means Execute returned.
-		retVal = True
-
-		Return retVal
+		Return True
 	End Function
 
 	Public Overrides Sub UpdateAppointment(Appointment As AppointmentItem)
