@@ -8,8 +8,6 @@ Partial Public Class ShopManagementMaxxTraxx : Inherits ShopManagement
     Public Overrides Function GetVehicles(Parameters As VehicleSearchParameters) As List(Of VehicleItem)
 
 
-        Dim Items As New List(Of VehicleItem)
-
         Dim Sql As String =
                 "SELECT ISNULL(Vehicles.ID,'') AS VehicleID, 
 	            ISNULL(Vehicles.Year, '') AS VehicleYear,

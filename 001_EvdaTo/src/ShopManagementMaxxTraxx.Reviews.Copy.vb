@@ -338,8 +338,6 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         If (Data.Rows.Count > 0) Then
-            Dim MsgQueue As New List(Of Queue)
-
             ' Checked only after some customer qualifies, so the setting is not read when there is
             ' nothing to queue.
             Dim Message As String = Settings.Item("BOT.MessageManager.ReviewRequestMessage")

@@ -96,7 +96,6 @@ Partial Public Class ShopManagementMaxxTraxx
         SQL &= " 		InvoiceDate  BETWEEN  @StartDate AND @EndDate"
         Dim DT As DataTable = _DatabaseConnection.FillDataTable(SQL)
         If DT.Rows.Count > 0 Then
-            Dim CustomerQueues As New List(Of Queue)
             Dim Message As String = CType(Settings("BOT.MessageManager.ReviewRequestMessage"), String)
             ' If the message setting is empty, nothing is queued, even when customers qualify.
             If Message <> String.Empty Then
