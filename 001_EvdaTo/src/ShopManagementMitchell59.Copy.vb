@@ -952,8 +952,6 @@ Class ShopManagementMitchell59
 
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
 
-        Dim blnReturn As Boolean = False
-
         Dim messages As New List(Of String)
         Dim position = 0
         Do
@@ -993,10 +991,7 @@ Class ShopManagementMitchell59
         Next
         ' The result is True once every piece has been executed. A failing insert ends the method
         ' before this line.
-        blnReturn = True
-
-
-        Return blnReturn
+        Return True
 
     End Function
 

@@ -150,8 +150,7 @@ Class ShopManagementMitchell59
 
     Public Overrides Function GetBotDbVersion() As Integer
         ' TOP 1 reads the single version row.
-        Dim iVersion As Integer = _DatabaseConnection.Scalar("SELECT TOP 1 VersionNumber FROM BOT_DbVersion")
-        Return iVersion
+        Return _DatabaseConnection.Scalar("SELECT TOP 1 VersionNumber FROM BOT_DbVersion")
     End Function
 
     ''' <summary>
@@ -428,9 +427,7 @@ Class ShopManagementMitchell59
     End Function
 
     Public Overrides Function GetTeamChatMostRecent() As TeamChatItem
-        Dim Results As New TeamChatItem()
-
-        Return Results
+        Return New TeamChatItem()
     End Function
 
     ''' <summary>
@@ -588,8 +585,7 @@ Class ShopManagementMitchell59
 
 
     Public Overrides Function GetTeamChat(CurrentUser As EmployeeItem, ChattingWithEmployee As EmployeeItem) As String
-        Dim Results As String = String.Empty
-        Return Results
+        Return String.Empty
     End Function
 
     Private Function ParseTextMessageDataTable(Results As DataTable) As List(Of TextMessageItem)
@@ -642,8 +638,7 @@ Class ShopManagementMitchell59
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)
 
         If Data.Rows.Count > 0 Then
-            Dim nTemplate = New TitleDescriptionItem(Data.Rows(0)("TemplateID"), Data.Rows(0)("TemplateName"), Data.Rows(0)("TemplateMessage"))
-            Return nTemplate
+            Return New TitleDescriptionItem(Data.Rows(0)("TemplateID"), Data.Rows(0)("TemplateName"), Data.Rows(0)("TemplateMessage"))
         Else
             Return Nothing
         End If
@@ -926,8 +921,6 @@ Class ShopManagementMitchell59
     ''' throws.
     ''' </summary>
     Public Overrides Function InsertTextMessageTransaction(TextMessage As TextMessageItem) As Boolean
-        Dim Results As Boolean = False
-
         Dim Messages As New List(Of String)
 
         Dim Count As Integer = 0
@@ -967,9 +960,7 @@ Class ShopManagementMitchell59
 
 
         ' True is returned whenever every piece has been executed.
-        Results = True
-
-        Return Results
+        Return True
     End Function
 
     Public Overrides Function IsMultiLocation() As Boolean
