@@ -1482,8 +1482,6 @@ Class ShopManagementMitchell59
 
     Public Overrides Function GetWorkOrders(Customer As CustomerItem) As System.Collections.Generic.List(Of WorkOrderItem)
 
-        Dim oReturn As New List(Of WorkOrderItem)
-
         Dim sSQL As String = String.Empty
         sSQL += "          SELECT Status.lineno AS OrderID, Status.Recno AS OrderNumber, Status.type AS OrderType, "
         sSQL += "                      Status.cust_ID AS CustomerID,  Customers.firstname, Customers.lastname, Customers.company, "

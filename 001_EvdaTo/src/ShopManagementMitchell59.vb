@@ -1347,7 +1347,6 @@ Class ShopManagementMitchell59
     ''' twice.
     ''' </summary>
     Public Overrides Function GetWorkOrders(Customer As CustomerItem) As List(Of WorkOrderItem)
-        Dim Results As New List(Of WorkOrderItem)
         Dim SQL As String
         SQL = String.Empty
         SQL &= "          SELECT Status.lineno AS OrderID, Status.Recno AS OrderNumber, Status.type AS OrderType, "
