@@ -212,7 +212,7 @@ Partial Class ShopManagementMitchell59
 
         Dim PhoneCalls As New List(Of PhoneCallItem)
         Dim Command As New OdbcCommand()
-        Dim SQL As String = String.Format(" SELECT DISTINCT TOP {0} CallDate, CallName, PhoneNum, CustID, CallType, CallDuration, Rings, LineNumber FROM BOT_CallerID_Log WHERE 1 = 1 ", CInt(MaxCount))
+        Dim SQL As String = String.Format(" SELECT DISTINCT TOP {0} CallDate, CallName, PhoneNum, CustID, CallType, CallDuration, Rings, LineNumber FROM BOT_CallerID_Log WHERE 1 = 1 ", MaxCount)
         If StartDate <> Nothing AndAlso EndDate <> Nothing Then
             SQL &= " AND CallDate >= ? AND CallDate < ?"
             Command.Parameters.AddWithValue("@StartDate", StartDate.Date)
