@@ -27,9 +27,9 @@ Partial Public Class ShopManagementCymeRio
         For Each appt As DataRow In Results.Rows
             Dim objItem = New AppointmentItem
             objItem.AppointmentID = appt("AppointmentID")
-            Dim d = CDate(appt("AppointmentDate"))
-            Dim t = CDate(If(IsDBNull(appt("StartTime")), New Date(d.Year, d.Month, d.Day, 8, 0, 0), appt("StartTime")))
-            objItem.AppointmentDate = New Date(d.Year, d.Month, d.Day, t.Hour, t.Minute, t.Second)
+            Dim ApptDate = CDate(appt("AppointmentDate"))
+            Dim StartTime = CDate(If(IsDBNull(appt("StartTime")), New Date(ApptDate.Year, ApptDate.Month, ApptDate.Day, 8, 0, 0), appt("StartTime")))
+            objItem.AppointmentDate = New Date(ApptDate.Year, ApptDate.Month, ApptDate.Day, StartTime.Hour, StartTime.Minute, StartTime.Second)
             objItem.Hours = Math.Round(If(IsDBNull(appt("ScheduledHours")), 1, appt("ScheduledHours")), 2)
             objItem.Note = CheckDbNull(appt("Note"), String.Empty)
             objItem.Category = CheckDbNull(appt("Category"), String.Empty)
@@ -323,11 +323,11 @@ Partial Public Class ShopManagementCymeRio
 
 #Region "Get Phone methods"
     Public Overrides Function GetPhoneDescriptions() As List(Of String)
-        Dim L = New List(Of String)
+        Dim Results = New List(Of String)
         For Each item As String In {"Phone", "BusPhone", "Cell"}
-            L.Add(item)
+            Results.Add(item)
         Next
-        Return L
+        Return Results
     End Function
 
 #End Region

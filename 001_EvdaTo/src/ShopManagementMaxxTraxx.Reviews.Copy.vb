@@ -219,22 +219,22 @@ Partial Public Class ShopManagementMaxxTraxx
         Dim Summary As DataTable = _DatabaseConnection.FillDataTable("SELECT * FROM dbo.BOT_Text_ReviewSummary")
         Dim Detail As DataTable = _DatabaseConnection.FillDataTable("SELECT * FROM dbo.BOT_Text_ReviewDetail")
 
-        For Each s As DataRow In Summary.Rows
+        For Each drSummary As DataRow In Summary.Rows
             Dim Review As New ReviewItem
-            Review.Source = s("SourceID")
-            Review.AverageRating = s("AverageRating")
-            Review.TotalRatings = s("TotalRatings")
+            Review.Source = drSummary("SourceID")
+            Review.AverageRating = drSummary("AverageRating")
+            Review.TotalRatings = drSummary("TotalRatings")
 
-            For Each d As DataRow In Detail.Rows
+            For Each drDetail As DataRow In Detail.Rows
                 ' Details are matched to a summary by SourceID. Detail rows whose source has no
                 ' summary row are never returned.
-                If (d("SourceID") = Review.Source) Then
+                If (drDetail("SourceID") = Review.Source) Then
                     Dim ReviewDetail As New ReviewItem.ReviewDetailItem(Review.Source)
 
-                    ReviewDetail.Person = d("Person")
-                    ReviewDetail.RatingValue = d("RatingValue")
-                    ReviewDetail.ReviewText = d("ReviewText")
-                    ReviewDetail.ReviewDate = d("ReviewDate")
+                    ReviewDetail.Person = drDetail("Person")
+                    ReviewDetail.RatingValue = drDetail("RatingValue")
+                    ReviewDetail.ReviewText = drDetail("ReviewText")
+                    ReviewDetail.ReviewDate = drDetail("ReviewDate")
                     Review.ReviewDetails.Add(ReviewDetail)
                 End If
             Next
