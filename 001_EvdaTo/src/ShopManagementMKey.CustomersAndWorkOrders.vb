@@ -231,18 +231,18 @@ Partial Public Class ShopManagementMKey
 																If ExpanderCollectionElement.Current.ClassName = "Expander" Then
 																	If ExpanderCollectionElement.Current.Name IsNot Nothing Then
 																		If ExpanderCollectionElement.Current.Name.StartsWith("Estimate Items") Then
-																			Dim Strng As String = ExpanderCollectionElement.Current.Name
+																			Dim OrderNumber As String = ExpanderCollectionElement.Current.Name
 																			Dim SearchStr As String = "#: "
-																			Dim iSearch As Integer = Strng.IndexOf(SearchStr)
+																			Dim iSearch As Integer = OrderNumber.IndexOf(SearchStr)
 																			If iSearch > 0 Then
-																				Strng = Strng.Substring(iSearch + SearchStr.Length)
-																				iSearch = Strng.IndexOf(" ")
+																				OrderNumber = OrderNumber.Substring(iSearch + SearchStr.Length)
+																				iSearch = OrderNumber.IndexOf(" ")
 																				If iSearch > 0 Then
-																					Strng = Strng.Substring(0, iSearch)
-																					If IsNumeric(Strng) Then
-																						Strng = _DatabaseConnection.Scalar(String.Format("SELECT TOP 1 PK_ID FROM wo_main WHERE EST_num = '{0}'", Strng))
+																					OrderNumber = OrderNumber.Substring(0, iSearch)
+																					If IsNumeric(OrderNumber) Then
+																						OrderNumber = _DatabaseConnection.Scalar(String.Format("SELECT TOP 1 PK_ID FROM wo_main WHERE EST_num = '{0}'", OrderNumber))
 																					End If
-																					Output = GetWorkOrder(New WorkOrderItem(Strng))
+																					Output = GetWorkOrder(New WorkOrderItem(OrderNumber))
 																				End If
 																			End If
 																		End If
