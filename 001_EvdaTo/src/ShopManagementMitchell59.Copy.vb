@@ -1531,7 +1531,6 @@ Class ShopManagementMitchell59
 
         For Each dRow As DataRow In Results.Rows
             Dim oItem As New WorkOrderItem
-            oItem = New WorkOrderItem
             oItem.WorkOrderID = dRow.Item("OrderID")
             oItem.WorkOrderNumber = dRow.Item("OrderNumber")
             oItem.OdometerIn = dRow.Item("OdometerIn")

@@ -1390,7 +1390,6 @@ Class ShopManagementMitchell59
         Dim FinalResults As New List(Of WorkOrderItem)()
         For Each R As DataRow In Results.Rows
             Dim Result As New WorkOrderItem()
-            Result = New WorkOrderItem()
             Result.WorkOrderID = R("OrderID")
             Result.WorkOrderNumber = R("OrderNumber")
             Result.OdometerIn = R("OdometerIn")
