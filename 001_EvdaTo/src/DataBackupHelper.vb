@@ -1,6 +1,5 @@
 Imports Microsoft.SqlServer.Management.Smo
 Imports Microsoft.SqlServer.Management.Common
-Imports System.Text
 Imports System.IO
 Imports System.Threading
 
