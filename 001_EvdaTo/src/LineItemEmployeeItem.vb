@@ -29,10 +29,21 @@ Public Class LineItemEmployeeItem
     End Function
 
     ''' <summary>
-    ''' Identity check: matches when the parent line item ID and this ID are equal, e.g. "L3|E7".
-    ''' Labor figures and the employee are ignored.
+    ''' Full-content check on the serialized JSON, so edited labor figures count as a change.
     ''' </summary>
     Public Function DetailEquals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.DetailEquals
+        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType() Is ServiceHistoryItem.GetType() Then
+            Return False
+        End If
+        Return JsonHelper.Serialize(ServiceHistoryItem) = JsonHelper.Serialize(Me)
+    End Function
+
+    ''' <summary>
+    ''' Identity check: matches when the parent line item ID and this ID are equal, e.g. "L3|E7".
+    ''' Labor figures and the employee are ignored. Because it is Private and Shadows, it runs only
+    ''' through IServiceHistory, and Object.Equals keeps reference equality.
+    ''' </summary>
+    Private Shadows Function Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
         If ServiceHistoryItem Is Nothing OrElse Not Me.GetType() Is ServiceHistoryItem.GetType() Then
             Return False
         End If
@@ -41,17 +52,6 @@ Public Class LineItemEmployeeItem
         Dim liid1 = lieComp.LineItem.GetServiceHistoryId() + "|" + lieComp.GetServiceHistoryId
         Dim liid2 = Me.LineItem.GetServiceHistoryId() + "|" + Me.GetServiceHistoryId
         Return liid1 = liid2
-    End Function
-
-    ''' <summary>
-    ''' Full-content check on the serialized JSON. Because it is Private and Shadows, it runs only
-    ''' through IServiceHistory, and Object.Equals keeps reference equality.
-    ''' </summary>
-    Private Shadows Function Equals(ServiceHistoryItem As Object) As Boolean Implements IServiceHistory.Equals
-        If ServiceHistoryItem Is Nothing OrElse Not Me.GetType() Is ServiceHistoryItem.GetType() Then
-            Return False
-        End If
-        Return JsonHelper.Serialize(ServiceHistoryItem) = JsonHelper.Serialize(Me)
     End Function
 
     Public Function PopulateData() As IServiceHistory Implements IServiceHistory.PopulateData

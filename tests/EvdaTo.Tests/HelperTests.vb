@@ -84,6 +84,19 @@ Public Class HelperTests
     End Sub
 
     <Fact>
+    Public Sub ALineItemEmployeeWithEditedHoursIsChangedAndNotDeleted()
+        Dim cached As New LineItemItem With {.LineItemID = "3", .LineItemEmployees = New List(Of LineItemEmployeeItem) From {
+            New LineItemEmployeeItem With {.LineItemEmployeeID = "7", .ActualHours = 1D}}}
+        Dim current As LineItemItem = cached.Clone(False)
+        current.LineItemEmployees(0).ActualHours = 2.5D
+
+        Assert.True(ServiceHistoryUtilities.IsChanged(cached.LineItemEmployees(0), current.LineItemEmployees(0)))
+        Dim deletes As New List(Of IServiceHistory)
+        ServiceHistoryUtilities.FindServiceHistoryForDelete(deletes, cached, current)
+        Assert.Empty(deletes)
+    End Sub
+
+    <Fact>
     Public Sub NewReviewDetailsAreThoseNotStoredYet()
         Dim stored As New ReviewItem.ReviewDetailItem(ReviewItem.ReviewSource.Google) With {.Person = "Ann", .RatingValue = 5, .ReviewText = "Great"}
         Dim again As New ReviewItem.ReviewDetailItem(ReviewItem.ReviewSource.Google) With {.Person = "Ann", .RatingValue = 5, .ReviewText = "Great"}
