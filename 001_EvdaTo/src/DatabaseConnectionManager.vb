@@ -423,10 +423,16 @@ Public Class DatabaseConnectionManager
 
     ''' <summary>
     ''' Returns at once while the thread uses Command later. The caller must not change or reuse
-    ''' that command until it has run.
+    ''' that command until it has run. As with ExecuteAsync(SQL), a failure is not reported.
     ''' </summary>
     Public Sub ExecuteAsync(Command As Data.Common.DbCommand)
-        Dim t As New Threading.Thread(Sub() Execute(Command))
+        Dim t As New Threading.Thread(Sub()
+                                          Try
+                                              Execute(Command)
+                                          Catch ex As Exception
+                                              'do nothing - error saving
+                                          End Try
+                                      End Sub)
         t.Start()
     End Sub
 
@@ -470,8 +476,8 @@ Public Class DatabaseConnectionManager
 
     ''' <summary>
     ''' Schema tables name their columns differently between providers, so the loop below picks
-    ''' whichever columns are present. Only rows whose type is exactly "TABLE" are kept, which
-    ''' leaves views out.
+    ''' whichever columns are present. Only rows whose type is "TABLE", or SQL Server's "BASE TABLE",
+    ''' are kept, which leaves views out.
     ''' </summary>
     Public Function GetTables(IncludeSchema As Boolean) As List(Of String)
 
@@ -522,7 +528,7 @@ Public Class DatabaseConnectionManager
             Next
 
             For Each dr As DataRow In schemaTable.Rows
-                If dr(typeCol) = "TABLE" Then
+                If dr(typeCol) = "TABLE" OrElse dr(typeCol) = "BASE TABLE" Then
                     Dim tbl As String = dr(nameCol)
                     If IncludeSchema Then
                         If HasSchemaColumn Then

@@ -55,4 +55,11 @@ Public Class ShopDatabaseTests
         Assert.Equal(0, connection.FillDataTable("SELECT TOP 1 ERCID FROM NoSuchTable").Columns.Count)
     End Sub
 
+    <Fact>
+    Public Sub AFailingCommandRunInTheBackgroundLeavesTheProgramRunning()
+        Dim connection As New DatabaseConnectionManager(New DatabaseConnectionSettings("", "", "NO_SUCH_DSN"))
+        connection.ExecuteAsync(New System.Data.Odbc.OdbcCommand("DELETE FROM NoSuchTable"))
+        Threading.Thread.Sleep(2000)
+    End Sub
+
 End Class
