@@ -5,13 +5,17 @@ Partial Public Class ShopManagementROWriterSQL
 
     Public Overrides Function InsertWorkOrderPayment(Payment As PaymentItem) As PaymentItem
         If Payment.WorkOrder IsNot Nothing AndAlso Payment.WorkOrder.Customer IsNot Nothing Then
+            ' {7}, the TYPE column, takes the POSITION of the chosen card.
+            Dim PayTypeQuery As New OdbcCommand("SELECT TOP 1 POSITION FROM CARDS WHERE PayType_Guid = ?")
+            PayTypeQuery.Parameters.AddWithValue("@PayType_Guid", Payment.PaymentType.PaymentTypeID)
+            Dim PayType As Object = _DatabaseConnection.Scalar(PayTypeQuery)
             Dim Qry As String = " INSERT INTO Advance ([DATE], BOXFER, RO_NO, REFERENCE, Authorization, Expiration, AMOUNT, TYPE, CUST_NO, AddPayment,  PAYTYPE_GUID, ROW_GUID)"
             Qry &= " SELECT getdate(), 0, '{0}', '{1}', '{2}', '', {3}, '{7}', '{4}', 0, '{5}', '{6}'"
             Qry = String.Format(Qry, SqlText(Payment.WorkOrder.WorkOrderID), SqlText(Payment.TransactionId),
                               SqlText(Payment.AuthorizationCode), Payment.Amount,
                               SqlText(Payment.WorkOrder.Customer.CustomerID),
                               SqlText(Payment.PaymentType.PaymentTypeID),
-                              Guid.NewGuid.ToString())
+                              Guid.NewGuid.ToString(), SqlText(PayType))
             _DatabaseConnection.Execute(Qry)
         End If
 
