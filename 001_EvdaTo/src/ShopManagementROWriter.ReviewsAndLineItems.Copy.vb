@@ -118,7 +118,7 @@ Partial Public Class ShopManagementROWriter
         If LastQueueDate = DateTime.MinValue OrElse LastQueueDate < "1/1/2000" Then
             sSQL += " DATEADD('d', -7, now()) " ' Default is 7 days
         Else
-            sSQL += " CDate(#" & LastQueueDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
+            sSQL += " CDate(#" & LastQueueDate.AddDays(-2).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
 
         End If
 

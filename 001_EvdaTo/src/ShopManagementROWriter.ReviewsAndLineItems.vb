@@ -84,7 +84,7 @@ Partial Public Class ShopManagementROWriter
         If LastWorkOrderDate = Nothing OrElse LastWorkOrderDate < CType("1/1/2000", Date) Then
             SQL &= " DATEADD('d', -7, now()) "
         Else
-            SQL &= " CDate(#" & LastWorkOrderDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
+            SQL &= " CDate(#" & LastWorkOrderDate.AddDays(-2).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#) "
         End If
         SQL &= "     AND CDate(IIF(HRO.CLOSED IS NULL, #01/01/1900#, HRO.CLOSED)) < Format (now(), 'Short Date') AND BOT_Text_Queue.QueueID IS NULL"
 

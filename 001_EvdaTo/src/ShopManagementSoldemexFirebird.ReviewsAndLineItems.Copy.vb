@@ -64,11 +64,11 @@ Partial Public Class ShopManagementSoldemexFirebird
         ' once.
         SQL &= "                 BOT_Text_Queue ON ROH.CUSTID = BOT_Text_Queue.CustID"
         SQL &= "            WHERE ROH.CANCELEDDATE IS null AND ROH.INVOICEDATE IS NOT null AND ROH.ROSTATUS = 'Invoice'  AND ROH.CUSTID > 0 AND"
-        ' The window starts at midnight on the day of the newest non-deleted queue row's
+        ' The window starts at midnight two days before the newest non-deleted queue row's
         ' timestamp, or seven days back when there is none. It ends at midnight at the start of today, so invoices
-        ' dated today wait for a later run. Each insert below stamps the current time, which
-        ' moves the start of the next run's window forward.
-        SQL &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
+        ' dated today wait for a later run. Each insert below stamps the current time, so customers
+        ' past the first 30 are still in the next run's window.
+        SQL &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE(DATEADD(day, -2, (SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC)),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
         SQL &= "                     extract(year from CURRENT_TIMESTAMP) || '-' || extract(month from CURRENT_TIMESTAMP) || '-' || extract(day from CURRENT_TIMESTAMP) || ' 0:0:0' AND BOT_Text_Queue.CustID IS NULL"
 
         Dim Data As DataTable = _DatabaseConnection.FillDataTable(SQL)

@@ -71,7 +71,7 @@ Partial Public Class ShopManagementSoldemexFirebird
         sql &= "                 CUSTOMER ON ROH.CUSTID = CUSTOMER.CUSTID  LEFT OUTER JOIN"
         sql &= "                 BOT_Text_Queue ON ROH.CUSTID = BOT_Text_Queue.CustID"
         sql &= "            WHERE ROH.CANCELEDDATE IS null AND ROH.INVOICEDATE IS NOT null AND ROH.ROSTATUS = 'Invoice'  AND ROH.CUSTID > 0 AND"
-        sql &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE((SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
+        sql &= "                     ROH.INVOICEDATE BETWEEN CAST(COALESCE(DATEADD(day, -2, (SELECT FIRST 1 DateTimeStamp FROM BOT_Text_Queue WHERE IsDeleted = 0 ORDER BY DateTimeStamp DESC)),DATEADD(day, -7, current_timestamp)) AS DATE) AND "
         sql &= "                     extract(year from CURRENT_TIMESTAMP) || '-' || extract(month from CURRENT_TIMESTAMP) || '-' || extract(day from CURRENT_TIMESTAMP) || ' 0:0:0' AND BOT_Text_Queue.CustID IS NULL"
 
         Dim CustList As DataTable = _DatabaseConnection.FillDataTable(sql)
